@@ -199,7 +199,7 @@ End Sub
             cell = New UltraGridCell(Me, Me.Row.Band.Columns.Item(index))
 
             ' Property changes of the cell bubble up through OnSubObjectPropChanged.
-            AddHandler cell.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+            AddHandler cell.SubObjectPropChanged, Me.SubObjectPropChangeHandler
 
             ' Stored so that later lookups return the same instance.
             Me.List.Item(index) = cell

@@ -27,7 +27,7 @@ Partial Public NotInheritable Class ColumnHeader
         If Me.headerColumn IsNot Nothing Then
             ' The column's property changes reach OnSubObjectPropChanged through this
             ' subscription.
-            AddHandler DirectCast(Me.headerColumn, SubObjectBase).SubObjectPropChanged, AddressOf MyBase.SubObjectPropChangeHandler
+            AddHandler DirectCast(Me.headerColumn, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
         End If
     End Sub
 

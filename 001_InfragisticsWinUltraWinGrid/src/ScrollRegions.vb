@@ -336,6 +336,30 @@ Public MustInherit Class ScrollRegionBase
         MyBase.New()
     End Sub
 
+    Friend Sub New(collection As ScrollRegionsCollectionBase)
+        MyBase.New()
+        Me.collectionValue = collection
+    End Sub
+
+    ' Reads what GetObjectData writes.
+    Friend Sub New(info As SerializationInfo, context As StreamingContext)
+        MyBase.New()
+        For Each entry As SerializationEntry In info
+            Select Case entry.Name
+                Case "Hidden"
+                    Me.hiddenValue = CType(Utils.DeserializeProperty(entry, GetType(Boolean), Me.hiddenValue), Boolean)
+                Case "Scrollbar"
+                    Me.scrollbarValue = CType(Utils.DeserializeProperty(entry, GetType(Scrollbar), Me.scrollbarValue), Scrollbar)
+                Case "SizingMode"
+                    Me.sizingModeValue = CType(Utils.DeserializeProperty(entry, GetType(SizingMode), Me.sizingModeValue), SizingMode)
+                Case "Extent"
+                    Me.extentValue = CType(Utils.DeserializeProperty(entry, GetType(Integer), Me.extentValue), Integer)
+                Case "Tag"
+                    MyBase.DeserializeTag(entry)
+            End Select
+        Next
+    End Sub
+
 #End Region ' Constructor
 
 #Region "Layout"

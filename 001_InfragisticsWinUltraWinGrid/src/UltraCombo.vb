@@ -431,7 +431,7 @@ Public Class UltraCombo
 
 
             If Not Me._appearanceHolder Is Nothing Then
-                RemoveHandler Me._appearanceHolder.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+                RemoveHandler Me._appearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
                 Me._appearanceHolder.Reset()
                 Me._appearanceHolder = Nothing
             End If
@@ -555,7 +555,7 @@ Public Class UltraCombo
             ' Dispose unhooks it.
             If Me._appearanceHolder Is Nothing Then
                 Me._appearanceHolder = New AppearanceHolder
-                AddHandler Me._appearanceHolder.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+                AddHandler Me._appearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
             End If
 
             If Not Me.DisplayLayout Is Nothing Then
@@ -573,7 +573,7 @@ Public Class UltraCombo
             If Me._appearanceHolder Is Nothing OrElse Not Me._appearanceHolder.HasAppearance OrElse Value IsNot Me._appearanceHolder.Appearance Then
                 If Me._appearanceHolder Is Nothing Then
                     Me._appearanceHolder = New AppearanceHolder
-                    AddHandler Me._appearanceHolder.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+                    AddHandler Me._appearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
                 End If
 
                 If Not Me.DisplayLayout Is Nothing Then

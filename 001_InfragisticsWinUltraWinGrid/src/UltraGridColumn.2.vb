@@ -15,27 +15,6 @@ Partial Public Class UltraGridColumn
 
 #Region "Private Member Variables"
 
-    Private level As Integer
-
-    Private _autoSizeEdit As DefaultableBoolean
-
-    Private _maskClipMode As Infragistics.Win.UltraWinMaskedEdit.MaskMode
-    Private _maskDataMode As Infragistics.Win.UltraWinMaskedEdit.MaskMode
-    Private _maskDisplayMode As Infragistics.Win.UltraWinMaskedEdit.MaskMode
-
-    Private _colSpan As Short
-
-    Private _fieldLen As Integer
-    Private _autoEdit As Boolean
-    Private _proportionalResize As Boolean
-
-    Private _group As UltraGridGroup
-
-    Private _valuelist As IValueList
-    Private header As ColumnHeader
-    Private _minValue As Object
-    Private _maxValue As Object
-
 #End Region
 
 #Region "Main Properties"
@@ -70,7 +49,7 @@ Partial Public Class UltraGridColumn
             ' SetGroup is called only for a different group, and the column's current level is
             ' passed along unchanged.
             If Value IsNot Me.Group Then
-                Me.SetGroup(Value, -1, Me.level)
+                Me.SetGroup(Value, -1, Me._level)
             End If
         End Set
     End Property
@@ -214,7 +193,7 @@ Partial Public Class UltraGridColumn
             ' creation, so it is never hooked twice.
             If Me.cellAppearanceHolder Is Nothing Then
                 Me.cellAppearanceHolder = New AppearanceHolder()
-                AddHandler Me.cellAppearanceHolder.SubObjectPropChanged, AddressOf MyBase.SubObjectPropChangeHandler
+                AddHandler Me.cellAppearanceHolder.SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
             End If
 
             ' The holder is re-pointed at the layout's collection on every access, since
@@ -236,7 +215,7 @@ Partial Public Class UltraGridColumn
 
                 If Me.cellAppearanceHolder Is Nothing Then
                     Me.cellAppearanceHolder = New AppearanceHolder()
-                    AddHandler Me.cellAppearanceHolder.SubObjectPropChanged, AddressOf MyBase.SubObjectPropChangeHandler
+                    AddHandler Me.cellAppearanceHolder.SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
                 End If
 
                 If Not Me.Layout Is Nothing Then
@@ -263,7 +242,7 @@ Partial Public Class UltraGridColumn
             ' Uses the same lazy creation and re-pointing as CellAppearance.
             If Me.cellButtonAppearanceHolder Is Nothing Then
                 Me.cellButtonAppearanceHolder = New AppearanceHolder()
-                AddHandler Me.cellButtonAppearanceHolder.SubObjectPropChanged, AddressOf MyBase.SubObjectPropChangeHandler
+                AddHandler Me.cellButtonAppearanceHolder.SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
             End If
 
             If Not Me.Layout Is Nothing Then
@@ -281,7 +260,7 @@ Partial Public Class UltraGridColumn
 
                 If Me.cellButtonAppearanceHolder Is Nothing Then
                     Me.cellButtonAppearanceHolder = New AppearanceHolder()
-                    AddHandler Me.cellButtonAppearanceHolder.SubObjectPropChanged, AddressOf MyBase.SubObjectPropChangeHandler
+                    AddHandler Me.cellButtonAppearanceHolder.SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
                 End If
 
                 If Not Me.Layout Is Nothing Then
@@ -429,13 +408,13 @@ Partial Public Class UltraGridColumn
             ' The old list's handler must be removed before the field is overwritten, because
             ' the reference is gone afterwards.
             If Not Me._valuelist Is Nothing AndAlso TypeOf Me._valuelist Is ValueList Then
-                RemoveHandler DirectCast(Me._valuelist, ValueList).SubObjectPropChanged, AddressOf MyBase.SubObjectPropChangeHandler
+                RemoveHandler DirectCast(Me._valuelist, ValueList).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
             End If
 
             Me._valuelist = Value
 
             If Not newValueList Is Nothing Then
-                AddHandler newValueList.SubObjectPropChanged, AddressOf MyBase.SubObjectPropChangeHandler
+                AddHandler newValueList.SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
             End If
 
             ' The default editor is marked for rebuild, as DataType's setter also does when it
@@ -563,6 +542,13 @@ Partial Public Class UltraGridColumn
     <EditorBrowsable(EditorBrowsableState.Advanced)> _
     Public Sub ResetMaxDate()
         Me.ResetMaxValue()
+    End Sub
+
+    ' Without a Date in MinValue/MaxValue, MinDate and MaxDate read the range of the current calendar.
+    Private Sub SetMinDateMaxDateDefault(ByRef minDateDefault As Date, ByRef maxDateDefault As Date)
+        Dim cal As Calendar = CultureInfo.CurrentCulture.Calendar
+        minDateDefault = cal.MinSupportedDateTime
+        maxDateDefault = cal.MaxSupportedDateTime
     End Sub
 
     ''' <summary>
@@ -1225,8 +1211,8 @@ Partial Public Class UltraGridColumn
         Get
             ' An explicit True or False on the header overrides both the layout's auto-fit and
             ' this column's own setting.
-            If Not Me.header Is Nothing AndAlso Me.header.proportionalResizeOverride <> DefaultableBoolean.Default Then
-                Return DefaultableBoolean.True = Me.header.proportionalResizeOverride
+            If Not Me._header Is Nothing AndAlso Me._header.proportionalResizeOverride <> DefaultableBoolean.Default Then
+                Return DefaultableBoolean.True = Me._header.proportionalResizeOverride
             ElseIf Not Me.Layout Is Nothing AndAlso Me.Layout.AutoFitColumns AndAlso Not Me.ProportionalResize Then
                 For i As Integer = 0 To Me.Band.Columns.Count - 1
 

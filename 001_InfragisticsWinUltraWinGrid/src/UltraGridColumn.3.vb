@@ -27,6 +27,10 @@ Partial Public Class UltraGridColumn
         Me.ProportionalResize = False
     End Sub
 
+    Protected Function ShouldSerializeProportionalResize() As Boolean
+        Return Me._proportionalResize
+    End Function
+
 #End Region ' ProportionalResize
 
 #Region "LockedWidth"
@@ -63,6 +67,10 @@ Partial Public Class UltraGridColumn
     Public Sub ResetLockedWidth()
         Me.LockedWidth = False
     End Sub
+
+    Protected Function ShouldSerializeLockedWidth() As Boolean
+        Return Me._lockedWidth
+    End Function
 
 #End Region ' LockedWidth
 
@@ -123,7 +131,7 @@ Partial Public Class UltraGridColumn
             ' OnSubObjectPropChanged.
             If (Nothing Is Me.maskListeralsAppearanceHolder) Then
                 Me.maskListeralsAppearanceHolder = New AppearanceHolder
-                AddHandler Me.maskListeralsAppearanceHolder.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+                AddHandler Me.maskListeralsAppearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
             End If
 
             ' The appearances collection is attached on every access because the layout may
@@ -144,7 +152,7 @@ Partial Public Class UltraGridColumn
 
                 If (Nothing Is Me.maskListeralsAppearanceHolder) Then
                     Me.maskListeralsAppearanceHolder = New AppearanceHolder
-                    AddHandler Me.maskListeralsAppearanceHolder.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+                    AddHandler Me.maskListeralsAppearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
                 End If
 
                 If (Nothing Is Me.Layout = False) Then
@@ -651,6 +659,10 @@ Partial Public Class UltraGridColumn
     Public Sub ResetVertScrollBar()
         Me.VertScrollBar = False
     End Sub
+
+    Protected Function ShouldSerializeVertScrollBar() As Boolean
+        Return Me._vertScrollBar
+    End Function
 #End Region ' VertScrollBar
 
 #Region "MinWidth"
@@ -1150,7 +1162,7 @@ Partial Public Class UltraGridColumn
         Dim column As UltraGridColumn = CType(Me.MemberwiseClone, UltraGridColumn)
 
         ' Editors cached for the original column do not belong to the clone
-        column.editorOwnerInfo = Nothing
+        column._editorOwnerInfo = Nothing
 
         column._header = Me.Header.Clone()
         column._header.InitColumn(column)

@@ -7,14 +7,6 @@ Partial Public Class UltraGridColumn
 
 #Region "Private Fields"
 
-    Friend _hasWidthSet As Boolean
-
-    Private _tempIsGroupByColumn As Boolean
-
-    Private _allowGroupBy As DefaultableBoolean
-    Private _minWidth As Integer
-    Private _maxWidth As Integer
-
     ' This field is only here for serialization backwards-compatibility.
 
     ' appearance holder for Cell appearance
@@ -24,7 +16,7 @@ Partial Public Class UltraGridColumn
     ''' <summary>
     ''' This is read only when InitBand runs from EndInit, to find the group. 0 means none.
     ''' </summary>
-    Private groupId As Integer
+    Private _groupId As Integer
 
 #End Region ' Private Fields
 
@@ -166,7 +158,7 @@ Partial Public Class UltraGridColumn
         ' A column with an exclusive column scroll region keeps its origin. Any other column
         ' is placed at relativeOrigin plus the band's adjustment for this pass.
         If Me.Header.ExclusiveColScrollRegion Is Nothing Then
-            Me._header.SetOrigin(Me.relativeOrigin + Me.Band.OriginAdjustmentDuringColSynch)
+            Me._header.SetOrigin(Me._relativeOrigin + Me.Band.OriginAdjustmentDuringColSynch)
         End If
     End Sub
 
@@ -723,8 +715,8 @@ Partial Public Class UltraGridColumn
         ' group. Otherwise the appearance holder is tied to the layout's appearances and the
         ' header is bound to this column.
         If calledFromEndInit Then
-            If Me._band IsNot Nothing AndAlso Me.groupId <> 0 Then
-                Me._group = Me._band.Groups.GetGroupFromInternalID(Me.groupId)
+            If Me._band IsNot Nothing AndAlso Me._groupId <> 0 Then
+                Me._group = Me._band.Groups.GetGroupFromInternalID(Me._groupId)
             End If
         Else
             If Me._band IsNot Nothing AndAlso Me.cellAppearanceHolder IsNot Nothing Then
@@ -1141,6 +1133,8 @@ Partial Public Class UltraGridColumn
                 Me._sortIndicator = Infragistics.Win.UltraWinGrid.SortIndicator.None
             End If
 
+            Me._isGroupByColumn = groupedBy
+
             If Not groupedBy Then
                 If Me.Band.HasSortedColumns Then
                     If Me.Band.SortedColumns.Count > 0 Then
@@ -1409,7 +1403,7 @@ Partial Public Class UltraGridColumn
 
         Dim itemIndex As Integer = -1
 
-        If Me.autoEdit Then
+        If Me._autoEdit Then
             Me._valueList.GetValue(text, itemIndex, 0, True)
         Else
             Me._valueList.GetValue(text, itemIndex)

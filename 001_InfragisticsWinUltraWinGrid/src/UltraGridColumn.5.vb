@@ -1044,7 +1044,7 @@ Partial Public Class UltraGridColumn
             ' Where the scroll region is exclusive the column positions are
             ' relative to the column origin; otherwise the band origin is added.
             '
-            Dim origin As Integer = Me.relativeOrigin
+            Dim origin As Integer = Me._relativeOrigin
 
             ' relativeOrigin 150 with band origin 20 gives 170. With an exclusive column
             ' scroll region the result stays 150.
@@ -1379,7 +1379,7 @@ Partial Public Class UltraGridColumn
         If Me.ShouldSerializeMaskLiteralsAppearance() Then
             ' These key strings are the stored names, spelling included. Changing any of them
             ' stops previously saved data from matching.
-            Utils.SerializeProperty(info, "MaskListeralsAppearanceHolder", Me.MaskLiteralsAppearanceIniternal)
+            Utils.SerializeProperty(info, "MaskListeralsAppearanceHolder", Me.maskListeralsAppearanceHolder)
         End If
 
         If Me.ShouldSerializeCellButtonAppearance() Then

@@ -152,9 +152,9 @@ Partial Public Class UltraGridColumn
 			' property list.
 			If pdc IsNot Nothing AndAlso
 					column IsNot Nothing AndAlso
-					column.m_band IsNot Nothing AndAlso
-					column.m_band.Layout IsNot Nothing AndAlso
-					TypeOf column.m_band.Layout.Grid Is UltraDropDownBase Then
+					column._band IsNot Nothing AndAlso
+					column._band.Layout IsNot Nothing AndAlso
+					TypeOf column._band.Layout.Grid Is UltraDropDownBase Then
 				Dim legalPropCount As Integer = 0
 
 				Dim i As Integer

@@ -23,7 +23,7 @@ Partial Public Class UltraGridColumn
 
     Private Const MIN_COL_WIDTH_SETTING As Int32 = 8
 
-    Private tempSortIndicator As SortIndicator
+    Private _tempSortIndicator As SortIndicator
 
     Private maskInputString As String
 
@@ -31,68 +31,68 @@ Partial Public Class UltraGridColumn
 
     Private _cloneData As ColumnCloneData
 
-    Private autoSizeMode As ColumnAutoSizeMode
+    Private _autoSizeMode As ColumnAutoSizeMode
 
     Private _propertyDescriptor As PropertyDescriptor = Nothing
     Private _index As Int32 = 0
 
     Friend _width As Int32 = 0
-    Friend hasWidthSet As Boolean = False
+    Friend _hasWidthSet As Boolean = False
 
     Private _level As Int32 = 0
     Private comparer As System.Collections.IComparer = Nothing
 
-    Private groupByEvaluator As IGroupByEvaluator = Nothing
+    Private _groupByEvaluator As IGroupByEvaluator = Nothing
     Private _format As String = Nothing
     Private _formatInfo As IFormatProvider = Nothing
 
     Private activation As Activation = Infragistics.Win.UltraWinGrid.Activation.AllowEdit
-    Private autoSizeEdit As DefaultableBoolean = DefaultableBoolean.Default
+    Private _autoSizeEdit As DefaultableBoolean = DefaultableBoolean.Default
     Private _buttonDisplayStyle As ButtonDisplayStyle = Infragistics.Win.UltraWinGrid.ButtonDisplayStyle.OnMouseEnter
     Private textcase As [Case] = Infragistics.Win.UltraWinGrid.[Case].Unchanged
-    Private cellMultiLine As DefaultableBoolean = DefaultableBoolean.Default
+    Private _cellMultiLine As DefaultableBoolean = DefaultableBoolean.Default
     Private _dataType As Type = GetType(System.String)
-    Private maskClipMode As MaskMode = MaskMode.Raw
-    Private maskDataMode As MaskMode = MaskMode.Raw
-    Private maskDisplayMode As MaskMode = MaskMode.Raw
+    Private _maskClipMode As MaskMode = MaskMode.Raw
+    Private _maskDataMode As MaskMode = MaskMode.Raw
+    Private _maskDisplayMode As MaskMode = MaskMode.Raw
     Private _parsedMask As Infragistics.Win.UltraWinMaskedEdit.ParsedMask = Nothing
     Private _nullable As Infragistics.Win.UltraWinGrid.Nullable = Infragistics.Win.UltraWinGrid.Nullable.Automatic
 
     Private _hiddenWhenGroupBy As DefaultableBoolean = DefaultableBoolean.Default
 
-    Private style As ColumnStyle = ColumnStyle.[Default]
-    Private tabStop As Boolean = True
+    Private _style As ColumnStyle = ColumnStyle.[Default]
+    Private _tabStop As Boolean = True
     Private _sortIndicator As SortIndicator = Infragistics.Win.UltraWinGrid.SortIndicator.None
     Private _isGroupByColumn As Boolean = False
-    Private tempIsGroupByColumn As Boolean = False
+    Private _tempIsGroupByColumn As Boolean = False
 
-    Private groupByHierarchyVersion As Int32 = 0
-    Private allowGroupBy As DefaultableBoolean = DefaultableBoolean.Default
-    Private promptChar As Char = DEFAULT_PROMPT_CHAR
-    Private padChar As Char = DEFAULT_PAD_CHAR
-    Private minWidth As Int32 = 0
+    Private _groupByHierarchyVersion As Int32 = 0
+    Private _allowGroupBy As DefaultableBoolean = DefaultableBoolean.Default
+    Private _promptChar As Char = DEFAULT_PROMPT_CHAR
+    Private _padChar As Char = DEFAULT_PAD_CHAR
+    Private _minWidth As Int32 = 0
 
-    Private maxWidth As Int32 = 0
+    Private _maxWidth As Int32 = 0
 
-    Private colSpan As Int16 = 1
-    Private fieldLen As Int32 = 0
+    Private _colSpan As Int16 = 1
+    Private _fieldLen As Int32 = 0
 
     ' Fields used to internally keep the width of the column during a drag operation
     '
     Private widthDuringDrag As Int32 = 0
 
-    Private relativeOrigin As Int32 = 0
+    Private _relativeOrigin As Int32 = 0
 
-    Private autoEdit As Boolean = False
-    Private proportionalResize As Boolean = False
-    Private lockedWidth As Boolean = False
-    Private vertScrollBar As Boolean = False
+    Private _autoEdit As Boolean = False
+    Private _proportionalResize As Boolean = False
+    Private _lockedWidth As Boolean = False
+    Private _vertScrollBar As Boolean = False
 
     Private bound As Boolean = False
 
     '  ---- Begin variables for card view
-    Private firstItemInLevel As Boolean = False
-    Private lastItemInLevel As Boolean = False
+    Private _firstItemInLevel As Boolean = False
+    Private _lastItemInLevel As Boolean = False
     ' ---- End variables for card views
 
     Private cellAppearanceHolder As AppearanceHolder = Nothing
@@ -101,8 +101,8 @@ Partial Public Class UltraGridColumn
 
     Private maskListeralsAppearanceHolder As AppearanceHolder = Nothing
 
-    Private group As UltraGridGroup = Nothing
-    Private valuelist As IValueList = Nothing
+    Private _group As UltraGridGroup = Nothing
+    Private _valuelist As IValueList = Nothing
 
     Private _hidden As Boolean = False
 
@@ -122,31 +122,30 @@ Partial Public Class UltraGridColumn
 
     Private valueListControlName As String = Nothing
 
-    Private unboundRelativePosition As Int32 = 0
+    Private _unboundRelativePosition As Int32 = 0
 
     ''' <summary>
     ''' -1 is the value every constructor passes when no sort index is given.
     ''' </summary>
     Private _sortIndex As Int32 = -1
 
-    Private _groupId As Int32 = 0
     Private _indexInGroup As Int32 = -1
 
     Private cachedCardLabelSize As Size = Size.Empty
 
     Private cachedCellWidthDefault As Int32 = 0
 
-    Private nullText As String = Nothing
+    Private _nullText As String = Nothing
 
     Private _allowRowFiltering As DefaultableBoolean = DefaultableBoolean.Default
 
     Private _allowRowSummaries As AllowRowSummaries = Infragistics.Win.UltraWinGrid.AllowRowSummaries.[Default]
 
-    Private editorOwnerInfo As EmbeddableEditorOwnerInfo = Nothing
+    Private _editorOwnerInfo As EmbeddableEditorOwnerInfo = Nothing
 
     Private embeddableEditor As EmbeddableEditorBase = Nothing
 
-    Private editorControl As System.Windows.Forms.Control = Nothing
+    Private _editorControl As System.Windows.Forms.Control = Nothing
 
     Private lastEmbeddableEditor As EmbeddableEditorBase = Nothing
 
@@ -154,15 +153,15 @@ Partial Public Class UltraGridColumn
 
     Private defaultEditorDirtyFlag As Boolean = True
 
-    Private minValue As Object = Nothing
+    Private _minValue As Object = Nothing
 
-    Private maxValue As Object = Nothing
+    Private _maxValue As Object = Nothing
 
     ' Associates an editor control to this column, similar to the value list
     '
     Private editorControlName As String = Nothing
 
-    Private cellChildElementsCacheVersion As Int32 = 0
+    Private _cellChildElementsCacheVersion As Int32 = 0
 
     ' Fields used to cache the last cell and selected cell appearances on column
     '
@@ -403,7 +402,7 @@ Partial Public Class UltraGridColumn
         ' being overwritten by them.
         Reset()
 
-        Me.unboundRelativePosition = unboundRelativePosition
+        Me._unboundRelativePosition = unboundRelativePosition
         ' A negative relative position marks a bound column. The key-only constructors pass -1
         ' and therefore create bound columns. Zero or more marks an unbound column at that
         ' position.
@@ -470,19 +469,19 @@ Partial Public Class UltraGridColumn
         ' Handlers are detached before the sub-objects are released, so later property changes
         ' on them cannot call back into a disposed column.
         If (Not Me._header Is Nothing) Then
-            RemoveHandler Me._header.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+            RemoveHandler Me._header.SubObjectPropChanged, Me.SubObjectPropChangeHandler
             Me._header.Dispose()
             Me._header = Nothing
         End If
 
         If (Not Me.cellAppearanceHolder Is Nothing) Then
-            RemoveHandler Me.cellAppearanceHolder.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+            RemoveHandler Me.cellAppearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
             Me.cellAppearanceHolder.Reset()
             Me.cellAppearanceHolder = Nothing
         End If
 
         If (Not Me.maskListeralsAppearanceHolder Is Nothing) Then
-            RemoveHandler Me.maskListeralsAppearanceHolder.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+            RemoveHandler Me.maskListeralsAppearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
             Me.maskListeralsAppearanceHolder.Reset()
             Me.maskListeralsAppearanceHolder = Nothing
         End If
@@ -498,7 +497,7 @@ Partial Public Class UltraGridColumn
     Protected Friend Function ShouldSerialize() As Boolean
         ' Unbound columns and columns in a group are always serialized.
         '
-        If Me.IsBound = False OrElse Me.group IsNot Nothing OrElse Me._groupId <> 0 Then
+        If Me.IsBound = False OrElse Me._group IsNot Nothing OrElse Me._groupId <> 0 Then
             Return True
         End If
 
@@ -688,6 +687,10 @@ Partial Public Class UltraGridColumn
         Me.NotifyPropChange(PropertyIds.Hidden, Nothing)
     End Sub
 
+    Protected Function ShouldSerializeHidden() As Boolean
+        Return Me._hidden
+    End Function
+
     ''' <summary>
     ''' Gets or sets a value that determines whether or not the UltraGridColumn is hidden when in GroupBy mode.
     ''' </summary>
@@ -738,7 +741,7 @@ Partial Public Class UltraGridColumn
             If Me._header Is Nothing Then
                 Me._header = New ColumnHeader(Me)
 
-                AddHandler Me._header.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+                AddHandler Me._header.SubObjectPropChanged, Me.SubObjectPropChangeHandler
             End If
 
             Return Me._header
@@ -770,10 +773,10 @@ Partial Public Class UltraGridColumn
 
             If Me.cachedCellWidthDefault > 0 Then
                 ' A MinWidth or MaxWidth of zero means no limit on that side.
-                If Me.minWidth > 0 AndAlso Me.cachedCellWidthDefault < Me.minWidth Then
-                    Return Me.minWidth
-                ElseIf Me.maxWidth > 0 AndAlso Me.cachedCellWidthDefault > Me.maxWidth Then
-                    Return Me.maxWidth
+                If Me._minWidth > 0 AndAlso Me.cachedCellWidthDefault < Me._minWidth Then
+                    Return Me._minWidth
+                ElseIf Me._maxWidth > 0 AndAlso Me.cachedCellWidthDefault > Me._maxWidth Then
+                    Return Me._maxWidth
                 Else
                     Return Me.cachedCellWidthDefault
                 End If
@@ -852,10 +855,10 @@ Partial Public Class UltraGridColumn
 
                 End If
 
-                If Me.minWidth > 0 AndAlso Me.cachedCellWidthDefault < Me.minWidth Then
-                    Return Me.minWidth
-                ElseIf Me.maxWidth > 0 AndAlso Me.cachedCellWidthDefault > Me.maxWidth Then
-                    Return Me.maxWidth
+                If Me._minWidth > 0 AndAlso Me.cachedCellWidthDefault < Me._minWidth Then
+                    Return Me._minWidth
+                ElseIf Me._maxWidth > 0 AndAlso Me.cachedCellWidthDefault > Me._maxWidth Then
+                    Return Me._maxWidth
                 Else
                     Return Me.cachedCellWidthDefault
                 End If

@@ -10,7 +10,7 @@ Imports Infragistics.Shared
 Friend NotInheritable Class UltraGridLicenseAttribute
     Inherits Infragistics.Shared.UltraLicenseBaseAttribute
 
-    Friend Sub New(ByVal componentName As String)
+    Public Sub New(ByVal componentName As String)
         MyBase.New(componentName)
 
 

@@ -31,13 +31,13 @@ Public NotInheritable Class VisibleHeader
 	''' reports changes for a header it no longer shows. Passing Nothing only detaches.
 	''' </summary>
 	Friend Sub Initialize(ByVal header As HeaderBase, ByVal origin As Int32)
-		If Nothing IsNot Me._header Then RemoveHandler Me._header.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+		If Nothing IsNot Me._header Then RemoveHandler Me._header.SubObjectPropChanged, Me.SubObjectPropChangeHandler
 
 		Me._header = header
 
 		Me._origin = origin
 
-		If Nothing IsNot Me._header Then AddHandler Me._header.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+		If Nothing IsNot Me._header Then AddHandler Me._header.SubObjectPropChanged, Me.SubObjectPropChangeHandler
 	End Sub
 
 	Public ReadOnly Property Header() As HeaderBase

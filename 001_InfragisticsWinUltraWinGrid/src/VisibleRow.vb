@@ -60,7 +60,7 @@ Public Class VisibleRow
 	Friend Sub UnhookFromRowNotifications()
 		If Me.hookedIntoRowNotifications Then
 			If Nothing IsNot Me._row Then
-				RemoveHandler Me._row.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+				RemoveHandler Me._row.SubObjectPropChanged, Me.SubObjectPropChangeHandler
 			End If
 
 			Me.hookedIntoRowNotifications = False
@@ -105,7 +105,7 @@ Public Class VisibleRow
 
 		' Card areas do not listen for row property changes.
 		If Nothing IsNot Me._row AndAlso Not row.IsCard Then
-			AddHandler Me._row.SubObjectPropChanged, AddressOf Me.SubObjectPropChangeHandler
+			AddHandler Me._row.SubObjectPropChanged, Me.SubObjectPropChangeHandler
 			Me.hookedIntoRowNotifications = True
 		Else
 			Me.hookedIntoRowNotifications = False

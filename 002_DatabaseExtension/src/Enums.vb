@@ -3,18 +3,26 @@
 ''' </summary>
 Public Enum ColumnAttributes As Integer
     Fixed = 1
-    Nullable = 2
+    AllowNull = 2
 End Enum
 
 Public Enum IndexAllowNulls As Integer
     NullsAllow = 0
-    NullsDisallow = 1
+    DisallowNull = 1
     NullsIgnores = 2
     NullsIgnoresAny = 3
 End Enum
 
 Public Enum KeyTypes As Integer
-    PrimaryKey = 1
+    Primary = 1
     Foreing = 2
     Unique = 3
+End Enum
+
+' Int1 is a 32-bit integer (adInteger), since auto-numbered columns need one.
+Public Enum DataTypes As Integer
+    Int1 = 3
+    DateTime = 7
+    Bit = 11
+    VarChar = 202
 End Enum

@@ -167,7 +167,7 @@ Public Class Tables
 
         Try
             ' Replaces the column's attributes rather than adding to them; combine flags with Or,
-            ' e.g. Fixed Or Nullable = 3.
+            ' e.g. Fixed Or AllowNull = 3.
             Me.m_Table.Columns(columnName).Attributes = attributes
 
 

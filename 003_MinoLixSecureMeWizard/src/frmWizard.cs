@@ -18,6 +18,8 @@ using FieldType = MinoLix.SecureMe.Entities.FieldType;
 
 namespace MinoLix.SecureMe.Wizard
 {
+   // The component's global namespace Authorization would hide the WizardLib class imported above.
+   using Authorization = MinoLix.SecureMe.WizardLib.Authorization;
 	public class frmWizard : System.Windows.Forms.Form
 	{
       /// <summary>
@@ -512,7 +514,7 @@ namespace MinoLix.SecureMe.Wizard
       private void LoadDefaultValues()
       {
          DBClientType dbsource = secureMeData.DBClient;
-         if (dbsource == DBClientType.SQlDatabase)
+         if (dbsource == DBClientType.SqlClient)
          {
             this.radSQL.Checked = true;
          }
@@ -946,11 +948,11 @@ namespace MinoLix.SecureMe.Wizard
             Component = ComponentCreator.NewComponent() ;
             if (radOleDB.Checked)
             {
-               Component.DatabaseClient = DBClientType.OleDataBase;
+               Component.DatabaseClient = DBClientType.OleDB;
             }
             else
             {
-               Component.DatabaseClient = DBClientType.SQlDatabase;
+               Component.DatabaseClient = DBClientType.SqlClient;
             }
             Component.ConnectionString = txtConnectionString.Text;
             Component.ApplicationKey = "DEFAULT";
@@ -1151,7 +1153,7 @@ namespace MinoLix.SecureMe.Wizard
             sw.Write("            ");
             sw.WriteLine("' Set the licence key");
             sw.Write("            ");
-            sw.WriteLine("component.SetLicenseKey(\"{0}\")", secureMeData.LicenseKey);
+            sw.WriteLine("components.SetLicenseKey(\"{0}\")", secureMeData.LicenseKey);
          }
          sw.Write("            ");
          sw.WriteLine("' Select the database client");
@@ -1211,11 +1213,11 @@ namespace MinoLix.SecureMe.Wizard
          secureMeData.ConnectionString = txtConnectionString.Text;
          if (radOleDB.Checked)
          {
-            secureMeData.DBClient = DBClientType.OleDataBase;
+            secureMeData.DBClient = DBClientType.OleDB;
          }
          else
          {
-            secureMeData.DBClient = DBClientType.SQlDatabase;
+            secureMeData.DBClient = DBClientType.SqlClient;
          }
          
 
@@ -1239,7 +1241,7 @@ namespace MinoLix.SecureMe.Wizard
          }
          else
          {
-            secureMeData.ProjectLanguage = ProjectLanguageType.VBNet;
+            secureMeData.ProjectLanguage = ProjectLanguageType.VisualBasic;
          }
          secureMeData.ProjectPath = txtSaveAs.Text;
 
@@ -2159,6 +2161,7 @@ namespace MinoLix.SecureMe.Wizard
          this.btnAddCustomField.Image = global::MinoLix.SecureMe.Wizard.Properties.Resources.Add_24;
          this.btnAddCustomField.Name = "btnAddCustomField";
          this.btnAddCustomField.UseVisualStyleBackColor = true;
+         this.btnAddCustomField.Click += new System.EventHandler(this.btnAddCustomField_Click);
          // 
          // gridCustomField
          // 
@@ -2238,6 +2241,7 @@ namespace MinoLix.SecureMe.Wizard
          this.btnDeleteCustomField.Image = global::MinoLix.SecureMe.Wizard.Properties.Resources.Delete_24;
          this.btnDeleteCustomField.Name = "btnDeleteCustomField";
          this.btnDeleteCustomField.UseVisualStyleBackColor = true;
+         this.btnDeleteCustomField.Click += new System.EventHandler(this.btnDeleteCustomField_Click);
          // 
          // btnClearCustomField
          // 
@@ -2247,6 +2251,7 @@ namespace MinoLix.SecureMe.Wizard
          this.btnClearCustomField.Image = global::MinoLix.SecureMe.Wizard.Properties.Resources.CleanUp_24;
          this.btnClearCustomField.Name = "btnClearCustomField";
          this.btnClearCustomField.UseVisualStyleBackColor = true;
+         this.btnClearCustomField.Click += new System.EventHandler(this.btnClearCustomField_Click);
          // 
          // EncryptionSetup
          // 

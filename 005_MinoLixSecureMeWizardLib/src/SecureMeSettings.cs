@@ -30,7 +30,7 @@ namespace MinoLix.SecureMe.WizardLib
         /// <summary>
         /// SQL Server is the default client unless the loaded settings say otherwise.
         /// </summary>
-        private DBClientType dbClient = DBClientType.SQLServer;
+        private DBClientType dbClient = DBClientType.SqlClient;
         private string globalLanguage = string.Empty;
         /// <summary>
         /// Defaults to true, so a settings file without this element still loads with rebuilding

@@ -179,7 +179,7 @@ namespace MinoLix.SecureMe.Wrapper
     [ComVisible(true)]
     public void ShowEditRole(string roleName)
     {
-      m_SecureMe.ShowEditUser(roleName);
+      m_SecureMe.ShowEditRole(roleName);
     }
 
     [ComVisible(true)]

@@ -234,6 +234,14 @@ namespace Engine
             }
         }
 
+        /// <summary>
+        /// Stored form of a value, as AuthorizationList.ToEncryptedString needs it.
+        /// </summary>
+        public string GetSimpleEncryption(string plainValue)
+        {
+            return Decrypt(plainValue);
+        }
+
         private SecureUser _CurrentUser;
         /// <summary>
         /// Returns the current logged user.

@@ -9,6 +9,7 @@ using MaskedControls;
 using TextControls;
 using DateControls;
 using CheckControls;
+using MaskedTextBox = MaskedControls.MaskedTextBox;
 using Utilities;
 
 namespace FieldControls

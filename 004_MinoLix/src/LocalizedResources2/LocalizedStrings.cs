@@ -611,5 +611,13 @@ namespace LocalizedResources2
 				return ResourceManager.GetString(Utilities.TextHelpers.DecodeBase64Unicode("dwBlAGwAYwBvAG0AZQBtAGUAcwBzAGEAZwBlAA=="), resourceCulture);
 			}
 		}
+
+		internal static string PasswordAlreadyUsedText
+		{
+			get
+			{
+				return ResourceManager.GetString("PasswordAlreadyUsedText", resourceCulture);
+			}
+		}
 	}
 }

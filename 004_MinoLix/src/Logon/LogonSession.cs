@@ -7,6 +7,8 @@ using LocalizedResources2;
 using Utilities;
 
 using MinoLix.SecureMe;
+using Engine;
+using PolicyModels;
 
 namespace Logon
 {

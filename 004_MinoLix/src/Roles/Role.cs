@@ -22,7 +22,7 @@ namespace Roles
 		{
 			Name = string.Empty;
 			Id = 1;
-			Authorizations2 = new AuthorizationCollections.AuthorizationList();
+			Authorizations = new AuthorizationCollections.AuthorizationList();
 			Description = string.Empty;
 		}
 
@@ -31,7 +31,7 @@ namespace Roles
 
 			Id = id;
 			Name = name;
-			Authorizations2 = new AuthorizationCollections.AuthorizationList();
+			Authorizations = new AuthorizationCollections.AuthorizationList();
 
 			if(!string.IsNullOrEmpty(encryptedAuthorizationString))
 			{
@@ -81,7 +81,7 @@ namespace Roles
 			}
 		}
 
-		public IAuthorizationCollection Authorizations2
+		public IAuthorizationCollection Authorizations
 		{
 			get
 			{
@@ -109,7 +109,7 @@ namespace Roles
 			{
 				id = int.Parse(part);
 
-				Authorizations2.AddAuthorization(ComponentCreator.Client.GlobalAuthorizations.FindName(id), id);
+				Authorizations.AddAuthorization(ComponentCreator.Client.GlobalAuthorizations.FindName(id), id);
 			}
 		}
 

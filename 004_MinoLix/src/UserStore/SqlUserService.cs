@@ -136,7 +136,7 @@ namespace UserStore
 
 					foreach(Roles.Role role in user.Roles)
 					{
-						foreach(Authorization.AuthorizationRecord authorization in role.Authorizations2)
+						foreach(Authorization.AuthorizationRecord authorization in role.Authorizations)
 						{
 							((AuthorizationCollections.AuthorizationList)user.Authorizations).Add(new Authorization.AuthorizationRecord(authorization.Name, authorization.Id));
 						}

@@ -1,8 +1,10 @@
 using MinoLix.SecureMe.Entities;
 using MinoLix.SecureMe.Services;
 using System;
-using MinoLix.SecureMe.ComponentCreator;
+using static MinoLix.SecureMe.ComponentCreator;
 using EntityModels;
+using Logging;
+using NJOnKyDvLoFW9Ercmkj;
 
 namespace SecureMe.SqlLogging
 {

@@ -167,38 +167,38 @@ namespace MinoLix.SecureMe.Services.SqlClient
 				returnValueParam.Direction = ParameterDirection.ReturnValue;
                 
 				// SqlParameter for @SecurityUserRoles_UserID
-				SqlParameter @SecurityUserRoles_UserID = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBSAG8AbABlAHMAXwBVAHMAZQByAEkARAA="), SqlDbType.Int);
-				@SecurityUserRoles_UserID.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUserRoles_UserID = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBSAG8AbABlAHMAXwBVAHMAZQByAEkARAA="), SqlDbType.Int);
+				prm_SecurityUserRoles_UserID.Direction = ParameterDirection.Input;
 				// A parameter that was never set and is still NULL gets no Value. SqlClient then
 				// sends it as DEFAULT, so the procedure's own default applies instead of NULL.
 				if (_securityUserRoles_UserIDSet || !SecurityUserRoles_UserID.IsNull)
 				{
-					@SecurityUserRoles_UserID.Value = SecurityUserRoles_UserID;
+					prm_SecurityUserRoles_UserID.Value = SecurityUserRoles_UserID;
 				}
 
 				// SqlParameter for @SecurityUserRoles_RoleID
-				SqlParameter @SecurityUserRoles_RoleID = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBSAG8AbABlAHMAXwBSAG8AbABlAEkARAA="), SqlDbType.Int);
-				@SecurityUserRoles_RoleID.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUserRoles_RoleID = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBSAG8AbABlAHMAXwBSAG8AbABlAEkARAA="), SqlDbType.Int);
+				prm_SecurityUserRoles_RoleID.Direction = ParameterDirection.Input;
 				if (_securityUserRoles_RoleIDSet || !SecurityUserRoles_RoleID.IsNull)
 				{
-					@SecurityUserRoles_RoleID.Value = SecurityUserRoles_RoleID;
+					prm_SecurityUserRoles_RoleID.Value = SecurityUserRoles_RoleID;
 				}
 
 				// SqlParameter for @SecurityUserRoles_ID
-				SqlParameter @SecurityUserRoles_ID = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBSAG8AbABlAHMAXwBJAEQA"), SqlDbType.Int);
+				SqlParameter prm_SecurityUserRoles_ID = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBSAG8AbABlAHMAXwBJAEQA"), SqlDbType.Int);
 				// An ID the caller assigned is sent in as well as read back. Otherwise the
 				// parameter is output-only, so the procedure alone supplies the new link's id.
 				if (_securityUserRoles_IDSet)
 				{
-					@SecurityUserRoles_ID.Direction = ParameterDirection.InputOutput;
+					prm_SecurityUserRoles_ID.Direction = ParameterDirection.InputOutput;
 				}
 				else
 				{
-					@SecurityUserRoles_ID.Direction = ParameterDirection.Output;
+					prm_SecurityUserRoles_ID.Direction = ParameterDirection.Output;
 				}
 				if (_securityUserRoles_IDSet || !SecurityUserRoles_ID.IsNull)
 				{
-					@SecurityUserRoles_ID.Value = SecurityUserRoles_ID;
+					prm_SecurityUserRoles_ID.Value = SecurityUserRoles_ID;
 				}
 
 				// Execute the command
@@ -213,12 +213,12 @@ namespace MinoLix.SecureMe.Services.SqlClient
 
 				// The output value may come back as SqlInt32, a boxed int or DBNull, so each form
 				// is mapped onto SecurityUserRoles_ID. DBNull becomes SqlInt32.Null.
-				if (@SecurityUserRoles_ID != null && @SecurityUserRoles_ID.Value != null)
+				if (prm_SecurityUserRoles_ID != null && prm_SecurityUserRoles_ID.Value != null)
 				{
-					if (@SecurityUserRoles_ID.Value is SqlInt32)
-						SecurityUserRoles_ID = (SqlInt32)@SecurityUserRoles_ID.Value;
-					else if (@SecurityUserRoles_ID.Value != DBNull.Value)
-						SecurityUserRoles_ID = new SqlInt32((int)@SecurityUserRoles_ID.Value);
+					if (prm_SecurityUserRoles_ID.Value is SqlInt32)
+						SecurityUserRoles_ID = (SqlInt32)prm_SecurityUserRoles_ID.Value;
+					else if (prm_SecurityUserRoles_ID.Value != DBNull.Value)
+						SecurityUserRoles_ID = new SqlInt32((int)prm_SecurityUserRoles_ID.Value);
 					else
 						SecurityUserRoles_ID = SqlInt32.Null;
 				}

@@ -345,146 +345,146 @@ namespace MinoLix.SecureMe.Services.SqlClient
 				returnValueParam.Direction = ParameterDirection.ReturnValue;
                 
 				// SqlParameter for @SecurityUsers_ID
-				SqlParameter @SecurityUsers_ID = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ASQBEAA=="), SqlDbType.Int);
+				SqlParameter prm_SecurityUsers_ID = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ASQBEAA=="), SqlDbType.Int);
 				// The ID is input only here. Unlike the role insert, no generated key is read
 				// back, so callers that need the new user's id must obtain it elsewhere.
-				@SecurityUsers_ID.Direction = ParameterDirection.Input;
+				prm_SecurityUsers_ID.Direction = ParameterDirection.Input;
 				// A parameter that was never set and is still NULL gets no Value, so SqlClient
 				// sends DEFAULT and the procedure's own default is used.
 				if (_securityUsers_IDSet || !SecurityUsers_ID.IsNull)
 				{
-					@SecurityUsers_ID.Value = SecurityUsers_ID;
+					prm_SecurityUsers_ID.Value = SecurityUsers_ID;
 				}
 
 				// SqlParameter for @SecurityUsers_FirstName
-				SqlParameter @SecurityUsers_FirstName = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ARgBpAHIAcwB0AE4AYQBtAGUA"), SqlDbType.VarChar);
-				@SecurityUsers_FirstName.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_FirstName = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ARgBpAHIAcwB0AE4AYQBtAGUA"), SqlDbType.VarChar);
+				prm_SecurityUsers_FirstName.Direction = ParameterDirection.Input;
 				// With Size fixed at 50, SqlClient sends at most 50 characters, so longer names
 				// are cut off without an error. The same applies to the other 50-character
 				// parameters below.
-				@SecurityUsers_FirstName.Size = 50;
+				prm_SecurityUsers_FirstName.Size = 50;
                 
 				if (_securityUsers_FirstNameSet || !SecurityUsers_FirstName.IsNull)
 				{
-					@SecurityUsers_FirstName.Value = SecurityUsers_FirstName;
+					prm_SecurityUsers_FirstName.Value = SecurityUsers_FirstName;
 				}
                 
 				// SqlParameter for @SecurityUsers_LastName
-				SqlParameter @SecurityUsers_LastName = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ATABhAHMAdABOAGEAbQBlAA=="), SqlDbType.VarChar);
-				@SecurityUsers_LastName.Direction = ParameterDirection.Input;
-				@SecurityUsers_LastName.Size = 50;
+				SqlParameter prm_SecurityUsers_LastName = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ATABhAHMAdABOAGEAbQBlAA=="), SqlDbType.VarChar);
+				prm_SecurityUsers_LastName.Direction = ParameterDirection.Input;
+				prm_SecurityUsers_LastName.Size = 50;
                 
 				if (_securityUsers_LastNameSet || !SecurityUsers_LastName.IsNull)
 				{
-					@SecurityUsers_LastName.Value = SecurityUsers_LastName;
+					prm_SecurityUsers_LastName.Value = SecurityUsers_LastName;
 				}
                 
 				// SqlParameter for @SecurityUsers_Initial
-				SqlParameter @SecurityUsers_Initial = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ASQBuAGkAdABpAGEAbAA="), SqlDbType.VarChar);
-				@SecurityUsers_Initial.Direction = ParameterDirection.Input;
-				@SecurityUsers_Initial.Size = 50;
+				SqlParameter prm_SecurityUsers_Initial = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ASQBuAGkAdABpAGEAbAA="), SqlDbType.VarChar);
+				prm_SecurityUsers_Initial.Direction = ParameterDirection.Input;
+				prm_SecurityUsers_Initial.Size = 50;
                 
 				if (_securityUsers_InitialSet || !SecurityUsers_Initial.IsNull)
 				{
-					@SecurityUsers_Initial.Value = SecurityUsers_Initial;
+					prm_SecurityUsers_Initial.Value = SecurityUsers_Initial;
 				}
                 
 				// SqlParameter for @SecurityUsers_UserName
-				SqlParameter @SecurityUsers_UserName = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8AVQBzAGUAcgBOAGEAbQBlAA=="), SqlDbType.VarChar);
-				@SecurityUsers_UserName.Direction = ParameterDirection.Input;
-				@SecurityUsers_UserName.Size = 50;
+				SqlParameter prm_SecurityUsers_UserName = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8AVQBzAGUAcgBOAGEAbQBlAA=="), SqlDbType.VarChar);
+				prm_SecurityUsers_UserName.Direction = ParameterDirection.Input;
+				prm_SecurityUsers_UserName.Size = 50;
                 
 				if (_securityUsers_UserNameSet || !SecurityUsers_UserName.IsNull)
 				{
-					@SecurityUsers_UserName.Value = SecurityUsers_UserName;
+					prm_SecurityUsers_UserName.Value = SecurityUsers_UserName;
 				}
                 
 				// SqlParameter for @SecurityUsers_Password
-				SqlParameter @SecurityUsers_Password = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABIKAUQIuO9AAGUeSW7WXpLLQZlAMDDcrQiSL7KTAZeTSZTqyH3XS1PeuVbLY=="), SqlDbType.VarChar);
-				@SecurityUsers_Password.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_Password = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABIKAUQIuO9AAGUeSW7WXpLLQZlAMDDcrQiSL7KTAZeTSZTqyH3XS1PeuVbLY=="), SqlDbType.VarChar);
+				prm_SecurityUsers_Password.Direction = ParameterDirection.Input;
 				// Sized to 350 characters. Longer input is truncated before it is sent rather than
 				// rejected.
-				@SecurityUsers_Password.Size = 350;
+				prm_SecurityUsers_Password.Size = 350;
                 
 				if (_securityUsers_PasswordSet || !SecurityUsers_Password.IsNull)
 				{
-					@SecurityUsers_Password.Value = SecurityUsers_Password;
+					prm_SecurityUsers_Password.Value = SecurityUsers_Password;
 				}
                 
 				// SqlParameter for @SecurityUsers_ResetPwd
-				SqlParameter @SecurityUsers_ResetPwd = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8AUgBlAHMAZQB0AFAAdwBkAA=="), SqlDbType.Bit);
-				@SecurityUsers_ResetPwd.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_ResetPwd = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8AUgBlAHMAZQB0AFAAdwBkAA=="), SqlDbType.Bit);
+				prm_SecurityUsers_ResetPwd.Direction = ParameterDirection.Input;
 				if (_securityUsers_ResetPwdSet || !SecurityUsers_ResetPwd.IsNull)
 				{
-					@SecurityUsers_ResetPwd.Value = SecurityUsers_ResetPwd;
+					prm_SecurityUsers_ResetPwd.Value = SecurityUsers_ResetPwd;
 				}
 
 				// SqlParameter for @SecurityUsers_Notes
-				SqlParameter @SecurityUsers_Notes = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ATgBvAHQAZQBzAA=="), SqlDbType.Text);
-				@SecurityUsers_Notes.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_Notes = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ATgBvAHQAZQBzAA=="), SqlDbType.Text);
+				prm_SecurityUsers_Notes.Direction = ParameterDirection.Input;
 				// Text with Size int.MaxValue lets notes of any length through without client-side
 				// truncation.
-				@SecurityUsers_Notes.Size = int.MaxValue;
+				prm_SecurityUsers_Notes.Size = int.MaxValue;
                 
 				if (_securityUsers_NotesSet || !SecurityUsers_Notes.IsNull)
 				{
-					@SecurityUsers_Notes.Value = SecurityUsers_Notes;
+					prm_SecurityUsers_Notes.Value = SecurityUsers_Notes;
 				}
                 
 				// SqlParameter for @SecurityUsers_ExtendedProp
-				SqlParameter @SecurityUsers_ExtendedProp = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ARQB4AHQAZQBuAGQAZQBkAFAAcgBvAHAA"), SqlDbType.Text);
-				@SecurityUsers_ExtendedProp.Direction = ParameterDirection.Input;
-				@SecurityUsers_ExtendedProp.Size = int.MaxValue;
+				SqlParameter prm_SecurityUsers_ExtendedProp = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ARQB4AHQAZQBuAGQAZQBkAFAAcgBvAHAA"), SqlDbType.Text);
+				prm_SecurityUsers_ExtendedProp.Direction = ParameterDirection.Input;
+				prm_SecurityUsers_ExtendedProp.Size = int.MaxValue;
                 
 				if (_securityUsers_ExtendedPropSet || !SecurityUsers_ExtendedProp.IsNull)
 				{
-					@SecurityUsers_ExtendedProp.Value = SecurityUsers_ExtendedProp;
+					prm_SecurityUsers_ExtendedProp.Value = SecurityUsers_ExtendedProp;
 				}
                 
 				// SqlParameter for @SecurityUsers_PasswordDate
-				SqlParameter @SecurityUsers_PasswordDate = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABVDQRZHcH5PLFVeTH2QHkQFSNiKNHEsvKjMQ0HIENiWPIPkfE5IS7FnkAgHYLEOWF8LCQL"), SqlDbType.DateTime);
-				@SecurityUsers_PasswordDate.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_PasswordDate = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABVDQRZHcH5PLFVeTH2QHkQFSNiKNHEsvKjMQ0HIENiWPIPkfE5IS7FnkAgHYLEOWF8LCQL"), SqlDbType.DateTime);
+				prm_SecurityUsers_PasswordDate.Direction = ParameterDirection.Input;
 				// SqlDateTime only holds the SQL Server datetime range, so out-of-range .NET dates
 				// fail when the property value is built, before this call.
 				if (_securityUsers_PasswordDateSet || !SecurityUsers_PasswordDate.IsNull)
 				{
-					@SecurityUsers_PasswordDate.Value = SecurityUsers_PasswordDate;
+					prm_SecurityUsers_PasswordDate.Value = SecurityUsers_PasswordDate;
 				}
 
 				// SqlParameter for @SecurityUsers_Disabled
-				SqlParameter @SecurityUsers_Disabled = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ARABpAHMAYQBiAGwAZQBkAA=="), SqlDbType.Bit);
-				@SecurityUsers_Disabled.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_Disabled = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ARABpAHMAYQBiAGwAZQBkAA=="), SqlDbType.Bit);
+				prm_SecurityUsers_Disabled.Direction = ParameterDirection.Input;
 				if (_securityUsers_DisabledSet || !SecurityUsers_Disabled.IsNull)
 				{
-					@SecurityUsers_Disabled.Value = SecurityUsers_Disabled;
+					prm_SecurityUsers_Disabled.Value = SecurityUsers_Disabled;
 				}
 
 				// SqlParameter for @SecurityUsers_NoPwdExpiration
-				SqlParameter @SecurityUsers_NoPwdExpiration = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ATgBvAFAAdwBkAEUAeABwAGkAcgBhAHQAaQBvAG4A"), SqlDbType.Bit);
-				@SecurityUsers_NoPwdExpiration.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_NoPwdExpiration = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ATgBvAFAAdwBkAEUAeABwAGkAcgBhAHQAaQBvAG4A"), SqlDbType.Bit);
+				prm_SecurityUsers_NoPwdExpiration.Direction = ParameterDirection.Input;
 				if (_securityUsers_NoPwdExpirationSet || !SecurityUsers_NoPwdExpiration.IsNull)
 				{
-					@SecurityUsers_NoPwdExpiration.Value = SecurityUsers_NoPwdExpiration;
+					prm_SecurityUsers_NoPwdExpiration.Value = SecurityUsers_NoPwdExpiration;
 				}
 
 				// SqlParameter for @SecurityUsers_LockoutStart
-				SqlParameter @SecurityUsers_LockoutStart = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ATABvAGMAawBvAHUAdABTAHQAYQByAHQA"), SqlDbType.DateTime);
-				@SecurityUsers_LockoutStart.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_LockoutStart = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8ATABvAGMAawBvAHUAdABTAHQAYQByAHQA"), SqlDbType.DateTime);
+				prm_SecurityUsers_LockoutStart.Direction = ParameterDirection.Input;
 				if (_securityUsers_LockoutStartSet || !SecurityUsers_LockoutStart.IsNull)
 				{
-					@SecurityUsers_LockoutStart.Value = SecurityUsers_LockoutStart;
+					prm_SecurityUsers_LockoutStart.Value = SecurityUsers_LockoutStart;
 				}
 
 				// SqlParameter for @SecurityUsers_PwdHx
-				SqlParameter @SecurityUsers_PwdHx = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8AUAB3AGQASAB4AA=="), SqlDbType.VarChar);
-				@SecurityUsers_PwdHx.Direction = ParameterDirection.Input;
+				SqlParameter prm_SecurityUsers_PwdHx = cmd.Parameters.Add(TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8AUAB3AGQASAB4AA=="), SqlDbType.VarChar);
+				prm_SecurityUsers_PwdHx.Direction = ParameterDirection.Input;
 				// Sized like the password parameter, at 350 characters, and truncated the same way
 				// when longer.
-				@SecurityUsers_PwdHx.Size = 350;
+				prm_SecurityUsers_PwdHx.Size = 350;
                 
 				if (_securityUsers_PwdHxSet || !SecurityUsers_PwdHx.IsNull)
 				{
-					@SecurityUsers_PwdHx.Value = SecurityUsers_PwdHx;
+					prm_SecurityUsers_PwdHx.Value = SecurityUsers_PwdHx;
 				}
 
 				// Execute the command

@@ -1,0 +1,39 @@
+Imports Infragistics.Win
+
+' A custom summary calculation handed to SummarySettingsCollection.Add.
+Public Interface ICustomSummaryCalculator
+End Interface
+
+' Supplies the value a group-by row groups its rows on.
+Public Interface IGroupByEvaluator
+    Function GetGroupByValue(ByVal groupByRow As UltraGridGroupByRow, ByVal row As UltraGridRow) As Object
+End Interface
+
+' Owner of a ScrollableRowCountManager (the layout, a row, a child band).
+Public Interface IScrollableRowCountManagerOwner
+    ReadOnly Property CanScrollChildRows() As Boolean
+    ReadOnly Property Layout() As UltraGridLayout
+    ReadOnly Property ScrollableRowCountManager() As ScrollableRowCountManager
+    Sub OnRowCountDirtied()
+End Interface
+
+' The object a value list drops down for; the list calls back into it.
+Public Interface IValueListOwner
+    ReadOnly Property Control() As Control
+    ReadOnly Property EditControl() As Control
+    ReadOnly Property ImageList() As ImageList
+    ReadOnly Property IsDropDownList() As Boolean
+    ReadOnly Property SizeOfImages() As Size
+    ReadOnly Property ValueLists() As ValueListsCollection
+    Sub OnCloseUp()
+    Sub OnListGotFocus()
+    Sub OnSelectedItemChanged()
+    Sub OnSelectionChangeCommitted()
+    Sub ResolveValueListAppearance(ByRef appData As AppearanceData, ByVal requestedProps As AppearancePropFlags)
+End Interface
+
+' Gives access to the value lists a column can pick from.
+Public Interface IValueListsCollectionProvider
+    ReadOnly Property Control() As Control
+    ReadOnly Property ValueLists() As ValueListsCollection
+End Interface
