@@ -52,7 +52,7 @@ Public Class BandsCollection
 
     ' Adds the child band for a chaptered column. A band of the same key and parent from
     ' before the rebind is reused, so its settings survive.
-    Friend Function InternalAdd(ByVal parentBand As UltraGridBand, ByVal parentColumn As UltraGridColumn, ByVal oldBands() As UltraGridBand) As UltraGridBand
+    Friend Overloads Function InternalAdd(ByVal parentBand As UltraGridBand, ByVal parentColumn As UltraGridColumn, ByVal oldBands() As UltraGridBand) As UltraGridBand
         Dim band As UltraGridBand = Nothing
         If oldBands IsNot Nothing Then
             For Each old As UltraGridBand In oldBands

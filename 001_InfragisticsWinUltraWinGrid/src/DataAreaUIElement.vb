@@ -30,6 +30,26 @@ Public Class DataAreaUIElement
         End Get
     End Property
 
+    ' Every layout pass of the grid element lays the data area out again, since the regions'
+    ' rows and headers may have changed without the rect changing.
+    Public Overrides Property Rect() As Rectangle
+        Get
+            Return MyBase.Rect
+        End Get
+        Set(ByVal value As Rectangle)
+            MyBase.Rect = value
+            Me.DirtyChildElements(False)
+        End Set
+    End Property
+
+    ' Makes the element and everything below it lay out again before the next paint.
+    Friend Shared Sub DirtyElementTree(ByVal element As UIElement)
+        element.DirtyChildElements(False)
+        For i As Integer = 0 To element.ChildElements.Count - 1
+            DirtyElementTree(element.ChildElements(i))
+        Next
+    End Sub
+
     ' The grid element has drawn the background already.
     Protected Overrides Sub DrawBackColor(ByRef drawParams As UIElementDrawParams)
     End Sub
@@ -84,6 +104,7 @@ Public Class DataAreaUIElement
                     intersection.Initialize(rsr, csr)
                 End If
                 intersection.Rect = rect
+                intersection.DirtyChildElements(False)
                 Me.ChildElements.Add(intersection)
             Next
 
@@ -233,6 +254,7 @@ Public Class RowColRegionIntersectionUIElement
                 If cardArea Is Nothing Then cardArea = New CardAreaUIElement(Me, row.ParentCollection)
                 cardArea.Initialize(row.ParentCollection)
                 cardArea.Rect = cardRect
+                DataAreaUIElement.DirtyElementTree(cardArea)
                 Me.ChildElements.Add(cardArea)
                 Continue For
             End If
@@ -253,6 +275,7 @@ Public Class RowColRegionIntersectionUIElement
                 If rowElement Is Nothing Then rowElement = New RowUIElement(Me)
                 rowElement.InitializeRow(row)
                 rowElement.Rect = rowRect
+                DataAreaUIElement.DirtyElementTree(rowElement)
                 Me.ChildElements.Add(rowElement)
             End If
 
@@ -272,6 +295,7 @@ Public Class RowColRegionIntersectionUIElement
                         footer.Initialize(summaryValues.Rows)
                     End If
                     footer.Rect = footerRect
+                    DataAreaUIElement.DirtyElementTree(footer)
                     Me.ChildElements.Add(footer)
                     bottom = footerRect.Bottom + 4
                 Next
@@ -304,6 +328,7 @@ Public Class RowColRegionIntersectionUIElement
         If element Is Nothing Then element = New BandHeadersUIElement(Me)
         element.InitializeBand(band, False, rows)
         element.Rect = rect
+        DataAreaUIElement.DirtyElementTree(element)
         Me.ChildElements.Add(element)
     End Sub
 

@@ -17,19 +17,9 @@ Public Interface IScrollableRowCountManagerOwner
     Sub OnRowCountDirtied()
 End Interface
 
-' The object a value list drops down for; the list calls back into it.
+' The object a value list drops down for; the list calls back into it (members in Infragistics.Win).
 Public Interface IValueListOwner
-    ReadOnly Property Control() As Control
-    ReadOnly Property EditControl() As Control
-    ReadOnly Property ImageList() As ImageList
-    ReadOnly Property IsDropDownList() As Boolean
-    ReadOnly Property SizeOfImages() As Size
-    ReadOnly Property ValueLists() As ValueListsCollection
-    Sub OnCloseUp()
-    Sub OnListGotFocus()
-    Sub OnSelectedItemChanged()
-    Sub OnSelectionChangeCommitted()
-    Sub ResolveValueListAppearance(ByRef appData As AppearanceData, ByVal requestedProps As AppearancePropFlags)
+    Inherits Infragistics.Win.IValueListOwner
 End Interface
 
 ' Gives access to the value lists a column can pick from.

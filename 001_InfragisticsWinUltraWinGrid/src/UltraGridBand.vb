@@ -1472,7 +1472,7 @@ Public Class UltraGridBand
             level += 1
             parent = parent.ParentRow
         End While
-        Return level * PRE_ROW_SELECTOR_WIDTH
+        Return level * ViewStyleBase.GROUP_BY_ROW_INDENT
     End Function
 
     Friend ReadOnly Property GroupByHierarchyVersion() As Integer

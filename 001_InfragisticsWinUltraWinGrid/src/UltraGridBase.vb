@@ -519,6 +519,23 @@ Public MustInherit Class UltraGridBase
         Return gridItem.SelectionStrategyDefault
     End Function
 
+    ' Makes the row (or the cell) active; True when it is.
+    Friend Overridable Function ActivateItem(ByVal item As ISelectableItem) As Boolean Implements ISelectionManager.ActivateItem
+        Dim row As UltraGridRow = TryCast(item, UltraGridRow)
+        If row IsNot Nothing Then
+            Me.ActiveRow = row
+            Return Me.ActiveRow Is row
+        End If
+        Return False
+    End Function
+
+    ' The drop-downs keep no selection besides the active row.
+    Friend Overridable Sub SelectItem(ByVal item As ISelectableItem, ByVal clearExistingSelection As Boolean) Implements ISelectionManager.SelectItem
+    End Sub
+
+    Friend Overridable Sub SelectRange(ByVal item As ISelectableItem, ByVal clearExistingSelection As Boolean) Implements ISelectionManager.SelectRange
+    End Sub
+
     Friend Overridable Sub DoDragScrollHorizontal(ByVal timerInterval As Integer) Implements ISelectionManager.DoDragScrollHorizontal
         Dim csr As ColScrollRegion = Me.ActiveColScrollRegion
         Dim mouse As Point = Me.ControlForGridDisplay.PointToClient(Control.MousePosition)

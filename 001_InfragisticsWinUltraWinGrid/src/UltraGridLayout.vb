@@ -807,18 +807,13 @@ Public Class UltraGridLayout
         End Get
     End Property
 
-    ' Height of the add-new box: its buttons plus margins; a full box also has a label line.
+    ' Height of the add-new box (its prompt and buttons); nothing when it is hidden.
     Friend ReadOnly Property AddNewBoxMaxHeight() As Integer
         Get
             If Me.AddNewBox.Hidden Then
                 Return 0
             End If
-            Dim fontHeight As Integer = If(Me.gridValue Is Nothing, 13, CType(Me.gridValue, Control).Font.Height)
-            Dim buttonHeight As Integer = fontHeight + 8
-            If Me.AddNewBox.Style = AddNewBoxStyle.Compact Then
-                Return buttonHeight + 8
-            End If
-            Return buttonHeight + fontHeight + 14
+            Return Me.AddNewBox.IdealHeight
         End Get
     End Property
 
@@ -1094,7 +1089,7 @@ Public Class UltraGridLayout
         Select Case borderStyle
             Case UIElementBorderStyle.None
                 Return 0
-            Case UIElementBorderStyle.Inset, UIElementBorderStyle.Raised, UIElementBorderStyle.Etched
+            Case UIElementBorderStyle.Inset, UIElementBorderStyle.Raised
                 Return 2
             Case Else
                 Return 1
@@ -1104,7 +1099,7 @@ Public Class UltraGridLayout
     ' One-pixel line borders of neighbours can be drawn as one line.
     Friend Function CanMergeAdjacentBorders(ByVal borderStyle As UIElementBorderStyle) As Boolean
         Select Case borderStyle
-            Case UIElementBorderStyle.Solid, UIElementBorderStyle.Dotted, UIElementBorderStyle.Dashed
+            Case UIElementBorderStyle.Solid, UIElementBorderStyle.Dotted
                 Return True
             Case Else
                 Return False

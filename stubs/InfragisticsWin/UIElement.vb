@@ -207,6 +207,12 @@ Namespace Infragistics.Win
             End Get
         End Property
 
+        Friend ReadOnly Property Cache As DrawCache
+            Get
+                Return _cache
+            End Get
+        End Property
+
         Public Function GetPen(type As DrawCache.PenType, color As Color) As Pen
             Return _cache.GetPen(type, color)
         End Function
@@ -231,7 +237,7 @@ Namespace Infragistics.Win
                 If Not enabled Then bs = bs Or ButtonState.Inactive
                 ControlPaint.DrawButton(_graphics, rect, bs)
             End If
-            Dim w As Integer = Math.Max(3, Math.Min(Math.Min(rect.Width, arrowSize.Width), Math.Min(rect.Height, arrowSize.Height) * 2) \ 2)
+            Dim w As Integer = Math.Max(3, Math.Min(7, Math.Min(Math.Min(arrowSize.Width, arrowSize.Height * 2), Math.Min(rect.Width - 4, rect.Height))))
             If w Mod 2 = 0 Then w -= 1
             Dim h As Integer = (w + 1) \ 2
             Dim cx As Integer = rect.X + rect.Width \ 2 + If(pressed, 1, 0)

@@ -11,7 +11,7 @@ using UserModels;
 using Xunit;
 
 // One class, so the tests that share the process-wide component never run at the same time.
-public class SecureMeTests
+public partial class SecureMeTests
 {
     // Nothing listens on port 1, so every data call fails at once with a SqlException.
     private const string NoServer = "Server=127.0.0.1,1;Database=none;User Id=sa;Password=none;Connect Timeout=2";

@@ -1,17 +1,18 @@
 -- Creates the five SecureMe security tables. A table that already exists is left as it is, so the
 -- script can run again on the same database. Column order follows what the data layer reads.
+-- The component writes NULL log texts (e.g. an empty source), so only the log's type and dates are required.
 IF OBJECT_ID('SecurityLog', 'U') IS NULL
 CREATE TABLE SecurityLog (
     SecurityLog_ID int IDENTITY(1,1) NOT NULL CONSTRAINT PK_SecurityLog PRIMARY KEY,
     SecurityLog_Type tinyint NOT NULL,
     SecurityLog_Date datetime NOT NULL,
     SecurityLog_Time datetime NOT NULL,
-    SecurityLog_Source varchar(255) NOT NULL,
+    SecurityLog_Source varchar(255) NULL,
     SecurityLog_Category varchar(255) NULL,
     SecurityLog_User varchar(255) NULL,
     SecurityLog_Computer varchar(255) NULL,
     SecurityLog_Description varchar(1000) NULL,
-    SecurityLog_Data text NULL,
+    SecurityLog_Data varchar(1000) NULL,
     SecurityLog_Application varchar(20) NULL
 );
 

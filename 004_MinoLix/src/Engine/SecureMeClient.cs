@@ -488,13 +488,13 @@ namespace Engine
         /// Shows the Management console with the given title.
         /// </summary>
         /// <param name="consoleTitle">Sets the console title.</param>
-        /// <param name="showUsers">Not used.</param>
-        /// <param name="showRole">Not used.</param>
-        /// <param name="showPolicies">Not used.</param>
-        /// <param name="showLog">Not used.</param>
+        /// <param name="showUsers">Enables the users tab.</param>
+        /// <param name="showRole">Enables the roles tab.</param>
+        /// <param name="showPolicies">Enables the policies tab.</param>
+        /// <param name="showLog">Enables the audit trail tab.</param>
         public void ShowSecurityConsole(string consoleTitle, bool showUsers, bool showRole, bool showPolicies, bool showLog)
         {
-            MainForm m = new MainForm();
+            MainForm m = new MainForm(showUsers, showRole, showPolicies, showLog);
 
             m.Text = consoleTitle;
 

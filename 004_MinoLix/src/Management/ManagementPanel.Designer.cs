@@ -140,6 +140,7 @@ namespace Management {
             // 
             this.largeImageList.ImageStream = ((ImageListStreamer)(resources.GetObject(TextHelpers.DecodeBase64Unicode("bABhAHIAZwBlAEkAbQBhAGcAZQBMAGkAcwB0AC4ASQBtAGEAZwBlAFMAdAByAGUAYQBtAA=="))));
             this.largeImageList.TransparentColor = Color.Transparent;
+            while (this.largeImageList.Images.Count < 23) this.largeImageList.Images.Add(new Bitmap(16, 16)); // blank when the stream resource is missing
             this.largeImageList.Images.SetKeyName(0, TextHelpers.DecodeBase64Unicode("UwB5AG0AYgBvAGwAIABBAGQAZAAuAGkAYwBvAA=="));
             this.largeImageList.Images.SetKeyName(1, TextHelpers.DecodeBase64Unicode("UwB5AG0AYgBvAGwAIABEAGUAbABlAHQAZQAuAGkAYwBvAA=="));
             this.largeImageList.Images.SetKeyName(2, TextHelpers.DecodeBase64Unicode("UwB5AG0AYgBvAGwAIABFAGQAaQB0AC4AaQBjAG8A"));
@@ -232,6 +233,7 @@ namespace Management {
             // 
             this.smallImageList.ImageStream = ((ImageListStreamer)(resources.GetObject(TextHelpers.DecodeBase64Unicode("aQBtAGEAZwBlAHMATABpAHMAdAAuAEkAbQBhAGcAZQBTAHQAcgBlAGEAbQA="))));
             this.smallImageList.TransparentColor = Color.Transparent;
+            while (this.smallImageList.Images.Count < 3) this.smallImageList.Images.Add(new Bitmap(16, 16));
             this.smallImageList.Images.SetKeyName(0, TextHelpers.DecodeBase64Unicode("VQBzAGUAcgAgAEIAdQBzAGkAbgBlAHMAcwAgAE0AYQBsAGUALgBwAG4AZwA="));
             this.smallImageList.Images.SetKeyName(1, TextHelpers.DecodeBase64Unicode("VQBzAGUAcgAgAEcAcgBvAHUAcAAgAEIAdQBzAGkAbgBlAHMAcwAuAHAAbgBnAA=="));
             this.smallImageList.Images.SetKeyName(2, TextHelpers.DecodeBase64Unicode("SABhAG4AZAAgAEgAbwBsAGQAaQBuAGcAIABQAGEAcABlAHIALgBpAGMAbwA="));

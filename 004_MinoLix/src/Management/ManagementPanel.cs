@@ -19,6 +19,14 @@ namespace Management {
             InitializeComponent();
         }
         
+        ///<summary>Turns each tab of the console on or off</summary>
+        internal void EnableTabs(bool users, bool roles, bool policies, bool auditTrail) {
+            tabPageUsers.Enabled = users;
+            tabPageRoles.Enabled = roles;
+            tabPagePolicies.Enabled = policies;
+            tabPageAuditTrail.Enabled = auditTrail;
+        }
+        
         public bool HasUnsavedChanges {
             get {
                 return this._policyUpdated;

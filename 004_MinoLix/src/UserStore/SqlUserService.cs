@@ -35,6 +35,7 @@ namespace UserStore
 			user.UserId = (int)row.SecurityUsers_ID;
 			user.FirstName = (string)row.SecurityUsers_FirstName;
 			user.LastName = (string)row.SecurityUsers_LastName;
+			user.Initial = (string)row.SecurityUsers_Initial;
 			user.UserName = (string)row.SecurityUsers_UserName;
             user.Password = ComponentCreator.Client.Encrypt((string)row.SecurityUsers_Password);
 			user.EncryptedPassword = (string)row.SecurityUsers_Password;

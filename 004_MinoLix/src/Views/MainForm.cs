@@ -21,6 +21,11 @@ namespace Views
 			this.InitializeComponent();
 		}
 		
+		public MainForm(bool users, bool roles, bool policies, bool auditTrail) : this()
+		{
+			securityConsoleControl.EnableTabs(users, roles, policies, auditTrail);
+		}
+		
 		/// <summary>
 		/// Saves only when there are unsaved changes and the user answers Yes. Answering No leaves
 		/// the changes unsaved.
