@@ -84,7 +84,7 @@ Public Class ComboKeyActionMappings
     ''' True when an entry for actionCode has all its StateRequired bits set in currentState
     ''' and none of its StateDisallowed bits.
     ''' </summary>
-    Public Function IsActionAllowed(ByVal actionCode As UltraComboAction, ByVal currentState As UltraComboState) As Boolean
+    Public Overloads Function IsActionAllowed(ByVal actionCode As UltraComboAction, ByVal currentState As UltraComboState) As Boolean
         Me.VerifyMappingsAreLoaded()
 
         For i As Integer = 0 To Me.Count - 1

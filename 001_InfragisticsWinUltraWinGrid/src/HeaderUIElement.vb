@@ -840,6 +840,21 @@ Public Class HeaderUIElement
 
 #End Region ' Added support for smooth scrolling
 
+#Region "OnMouseDown"
+	' A left press outside the sizing area arms the drag start and, when header clicks sort,
+	' the sort carried out on mouse up.
+	Protected Overrides Function OnMouseDown(ByVal e As MouseEventArgs, ByVal adjustableArea As Boolean, ByRef captureMouseForElement As UIElement) As Boolean
+		If e.Button = MouseButtons.Left AndAlso Not adjustableArea AndAlso Me.Header IsNot Nothing Then
+			Dim hca As HeaderClickAction = Me.Header.Band.HeaderClickActionResolved
+			Me.lastClickedPoint = New Point(e.X, e.Y)
+			Me.startDragging = True
+			Me.sortClickPending = HeaderClickAction.SortMulti = hca OrElse HeaderClickAction.SortSingle = hca
+		End If
+
+		Return MyBase.OnMouseDown(e, adjustableArea, captureMouseForElement)
+	End Function
+#End Region ' OnMouseDown
+
 #Region "OnMouseMove"
 	' This will start dragging if user releases the mouse button.
 	'

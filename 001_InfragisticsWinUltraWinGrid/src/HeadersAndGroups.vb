@@ -118,7 +118,7 @@ Public Class GroupsCollection
         End Get
     End Property
 
-    Friend Sub InternalAdd(ByVal group As UltraGridGroup)
+    Friend Overloads Sub InternalAdd(ByVal group As UltraGridGroup)
         Me.lastInternalID = Math.Max(Me.lastInternalID, group.InternalID)
         If group.InternalID = 0 Then
             Me.lastInternalID += 1
@@ -205,15 +205,15 @@ Public Class UltraGridGroup
     Friend ReadOnly Property Width() As Integer
         Get
             Dim levelWidths As New Hashtable()
-            Dim width As Integer = 0
+            Dim widest As Integer = 0
             For i As Integer = 0 To Me.Columns.Count - 1
                 Dim column As UltraGridColumn = Me.Columns(i)
                 If column.Hidden Then Continue For
                 Dim levelWidth As Integer = CInt(If(levelWidths(column.Level), 0)) + column.GetActualWidth(False)
                 levelWidths(column.Level) = levelWidth
-                width = Math.Max(width, levelWidth)
+                widest = Math.Max(widest, levelWidth)
             Next
-            Return width
+            Return widest
         End Get
     End Property
 
@@ -336,14 +336,14 @@ Public Class GroupColumnsCollection
     End Sub
 
     ' Adds the column at a position of a level.
-    Friend Sub InternalAdd(ByVal column As UltraGridColumn, ByVal visiblePos As Integer, ByVal level As Integer)
+    Friend Overloads Sub InternalAdd(ByVal column As UltraGridColumn, ByVal visiblePos As Integer, ByVal level As Integer)
         If Me.List.Contains(column) Then Me.List.Remove(column)
         column.InternalSetLevel(level, False)
         MyBase.InternalInsert(Me.GetListIndex(level, visiblePos), column)
         Me.groupValue.AdjustAllColumnWidths(True, False, False, False, False, column)
     End Sub
 
-    Friend Sub InternalRemove(ByVal column As UltraGridColumn)
+    Friend Overloads Sub InternalRemove(ByVal column As UltraGridColumn)
         If Me.List.Contains(column) Then
             MyBase.InternalRemove(column)
             Me.groupValue.AdjustAllColumnWidths(True, False, False, False, False, Nothing)

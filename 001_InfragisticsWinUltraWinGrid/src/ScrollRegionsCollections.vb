@@ -58,17 +58,17 @@ Public MustInherit Class ScrollRegionsCollectionBase
         Return Nothing
     End Function
 
-    Friend Sub InternalAdd(ByVal region As ScrollRegionBase)
+    Friend Overloads Sub InternalAdd(ByVal region As ScrollRegionBase)
         region.InitCollection(Me)
         MyBase.InternalAdd(region)
     End Sub
 
-    Friend Sub InternalInsert(ByVal region As ScrollRegionBase, ByVal index As Integer)
+    Friend Overloads Sub InternalInsert(ByVal region As ScrollRegionBase, ByVal index As Integer)
         region.InitCollection(Me)
         MyBase.InternalInsert(Math.Max(0, Math.Min(index, Me.Count)), region)
     End Sub
 
-    Friend Sub InternalRemove(ByVal region As ScrollRegionBase)
+    Friend Overloads Sub InternalRemove(ByVal region As ScrollRegionBase)
         MyBase.InternalRemove(region)
     End Sub
 
@@ -290,24 +290,28 @@ Public Class VisibleRowsCollection
         Return vr
     End Function
 
-    Friend Sub InternalAdd(ByVal vr As VisibleRow)
+    Friend Overloads Sub InternalAdd(ByVal vr As VisibleRow)
         MyBase.InternalAdd(vr)
     End Sub
 
-    Friend Sub InternalRemove(ByVal vr As VisibleRow)
+    Friend Overloads Sub InternalRemove(ByVal vr As VisibleRow)
         vr.UnhookFromRowNotifications()
         MyBase.InternalRemove(vr)
     End Sub
 
     ' Empties the list; its rows are kept for reuse by the next fill.
-    Friend Sub InternalClear()
+    Friend Shadows Sub InternalClear()
         For Each vrs As VisibleRow In Me.recycled.Values
             vrs.UnhookFromRowNotifications()
         Next
         Me.recycled.Clear()
         For i As Integer = 0 To Me.Count - 1
             Dim vr As VisibleRow = Me(i)
-            If vr.Row IsNot Nothing AndAlso vr.RowScrollRegion Is Me.rowScrollRegionValue Then Me.recycled(vr.Row) = vr
+            If vr.Row IsNot Nothing AndAlso vr.RowScrollRegion Is Me.rowScrollRegionValue Then
+                Me.recycled(vr.Row) = vr
+            Else
+                vr.UnhookFromRowNotifications()
+            End If
         Next
         MyBase.InternalClear()
     End Sub

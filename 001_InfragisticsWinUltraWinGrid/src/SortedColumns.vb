@@ -75,7 +75,7 @@ Public Class SortedColumnsCollection
 
     ' Adds the column to the sort, after the columns of its kind (group-by columns before the
     ' others).
-    Friend Sub InternalAdd(ByVal column As UltraGridColumn)
+    Friend Overloads Sub InternalAdd(ByVal column As UltraGridColumn)
         If Me.List.Contains(column) Then Return
         Dim index As Integer = Me.Count
         If column.IsGroupByColumn Then
@@ -87,7 +87,7 @@ Public Class SortedColumnsCollection
         MyBase.InternalInsert(index, column)
     End Sub
 
-    Friend Sub InternalRemove(ByVal column As UltraGridColumn)
+    Friend Overloads Sub InternalRemove(ByVal column As UltraGridColumn)
         If Me.List.Contains(column) Then MyBase.InternalRemove(column)
     End Sub
 

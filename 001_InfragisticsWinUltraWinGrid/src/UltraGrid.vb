@@ -425,6 +425,7 @@ Public Class UltraGrid
             Return
         End If
         Dim strategy As DragStrategyColumn = TryCast(Me.dragEffectValue.DragStrategy, DragStrategyColumn)
+        Me.dragEffectValue.Hide()
         If strategy IsNot Nothing AndAlso Not cancelled Then
             strategy.Drop(Me.PointToClient(Control.MousePosition))
         End If

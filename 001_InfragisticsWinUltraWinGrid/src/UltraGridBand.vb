@@ -769,7 +769,7 @@ Public Class UltraGridBand
 
     Friend ReadOnly Property ColumnAutoSizeModeResolved() As ColumnAutoSizeMode
         Get
-            Return ColumnAutoSizeMode.VisibleRows
+            Return ColumnAutoSizeMode.SiblingRowsOnly
         End Get
     End Property
 
@@ -1009,7 +1009,7 @@ Public Class UltraGridBand
         For i As Integer = 0 To Me.Columns.Count - 1
             Dim h As ColumnHeader = Me.Columns(i).Header
             If Not kept.Contains(h) Then
-                Dim pos As Integer = h.VisiblePosition
+                Dim pos As Integer = h.SerializedVisiblePosition
                 If pos >= 0 AndAlso pos < kept.Count Then
                     kept.Insert(pos, h)
                 Else
@@ -1475,10 +1475,16 @@ Public Class UltraGridBand
         Return level * ViewStyleBase.GROUP_BY_ROW_INDENT
     End Function
 
-    Friend ReadOnly Property GroupByHierarchyVersion() As Integer
+    Friend Property GroupByHierarchyVersion() As Integer
         Get
             Return Me._groupByHierarchyVersion
         End Get
+        Set(ByVal value As Integer)
+            Me._groupByHierarchyVersion = value
+            If Me._layout IsNot Nothing Then
+                Me._layout.BumpScrollRowPositionVersion()
+            End If
+        End Set
     End Property
 
     Friend Sub BumpGroupByHierarchyVersion()

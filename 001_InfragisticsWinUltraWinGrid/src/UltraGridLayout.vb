@@ -115,7 +115,7 @@ Public Class UltraGridLayout
         End Get
     End Property
 
-    Public ReadOnly Property UIElement() As UIElement
+    Public ReadOnly Property UIElement() As UltraGridUIElement
         Get
             If Me.uiElementValue Is Nothing AndAlso Me.gridValue IsNot Nothing Then
                 Me.uiElementValue = New UltraGridUIElement(Me.gridValue, Me, True)
@@ -349,7 +349,8 @@ Public Class UltraGridLayout
         Dim key As String = dataMember
         If String.IsNullOrEmpty(key) Then
             Dim cm As CurrencyManager = TryCast(bindingManager, CurrencyManager)
-            key = If(cm Is Nothing, String.Empty, cm.GetListName(Nothing))
+            Dim typedList As ITypedList = If(cm Is Nothing, Nothing, TryCast(cm.List, ITypedList))
+            key = If(typedList Is Nothing, String.Empty, typedList.GetListName(Nothing))
         ElseIf key.IndexOf("."c) >= 0 Then
             key = key.Substring(key.LastIndexOf("."c) + 1)
         End If
@@ -997,12 +998,9 @@ Public Class UltraGridLayout
         row.InternalResolveCellAppearance(column, appData, requestedProps, False, False)
     End Sub
 
+    ' Cell appearances the columns cached in this paint pass are not used again.
     Friend Sub DirtyCachedCellAppearanceData()
-        For i As Integer = 0 To Me.Bands.Count - 1
-            For j As Integer = 0 To Me.Bands(i).Columns.Count - 1
-                Me.Bands(i).Columns(j).ClearDrawCache()
-            Next
-        Next
+        Me._drawSequence += 1
     End Sub
 
     Friend Sub OnBaseFontChanged()

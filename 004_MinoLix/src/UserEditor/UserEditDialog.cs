@@ -149,7 +149,7 @@ namespace UserEditor
             foreach (KeyValuePair<CustomField, IControl> pair in fields)
             {
                 if (pair.Value is IDateTimePicker)
-                    user.Properties[pair.Key.Name] = ((IDateTimePicker)pair.Value).Value.ToString("s", CultureInfo.InvariantCulture);
+                    user.Properties[pair.Key.Name] = ((IDateTimePicker)pair.Value).Value.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture);
                 else if (pair.Value is ICheckBox)
                     user.Properties[pair.Key.Name] = ((ICheckBox)pair.Value).Checked.ToString();
                 else
