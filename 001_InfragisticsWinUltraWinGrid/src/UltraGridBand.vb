@@ -1186,9 +1186,10 @@ Public Class UltraGridBand
         Return Me.cachedHeaderHeight
     End Function
 
+    ' Group headers take a line only when they show.
     Friend ReadOnly Property GroupHeaderHeight() As Integer
         Get
-            Return Me.GetColumnHeaderHeightIgnoreHidden()
+            Return If(Me.GroupHeadersVisibleResolved, Me.GetColumnHeaderHeightIgnoreHidden(), 0)
         End Get
     End Property
 
@@ -1199,9 +1200,7 @@ Public Class UltraGridBand
             If Me.HeaderVisible Then
                 height += Me.Header.GetBandHeaderHeight()
             End If
-            If Me.GroupHeadersVisibleResolved Then
-                height += Me.GroupHeaderHeight
-            End If
+            height += Me.GroupHeaderHeight
             height += Me.GetColumnHeaderHeight()
             Return height
         End Get
