@@ -272,7 +272,7 @@ Public Class RowColRegionIntersectionUIElement
                 bottom = vr.GetTopOfRowInClient()
             ElseIf rowRect.IntersectsWith(Me.Rect) Then
                 Dim rowElement As RowUIElement = Me.ExtractRowElement(oldElements, row)
-                If rowElement Is Nothing Then rowElement = New RowUIElement(Me)
+                If rowElement Is Nothing Then rowElement = If(groupByRow Is Nothing, New RowUIElement(Me), New GroupByRowUIElement(Me))
                 rowElement.InitializeRow(row)
                 rowElement.Rect = rowRect
                 DataAreaUIElement.DirtyElementTree(rowElement)
@@ -305,17 +305,25 @@ Public Class RowColRegionIntersectionUIElement
         If oldElements IsNot Nothing Then oldElements.Clear()
     End Sub
 
-    ' The old element of the row if there is one, else any old row element.
+    ' The old element of the row if there is one, else any old element of the kind the row
+    ' needs (group-by rows have their own).
     Private Function ExtractRowElement(ByVal oldElements As UIElementsCollection, ByVal row As UltraGridRow) As RowUIElement
         If oldElements Is Nothing Then Return Nothing
+        Dim elementType As Type = If(TypeOf row Is UltraGridGroupByRow, GetType(GroupByRowUIElement), GetType(RowUIElement))
+        Dim candidate As Integer = -1
         For i As Integer = 0 To oldElements.Count - 1
             Dim element As RowUIElement = TryCast(oldElements(i), RowUIElement)
-            If element IsNot Nothing AndAlso element.Row Is row Then
-                oldElements.RemoveAt(i)
-                Return element
+            If element Is Nothing OrElse element.GetType() IsNot elementType Then Continue For
+            If element.Row Is row Then
+                candidate = i
+                Exit For
             End If
+            If candidate < 0 Then candidate = i
         Next
-        Return CType(UIElement.ExtractExistingElement(oldElements, GetType(RowUIElement), True), RowUIElement)
+        If candidate < 0 Then Return Nothing
+        Dim found As RowUIElement = CType(oldElements(candidate), RowUIElement)
+        oldElements.RemoveAt(candidate)
+        Return found
     End Function
 
     Private Sub AddBandHeaders(ByVal oldElements As UIElementsCollection, ByVal band As UltraGridBand, ByVal top As Integer, ByVal height As Integer, ByVal rows As RowsCollection)

@@ -191,7 +191,8 @@ Public Class GroupByBoxUIElement
         CaptionAreaUIElement.SetDefaultColors(appearance, requestedProps, SystemColors.ControlDark, SystemColors.ControlLightLight)
     End Sub
 
-    ' Places the prompt and the buttons as GroupByBox.CalcRequiredSize measures them.
+    ' Places the buttons as GroupByBox.CalcRequiredSize measures them; without buttons the box
+    ' shows its prompt.
     Protected Overrides Sub PositionChildElements()
         Dim oldElements As UIElementsCollection = Me.childElementsCollection
         Me.childElementsCollection = Nothing
@@ -200,17 +201,20 @@ Public Class GroupByBoxUIElement
         Dim area As Rectangle = Me.RectInsideBorders
         Dim promptSize As Size = box.PromptSize
         Dim lastRect As New Rectangle(area.Left + GroupByBox.BTN_BAND_HEIGHT_OFFSET, area.Top + GroupByBox.BTN_BAND_HEIGHT_OFFSET, 2 + promptSize.Width, 2 + promptSize.Height)
+        Dim buttons As GroupByBox.ButtonDefinition() = box.GetButtons()
 
-        Dim prompt As DependentTextUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(DependentTextUIElement), True), DependentTextUIElement)
-        If prompt Is Nothing Then prompt = New DependentTextUIElement(Me, New GroupByBoxPromptProvider(Me))
-        prompt.Rect = lastRect
-        Me.ChildElements.Add(prompt)
+        If buttons.Length = 0 Then
+            Dim prompt As DependentTextUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(DependentTextUIElement), True), DependentTextUIElement)
+            If prompt Is Nothing Then prompt = New DependentTextUIElement(Me, New GroupByBoxPromptProvider(Me))
+            prompt.Rect = lastRect
+            Me.ChildElements.Add(prompt)
+        End If
 
         Dim compact As Boolean = box.Style = GroupByBoxStyle.Compact
         lastRect.Width = 0
         If compact Then lastRect.Y -= lastRect.Height \ 2
 
-        For Each buttonDef As GroupByBox.ButtonDefinition In box.GetButtons()
+        For Each buttonDef As GroupByBox.ButtonDefinition In buttons
             Dim buttonSize As Size = box.GetButtonSize(buttonDef)
             Dim buttonRect As New Rectangle(lastRect.Right + GroupByBox.BTN_MIN_SPACING_HORZ, lastRect.Top + If(compact, lastRect.Height \ 2, 0), buttonSize.Width, buttonSize.Height)
 

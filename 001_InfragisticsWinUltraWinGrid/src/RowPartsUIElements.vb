@@ -59,6 +59,61 @@ Public Class RowSelectorUIElement
 End Class
 
 ''' <summary>
+''' A group-by row: its expansion indicator and its description across the row.
+''' </summary>
+Friend Class GroupByRowUIElement
+    Inherits RowUIElement
+
+    Friend Sub New(ByVal parent As UIElement)
+        MyBase.New(parent)
+    End Sub
+
+    Public Overrides ReadOnly Property BorderStyle() As UIElementBorderStyle
+        Get
+            Return Me.Row.Band.BorderStyleRowResolved
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property BorderSides() As Border3DSide
+        Get
+            Return Border3DSide.All
+        End Get
+    End Property
+
+    Protected Overrides Sub InitAppearance(ByRef appearance As AppearanceData, ByRef requestedProps As AppearancePropFlags)
+        Me.Row.ResolveAppearance(appearance, requestedProps)
+    End Sub
+
+    Protected Overrides Sub DrawBackColor(ByRef drawParams As UIElementDrawParams)
+        Dim back As Color = drawParams.AppearanceData.BackColor
+        If Not back.IsEmpty Then drawParams.Graphics.FillRectangle(drawParams.GetBrush(back), Me.Rect)
+    End Sub
+
+    Protected Overrides Sub PositionChildElements()
+        Dim oldElements As UIElementsCollection = Me.childElementsCollection
+        Me.childElementsCollection = Nothing
+
+        Dim area As Rectangle = Me.RectInsideBorders
+        Dim indicatorWidth As Integer = Math.Max(Me.Row.Band.PreRowAreaExtent, PreRowAreaUIElement.EXPANSION_INDICATOR_SIZE + 6)
+
+        Dim preRowArea As PreRowAreaUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(PreRowAreaUIElement), True), PreRowAreaUIElement)
+        If preRowArea Is Nothing Then preRowArea = New PreRowAreaUIElement(Me)
+        preRowArea.Rect = New Rectangle(area.Left, area.Top, indicatorWidth, area.Height)
+        Me.ChildElements.Add(preRowArea)
+
+        Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(TextUIElement), True), TextUIElement)
+        Dim description As String = Me.Row.Description
+        If text Is Nothing Then text = New TextUIElement(Me, description) Else text.Text = description
+        text.TextVAlign = VAlign.Middle
+        text.Rect = New Rectangle(area.Left + indicatorWidth, area.Top, Math.Max(0, area.Width - indicatorWidth), area.Height)
+        Me.ChildElements.Add(text)
+
+        If oldElements IsNot Nothing Then oldElements.Clear()
+    End Sub
+
+End Class
+
+''' <summary>
 ''' The area left of a row's selector; it holds the row's expansion indicator.
 ''' </summary>
 Public Class PreRowAreaUIElement

@@ -123,6 +123,21 @@ Public Class UltraCombo
 
 #End Region 'Constants
 
+#Region " Constructor "
+
+    ' Sets the defaults that the Reset and ShouldSerialize methods name: AutoEdit and AutoSize
+    ' on, DEFAULT_PADDING on each side, and no list item matching the value yet.
+    Public Sub New()
+        MyBase.New()
+        Me._autoEdit = True
+        Me._autoSize = True
+        Me._padding = New Size(DEFAULT_PADDING, DEFAULT_PADDING)
+        Me.lastIndex = -1
+        Me.SetIdealHeight()
+    End Sub
+
+#End Region ' Constructor
+
 #Region "Events"
 
     ''' <summary>

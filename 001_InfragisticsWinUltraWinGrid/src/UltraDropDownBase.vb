@@ -116,9 +116,9 @@ Public MustInherit Class UltraDropDownBase
     Protected Overridable Sub FireAfterDropDown()
     End Sub
 
-    ' False when a handler cancelled the drop-down.
+    ' True when a handler cancelled the drop-down.
     Protected Overridable Function FireBeforeDropDown() As Boolean
-        Return True
+        Return False
     End Function
 
     Protected Overridable Sub FireRowSelected(ByVal e As RowSelectedEventArgs)
@@ -200,7 +200,7 @@ Public MustInherit Class UltraDropDownBase
 
     ' Shows the rows in a window below the given screen rectangle.
     Private Sub DropDownList(ByVal rect As Rectangle, ByVal selectedIndex As Integer)
-        If Me.IsDroppedDown OrElse Not Me.FireBeforeDropDown() Then
+        If Me.IsDroppedDown OrElse Me.FireBeforeDropDown() Then
             Return
         End If
 

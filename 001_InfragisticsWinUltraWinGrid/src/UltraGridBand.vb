@@ -435,7 +435,7 @@ Public Class UltraGridBand
 
     ' The list the rows of this band come from (for a child band, the list of the current
     ' parent row).
-    Friend Property List() As IList
+    Friend ReadOnly Property List() As IList
         Get
             Dim cm As CurrencyManager = TryCast(Me.bindingManagerValue, CurrencyManager)
             If cm Is Nothing Then
@@ -447,8 +447,6 @@ Public Class UltraGridBand
                 Return Nothing
             End Try
         End Get
-        Set(ByVal value As IList)
-        End Set
     End Property
 
     Friend ReadOnly Property BindingList() As Object
@@ -737,14 +735,12 @@ Public Class UltraGridBand
         End Get
     End Property
 
-    Friend ReadOnly Property AllowDeleteResolved() As DefaultableBoolean
-        Get
-            Return Me.ResolveOverride(Function(o) o.AllowDelete, DefaultableBoolean.True, DefaultableBoolean.Default)
-        End Get
-    End Property
-
+    ' A click in a drop-down's list picks the row; in the grid it edits the cell.
     Friend ReadOnly Property CellClickActionResolved() As CellClickAction
         Get
+            If Me._layout IsNot Nothing AndAlso TypeOf Me._layout.Grid Is UltraDropDownBase Then
+                Return CellClickAction.RowSelect
+            End If
             Return Me.ResolveOverride(Function(o) o.CellClickAction, CellClickAction.Edit, CellClickAction.Default)
         End Get
     End Property
@@ -1451,18 +1447,6 @@ Public Class UltraGridBand
         End If
     End Sub
 
-    Friend ReadOnly Property Rows() As RowsCollection
-        Get
-            If Me._layout Is Nothing Then
-                Return Nothing
-            End If
-            If Me._parentBand Is Nothing Then
-                Return Me._layout.Rows
-            End If
-            Return Nothing
-        End Get
-    End Property
-
     ' Indent of a group-by row: one step per group-by level above it.
     Friend Function CalcGroupByRowIndent(ByVal groupByRow As UltraGridGroupByRow) As Integer
         Dim level As Integer = 0
@@ -1758,9 +1742,12 @@ Public Class UltraGridBand
             Me.ResolveStateColors(appData, context, SystemColors.Highlight, SystemColors.HighlightText)
         End If
 
-        ' Cells and rows fall back to the layout's appearance.
+        ' Cells and rows fall back to the layout's appearance; headers look like buttons.
         If Not context.IsInEdit AndAlso Not context.IsSelected AndAlso Not context.IsActiveRow AndAlso Not context.IsActiveCell AndAlso Not context.IsAlternate AndAlso Me._layout IsNot Nothing Then
             Me._layout.ResolveAppearance(appData, context)
+            If isHeader Then
+                Me._layout.ResolveColors(appData, context, SystemColors.Control, SystemColors.ControlDark, SystemColors.ControlText, False)
+            End If
         End If
     End Sub
 

@@ -140,6 +140,7 @@ Public MustInherit Class UltraGridBase
 
     ' Pending row activation runs before the grid is painted.
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        Me.EnsureBound()
         Me.PaintTimer_Tick(Nothing, Nothing)
         Me.displayLayoutValue.GetUIElement(True)
         Me.displayLayoutValue.BeginDraw()
@@ -250,14 +251,10 @@ Public MustInherit Class UltraGridBase
     End Sub
 
     ' Binds to the list manager the form's binding context keeps for DataSource/DataMember.
-    ' Without a binding context yet (no parent), binding waits for one.
+    ' Without a binding context yet (no parent), or while the data source cannot serve the
+    ' list yet (a DataSet still initializing), binding waits; the bands keep their settings.
     Private Sub Rebind()
         If Me.initializingValue Then
-            Me.bindPending = True
-            Return
-        End If
-        Dim context As BindingContext = Me.BindingContext
-        If context Is Nothing AndAlso Me.dataSourceValue IsNot Nothing Then
             Me.bindPending = True
             Return
         End If
@@ -265,13 +262,19 @@ Public MustInherit Class UltraGridBase
 
         Dim manager As BindingManagerBase = Nothing
         If Me.dataSourceValue IsNot Nothing Then
+            Dim context As BindingContext = Me.BindingContext
+            If context Is Nothing Then
+                Me.bindPending = True
+                Return
+            End If
             Try
                 manager = context(Me.dataSourceValue, Me.dataMemberValue)
             Catch ex As ArgumentException
-                manager = Nothing
+                Me.bindPending = True
+                Return
             End Try
         End If
-        If manager Is Me.boundManager AndAlso manager IsNot Nothing Then
+        If manager Is Me.boundManager Then
             Return
         End If
         Me.boundManager = manager
@@ -288,13 +291,20 @@ Public MustInherit Class UltraGridBase
         End If
     End Sub
 
+    ' Binds now if binding had to wait.
+    Friend Sub EnsureBound()
+        If Me.bindPending AndAlso Not Me.initializingValue Then
+            Me.Rebind()
+        End If
+    End Sub
+
     ' Called after the grid bound to a new list.
     Protected Friend Overridable Sub OnListManagerBound()
     End Sub
 
     Protected Overrides Sub OnBindingContextChanged(ByVal e As EventArgs)
         MyBase.OnBindingContextChanged(e)
-        If Me.dataSourceValue IsNot Nothing Then
+        If Me.dataSourceValue IsNot Nothing AndAlso Not Me.initializingValue Then
             Me.Rebind()
         End If
     End Sub
@@ -343,6 +353,7 @@ Public MustInherit Class UltraGridBase
 
     Public ReadOnly Property Rows() As RowsCollection
         Get
+            Me.EnsureBound()
             Return Me.displayLayoutValue.Rows
         End Get
     End Property

@@ -662,7 +662,7 @@ Public Class UltraGridLayout
 
     Friend ReadOnly Property ScrollbarsResolved() As Scrollbars
         Get
-            Return Scrollbars.Both
+            Return Scrollbars.Automatic
         End Get
     End Property
 

@@ -28,7 +28,6 @@ Public Class UltraGridOverride
     Private appearances(12) As Appearance
 
     Private _allowAddNew As AllowAddNew = AllowAddNew.Default
-    Private _allowDelete As DefaultableBoolean = DefaultableBoolean.Default
     Private _allowUpdate As DefaultableBoolean = DefaultableBoolean.Default
     Private _allowColSizing As AllowColSizing = AllowColSizing.Default
     Private _borderStyleCell As UIElementBorderStyle = UIElementBorderStyle.Default
@@ -62,15 +61,6 @@ Public Class UltraGridOverride
         End Get
         Set(ByVal value As AllowAddNew)
             Me.SetValue(Me._allowAddNew, value, PropertyIds.Enabled)
-        End Set
-    End Property
-
-    Public Property AllowDelete() As DefaultableBoolean
-        Get
-            Return Me._allowDelete
-        End Get
-        Set(ByVal value As DefaultableBoolean)
-            Me.SetValue(Me._allowDelete, value, PropertyIds.Delete)
         End Set
     End Property
 

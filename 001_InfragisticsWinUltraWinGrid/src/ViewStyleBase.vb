@@ -505,13 +505,26 @@ Friend MustInherit Class ViewStyleBase
             rows.InternalClear()
             Dim fillContext As New VisibleRowFetchRowContext(rsr, False)
             Me.FillForward(fillContext, firstRow)
-            If rsr.IsLastRowVisible() Then Exit Do
+            If Me.IsLastRowFullyShown(rsr) Then Exit Do
             Dim nextRow As UltraGridRow = Me.GetNextDisplayRow(rsr, firstRow)
             If nextRow Is Nothing Then Exit Do
             firstRow = nextRow
         Loop
 
         Return firstRow
+    End Function
+
+    ' True when the region's rows end with the last row and that row (with the summary footers
+    ' below it) fits in the client height, measured as RowScrollRegion.ScrollRowIntoView does.
+    Private Function IsLastRowFullyShown(ByVal rsr As RowScrollRegion) As Boolean
+        Dim rows As VisibleRowsCollection = rsr.VisibleRows
+        If rows.Count = 0 Then Return True
+
+        Dim lastRow As VisibleRow = rows.LastRow
+        If Me.GetNextDisplayRow(rsr, lastRow.Row) IsNot Nothing Then Return False
+
+        Dim height As Integer = If(lastRow.IsCardArea, lastRow.GetTotalHeight(False), lastRow.Row.TotalHeight + lastRow.GetHeightForSummariesHelper())
+        Return lastRow.GetTopOfRow() + height <= rsr.GetClientHeight(Me.Layout.GetActiveColScrollRegion(False))
     End Function
 
     ' A visible row for the backward fill; its ancestors get theirs first, so a parent is
@@ -631,13 +644,13 @@ Friend MustInherit Class ViewStyleBase
 
         Select Case src.scrollType
             Case ScrollEventType.SmallIncrement
-                If Not rsr.IsLastRowVisible() Then newFirstRow = Me.GetNextDisplayRow(rsr, currentFirstRow)
+                If Not Me.IsLastRowFullyShown(rsr) Then newFirstRow = Me.GetNextDisplayRow(rsr, currentFirstRow)
 
             Case ScrollEventType.SmallDecrement
                 newFirstRow = Me.GetPrevDisplayRow(rsr, currentFirstRow)
 
             Case ScrollEventType.LargeIncrement
-                If Not rsr.IsLastRowVisible() Then
+                If Not Me.IsLastRowFullyShown(rsr) Then
                     ' The last, partly shown row goes to the top.
                     Dim rows As VisibleRowsCollection = rsr.VisibleRows
                     If rows.Count > 1 AndAlso rows.LastRow.Row IsNot currentFirstRow Then
