@@ -205,10 +205,11 @@ Public Class UltraGridBand
         End Get
     End Property
 
-    ' Rows of a band can be expanded only when it has child bands to show.
+    ' Rows of a band can be expanded only when it has child bands or group-by rows to show.
     Friend ReadOnly Property Expandable() As Boolean
         Get
-            Return Me.HasChildBands(True) AndAlso Me._layout IsNot Nothing AndAlso Me._layout.ViewStyleImpl.IsMultiBandDisplay
+            If Me._layout Is Nothing Then Return False
+            Return (Me.HasChildBands(True) AndAlso Me._layout.ViewStyleImpl.IsMultiBandDisplay) OrElse (Me._layout.ViewStyleBand = ViewStyleBand.OutlookGroupBy AndAlso Me.HasGroupBySortColumns)
         End Get
     End Property
 
@@ -1243,7 +1244,7 @@ Public Class UltraGridBand
             If Me.CardView Then
                 Return 0
             End If
-            If Me.Expandable OrElse (Me._layout IsNot Nothing AndAlso Me._layout.ViewStyleBand = ViewStyleBand.OutlookGroupBy AndAlso Me.HasGroupBySortColumns) Then
+            If Me.Expandable Then
                 Return PRE_ROW_SELECTOR_WIDTH
             End If
             Return 0

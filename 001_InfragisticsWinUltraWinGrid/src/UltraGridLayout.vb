@@ -86,6 +86,11 @@ Public Class UltraGridLayout
 
     Protected Overrides Sub OnDispose()
         Me.UnHookFromEditor()
+        If Me.valueListsValue IsNot Nothing Then
+            For Each list As ValueList In Me.valueListsValue
+                list.Dispose()
+            Next
+        End If
         If Me.uiElementValue IsNot Nothing Then
             Me.uiElementValue.Dispose()
             Me.uiElementValue = Nothing
@@ -208,6 +213,7 @@ Public Class UltraGridLayout
         End If
         Me.metricsDirty = False
         Me.ResetBandOrigins()
+        Me.ViewStyleImpl.FitColumnsToWidth()
         If Me.colScrollRegionsValue IsNot Nothing Then
             Me.colScrollRegionsValue.DirtyMetrics(False)
         End If

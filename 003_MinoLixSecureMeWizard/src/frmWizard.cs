@@ -325,7 +325,7 @@ namespace MinoLix.SecureMe.Wizard
 
       private void btnDeleteAccess_Click(object sender, System.EventArgs e)
       {
-         if (gridAuthorization.ActiveRow != null && authorization.Count > 0)
+         if (gridAuthorization.ActiveRow != null)
          {
             Authorization deleteAccess = new Authorization();
             if (MessageBox.Show(WizardFiles.msgDeleteRow, WizardFiles.titleDeleteRow, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
@@ -708,7 +708,7 @@ namespace MinoLix.SecureMe.Wizard
             while (gridEnumer.MoveNext())
             {
                UltraGridRow gridRow = (UltraGridRow)gridEnumer.Current;
-               Authorization singleAuthorization = new Authorization((int)gridRow.Cells[0].Value, (string)gridRow.Cells[1].Value, (string)gridRow.Cells[2].Value, (string)gridRow.Cells[3].Value);
+               Authorization singleAuthorization = new Authorization((int)gridRow.Cells[0].Value, Convert.ToString(gridRow.Cells[1].Value), Convert.ToString(gridRow.Cells[2].Value), Convert.ToString(gridRow.Cells[3].Value));
                // A false result is ignored. A later row with the same key or name, including a
                // second blank name, is left out of the list without notice.
                AddAuthorization(singleAuthorization);
@@ -1067,7 +1067,7 @@ namespace MinoLix.SecureMe.Wizard
             resultWriter += "            ";
             resultWriter +=  enumTitle + " = " + authorization[i].Key + ",";
          }
-         if (radCSharp.Checked)
+         if (radCSharp.Checked && resultWriter.Length > 0)
          {
             // Strips the comma after the last member. For example, "...Admin = 1000,...Read_Only =
             // 1001," ends with "1001".

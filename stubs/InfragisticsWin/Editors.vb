@@ -649,9 +649,6 @@ Namespace Infragistics.Win
             End Get
         End Property
 
-        Protected Overrides Sub DrawBackColor(ByRef drawParams As UIElementDrawParams)
-        End Sub
-
         Protected Overrides Sub DrawImageBackground(ByRef drawParams As UIElementDrawParams)
         End Sub
 

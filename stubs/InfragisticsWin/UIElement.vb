@@ -253,7 +253,7 @@ Namespace Infragistics.Win
                 Case Else
                     pts = {New Point(cx - w \ 2, cy - h \ 2), New Point(cx + w \ 2 + 1, cy - h \ 2), New Point(cx, cy + h \ 2 + 1)}
             End Select
-            Dim color As Color = If(enabled, If(_appearance.ForeColor.IsEmpty, SystemColors.ControlText, _appearance.ForeColor), SystemColors.GrayText)
+            Dim color As Color = If(enabled, If(drawButton OrElse _appearance.ForeColor.IsEmpty, SystemColors.ControlText, _appearance.ForeColor), SystemColors.GrayText)
             _graphics.FillPolygon(_cache.GetBrush(color), pts)
         End Sub
     End Structure

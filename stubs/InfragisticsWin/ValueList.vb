@@ -380,7 +380,10 @@ Namespace Infragistics.Win
 #End Region
 
         Protected Overrides Sub OnDispose()
-            If dropDownWindow IsNot Nothing Then dropDownWindow.Dispose()
+            If dropDownWindow IsNot Nothing Then
+                dropDownWindow.Close2()
+                dropDownWindow.Dispose()
+            End If
             MyBase.OnDispose()
         End Sub
 
