@@ -716,13 +716,13 @@ Public Class UltraGridBand
 
     Friend ReadOnly Property AllowRowFilteringResolved() As DefaultableBoolean
         Get
-            Return DefaultableBoolean.False
+            Return Me.ResolveOverride(Function(o) o.AllowRowFiltering, DefaultableBoolean.False, DefaultableBoolean.Default)
         End Get
     End Property
 
     Friend ReadOnly Property AllowRowSummariesResolved() As AllowRowSummaries
         Get
-            Return AllowRowSummaries.False
+            Return Me.ResolveOverride(Function(o) o.AllowRowSummaries, AllowRowSummaries.False, AllowRowSummaries.Default)
         End Get
     End Property
 

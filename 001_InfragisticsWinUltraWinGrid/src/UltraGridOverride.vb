@@ -30,6 +30,8 @@ Public Class UltraGridOverride
     Private _allowAddNew As AllowAddNew = AllowAddNew.Default
     Private _allowUpdate As DefaultableBoolean = DefaultableBoolean.Default
     Private _allowColSizing As AllowColSizing = AllowColSizing.Default
+    Private _allowRowFiltering As DefaultableBoolean = DefaultableBoolean.Default
+    Private _allowRowSummaries As AllowRowSummaries = AllowRowSummaries.Default
     Private _borderStyleCell As UIElementBorderStyle = UIElementBorderStyle.Default
     Private _borderStyleHeader As UIElementBorderStyle = UIElementBorderStyle.Default
     Private _borderStyleRow As UIElementBorderStyle = UIElementBorderStyle.Default
@@ -79,6 +81,24 @@ Public Class UltraGridOverride
         End Get
         Set(ByVal value As AllowColSizing)
             Me.SetValue(Me._allowColSizing, value, PropertyIds.SizingMode)
+        End Set
+    End Property
+
+    Public Property AllowRowFiltering() As DefaultableBoolean
+        Get
+            Return Me._allowRowFiltering
+        End Get
+        Set(ByVal value As DefaultableBoolean)
+            Me.SetValue(Me._allowRowFiltering, value, PropertyIds.AllowRowFiltering)
+        End Set
+    End Property
+
+    Public Property AllowRowSummaries() As AllowRowSummaries
+        Get
+            Return Me._allowRowSummaries
+        End Get
+        Set(ByVal value As AllowRowSummaries)
+            Me.SetValue(Me._allowRowSummaries, value, PropertyIds.AllowRowSummaries)
         End Set
     End Property
 

@@ -113,7 +113,8 @@ public class WizardJobTests
     [Fact]
     public void NextAndBack_WalkTheEightPages_AndTheTablesAndProceduresAreBuilt()
     {
-        var w = OpenAt(7);
+        string proxy = TempFile(".cs");
+        var w = OpenAt(7, proxy);
         Assert.True(Get<Button>(w, "btnFinish").Visible);
         Assert.True(Get<Button>(w, "btnSecurityConsole").Enabled);   // the component read its policies through the procedures
         using (var conn = new SqlConnection(Get<TextBox>(w, "txtConnectionString").Text))
@@ -129,6 +130,7 @@ public class WizardJobTests
         }
         Assert.False(Get<Button>(w, "btnBack").Enabled);
         w.Close();
+        File.Delete(proxy);
     }
 
     [Fact]
@@ -156,6 +158,7 @@ public class WizardJobTests
         Click(w, "btnNext");
         Assert.Equal("Data Source=db;Initial Catalog=app", Get<TextBox>(w, "txtConnectionString").Text);
         w.Close();
+        File.Delete(file);
     }
 
     [Fact]
@@ -169,6 +172,7 @@ public class WizardJobTests
         };
         Assert.Equal(new[] { "frmSqlConnectionStringDialog" }, Answering(() => Click(w, "btnBuildConnectionString"), fill, "OK"));
         Assert.Equal("Data Source=127.0.0.1,1;Initial Catalog=app;Integrated Security=False;User ID=sa;Password=pw", Get<TextBox>(w, "txtConnectionString").Text);
+        Type(w, "txtConnectionString", Get<TextBox>(w, "txtConnectionString").Text + ";Connect Timeout=2");
         Assert.Equal(new[] { Texts.GetString("errConnection") }, Answering(() => Click(w, "btnTestConnection"), "OK"));
         w.Close();
     }
@@ -249,7 +253,7 @@ public class WizardJobTests
         Assert.Contains("component.AddAuthorization((int)AuthorizationList.Read_Only,\"Read Only\",\"Can read\",\"General\");", code.Text);
         using (var compiler = CodeDomProvider.CreateProvider("CSharp"))
         {
-            var options = new CompilerParameters(new[] { "System.dll", typeof(ISecureMe).Assembly.Location }, TempFile(".dll"));
+            var options = new CompilerParameters(new[] { "System.dll", typeof(ISecureMe).Assembly.Location }) { GenerateInMemory = true };
             Assert.Empty(compiler.CompileAssemblyFromFile(options, cs).Errors.Cast<CompilerError>().Where(e => !e.IsWarning).Select(e => e.ToString()));
         }
         Click(w, "btnCopy");
@@ -264,5 +268,7 @@ public class WizardJobTests
         Answering(() => Click(w, "btnFinish"), "OK");   // opening the folder fails where no file manager is installed
         Assert.True(w.IsDisposed);
         Assert.EndsWith("' Reviewed", File.ReadAllText(vb));
+        File.Delete(cs);
+        File.Delete(vb);
     }
 }
