@@ -49,11 +49,21 @@ Public Class RowSelectorUIElement
         End Using
     End Sub
 
+    ' A click activates the row and selects it alone; Shift selects from the pivot row on,
+    ' Ctrl adds or removes the row. (Activate returns True when the activation was refused.)
     Protected Overrides Sub OnClick()
         Dim gridRow As UltraGridRow = Me.Row
-        If gridRow Is Nothing OrElse Not gridRow.Activate() Then Return
-        Dim strategy As SelectionStrategyBase = CType(gridRow.Band, ISelectionStrategyProvider).SelectionStrategyRow
-        If strategy IsNot Nothing AndAlso (strategy.IsSingleSelect OrElse strategy.IsMultiSelect) Then gridRow.Selected = True
+        Dim grid As UltraGrid = If(gridRow Is Nothing, Nothing, TryCast(gridRow.Layout.Grid, UltraGrid))
+        If grid Is Nothing OrElse gridRow.Activate() Then Return
+        Dim modifiers As Keys = Control.ModifierKeys
+        If (modifiers And Keys.Shift) = Keys.Shift Then
+            grid.SelectRange(gridRow, (modifiers And Keys.Control) <> Keys.Control)
+        ElseIf (modifiers And Keys.Control) = Keys.Control Then
+            grid.InternalSelectItem(gridRow, False, Not gridRow.Selected)
+            grid.SetPivotItem(gridRow, False)
+        Else
+            grid.SelectItem(gridRow, True)
+        End If
     End Sub
 
 End Class
@@ -463,6 +473,11 @@ Public Class FilterDropDownButtonUIElement
             drawParams.Graphics.FillPolygon(brush, New Point() {New Point(cx - half, cy - half \ 2), New Point(cx + half + 1, cy - half \ 2), New Point(cx, cy + half - half \ 2 + 1)})
         End Using
     End Sub
+
+    ' The press stays with the button, so the header neither sorts nor starts a drag.
+    Protected Overrides Function OnMouseDown(ByVal e As MouseEventArgs, ByVal adjustableArea As Boolean, ByRef captureMouseForElement As UIElement) As Boolean
+        Return e.Button = MouseButtons.Left
+    End Function
 
     Protected Overrides Sub OnClick()
         Dim headerElement As HeaderUIElement = CType(Me.Parent, HeaderUIElement)

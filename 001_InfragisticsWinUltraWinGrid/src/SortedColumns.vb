@@ -97,7 +97,7 @@ Public Class SortedColumnsCollection
             If descending Then column.InternalSetSortIndicator(SortIndicator.Descending)
             column.SetGroupByColumnStatus(True)
         Else
-            Me.bandValue.SetSortedColumn(column, If(descending, SortIndicator.Descending, SortIndicator.Ascending), True)
+            Me.bandValue.SetSortedColumn(column, If(descending, SortIndicator.Descending, SortIndicator.Ascending), True, False)
         End If
     End Sub
 

@@ -398,6 +398,10 @@ Public Class UltraGrid
         If cell IsNot Nothing Then
             Return Not cell.Activate()
         End If
+        Dim row As UltraGridRow = TryCast(item, UltraGridRow)
+        If row IsNot Nothing Then
+            Return Not row.Activate()
+        End If
         Return MyBase.ActivateItem(item)
     End Function
 
@@ -405,6 +409,7 @@ Public Class UltraGrid
         Dim gridItem As GridItemBase = TryCast(item, GridItemBase)
         If gridItem IsNot Nothing Then
             Me.InternalSelectItem(gridItem, clearExistingSelection, True)
+            Me.SetPivotItem(gridItem, False)
         End If
     End Sub
 
@@ -675,7 +680,8 @@ Public Class UltraGrid
                     If action = UltraGridAction.NextRowByTab OrElse action = UltraGridAction.PrevRowByTab Then
                         Me.ActivateCellInRow(target, Nothing, If(action = UltraGridAction.NextRowByTab, NavigateType.First, NavigateType.Last))
                     Else
-                        target.Activate()
+                        ' The band's row strategy activates and selects (Shift extends, Ctrl only moves).
+                        CType(target.Band, ISelectionStrategyProvider).SelectionStrategyRow.ProcessKeyBoardItem(target, shiftKeyDown, ctlKeyDown)
                     End If
                 End If
                 Return True

@@ -1488,9 +1488,10 @@ Public Class UltraGridBand
     End Sub
 
     ' Changes the sort of a column. Without add (or with singleSort) the other non-group-by
-    ' sorted columns are dropped.
+    ' sorted columns are dropped. A header click comes here: under SortSingle it sorts by the
+    ' clicked column alone.
     Friend Sub SetSortedColumn(ByVal column As UltraGridColumn, ByVal sortIndicator As SortIndicator, ByVal add As Boolean)
-        Me.SetSortedColumn(column, sortIndicator, add, False)
+        Me.SetSortedColumn(column, sortIndicator, add, Me.HeaderClickActionResolved = HeaderClickAction.SortSingle)
     End Sub
 
     Friend Sub SetSortedColumn(ByVal column As UltraGridColumn, ByVal sortIndicator As SortIndicator, ByVal add As Boolean, ByVal singleSort As Boolean)

@@ -20,6 +20,20 @@ Public Class GridTests
             Me.OnMouseDown(e)
             Me.OnMouseUp(e)
         End Sub
+
+        ' Presses at a, moves to b and releases there (a drop reads the pointer's position).
+        Public Sub Drag(ByVal a As Point, ByVal b As Point)
+            Me.OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, a.X, a.Y, 0))
+            For i As Integer = 1 To 4
+                Me.OnMouseMove(New MouseEventArgs(MouseButtons.Left, 0, a.X + (b.X - a.X) * i \ 4, a.Y + (b.Y - a.Y) * i \ 4, 0))
+            Next
+            Cursor.Position = Me.PointToScreen(b)
+            Me.OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, b.X, b.Y, 0))
+        End Sub
+
+        Public Sub Key(ByVal keyData As Keys)
+            Me.OnKeyDown(New KeyEventArgs(keyData))
+        End Sub
     End Class
 
     Private ReadOnly form As New Form() With {.Size = New Size(600, 300)}
@@ -182,6 +196,214 @@ Public Class GridTests
         Type(Cell(0, "FieldType"), "Number")
         grid.Act(UltraGridAction.ExitEditMode)
         Assert.Equal(4, table.Rows(0)("FieldType"))
+    End Sub
+
+    ' --- Features a host turns on (issue 10) ---
+
+    Private Function HeaderOf(ByVal key As String) As UIElement
+        Return grid.DisplayLayout.UIElement.GetDescendant(GetType(HeaderUIElement), grid.DisplayLayout.Bands(0).Columns(key).Header)
+    End Function
+
+    Private Shared Function Center(ByVal element As UIElement) As Point
+        Return New Point(element.Rect.X + element.Rect.Width \ 2, element.Rect.Y + element.Rect.Height \ 2)
+    End Function
+
+    Private Function Names() As String()
+        Return Enumerable.Range(0, grid.Rows.Count).Where(Function(i) Not grid.Rows(i).HiddenResolved).Select(Function(i) Cell(i, "Name").Text).ToArray()
+    End Function
+
+    ' A click on an item of the open value list window.
+    Private Shared Sub Pick(ByVal text As String)
+        For Each f As Form In Application.OpenForms
+            Dim box As ListBox = If(f.Visible AndAlso f.Controls.Count = 1, TryCast(f.Controls(0), ListBox), Nothing)
+            If box Is Nothing Then Continue For
+            Dim r As Rectangle = box.GetItemRectangle(box.Items.IndexOf(text))
+            MouseUp(box, New Point(r.X + 2, r.Y + 2))
+            Return
+        Next
+        Throw New InvalidOperationException("no list")
+    End Sub
+
+    Private Shared Sub MouseUp(ByVal control As Control, ByVal p As Point)
+        GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0)})
+    End Sub
+
+    ' Runs fill on the modal dialog (form class name) once it shows.
+    Private Shared Sub WhenShown(ByVal name As String, ByVal fill As Action(Of Form))
+        Dim handler As EventHandler = Nothing
+        handler = Sub(s, e)
+                      Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = name)
+                      If f Is Nothing Then Return
+                      RemoveHandler Application.Idle, handler
+                      fill(f)
+                  End Sub
+        AddHandler Application.Idle, handler
+    End Sub
+
+    Private Function FooterTexts() As String()
+        Dim area As UIElement = grid.DisplayLayout.UIElement.GetDescendant(GetType(FixedSummaryAreaUIElement))
+        Dim texts As New List(Of String)
+        Dim walk As Action(Of UIElement) = Nothing
+        walk = Sub(el)
+                   If TypeOf el Is TextUIElement Then texts.Add(DirectCast(el, TextUIElement).Text)
+                   For Each child As UIElement In el.ChildElements
+                       walk(child)
+                   Next
+               End Sub
+        If area IsNot Nothing Then
+            area.VerifyChildElements(True)
+            walk(area)
+        End If
+        Return texts.ToArray()
+    End Function
+
+    <Fact>
+    Public Sub HeaderClickSortsAndAgainReverses()
+        table.Rows.Add(Nothing, "Audit", "Admin", 1)
+        grid.ClickOn(HeaderOf("Name"))
+        Assert.Equal({"Audit", "Read", "Write"}, Names())
+        grid.ClickOn(HeaderOf("Name"))
+        Assert.Equal({"Write", "Read", "Audit"}, Names())
+        grid.ClickOn(HeaderOf("Category"))
+        Assert.Equal({"Audit", "Read", "Write"}, Names())
+    End Sub
+
+    <Fact>
+    Public Sub HeaderDraggedIntoTheGroupByBoxGroupsAndGroupRowsExpandAndCollapse()
+        table.Rows.Add(Nothing, "Audit", "Admin", 1)
+        grid.DisplayLayout.ViewStyleBand = ViewStyleBand.OutlookGroupBy
+        grid.Drag(Center(HeaderOf("Category")), Center(grid.DisplayLayout.UIElement.GetDescendant(GetType(GroupByBoxUIElement))))
+        Dim group As UltraGridGroupByRow = Assert.IsType(Of UltraGridGroupByRow)(grid.Rows(1))
+        Assert.Equal(2, grid.Rows.Count)
+        Assert.Equal({"Read", "Write"}, {group.Rows(0).Cells("Name").Text, group.Rows(1).Cells("Name").Text})
+        Dim indicator As UIElement = grid.DisplayLayout.UIElement.GetDescendant(GetType(UltraWinGrid.ExpansionIndicatorUIElement), group)
+        grid.ClickOn(indicator)
+        Assert.True(group.Expanded)
+        Assert.NotNull(grid.DisplayLayout.UIElement.GetDescendant(GetType(RowUIElement), group.Rows(1)))
+        grid.ClickOn(indicator)
+        Assert.False(group.Expanded)
+        Assert.Null(grid.DisplayLayout.UIElement.GetDescendant(GetType(RowUIElement), group.Rows(1)))
+    End Sub
+
+    <Fact>
+    Public Sub ColumnResizesAndMovesWithTheMouse()
+        Dim name As UltraGridColumn = grid.DisplayLayout.Bands(0).Columns("Name")
+        Dim width As Integer = name.Width
+        Dim r As Rectangle = HeaderOf("Name").Rect
+        grid.Drag(New Point(r.Right - 1, r.Y + r.Height \ 2), New Point(r.Right + 39, r.Y + r.Height \ 2))
+        Assert.Equal(width + 40, name.Width)
+        grid.Drag(Center(HeaderOf("FieldType")), New Point(HeaderOf("Name").Rect.X + 3, r.Y + r.Height \ 2))
+        Assert.True(grid.DisplayLayout.Bands(0).Columns("FieldType").Header.VisiblePosition < name.Header.VisiblePosition)
+    End Sub
+
+    <Fact>
+    Public Sub FilterDropDownHidesTheRowsThatFailAndAllShowsThemAgain()
+        grid.DisplayLayout.Override.AllowRowFiltering = DefaultableBoolean.True
+        Dim button As UIElement = HeaderOf("Name").GetDescendant(GetType(FilterDropDownButtonUIElement))
+        grid.ClickOn(button)
+        Assert.Equal({"(All)", "(Custom)", "(Blanks)", "(NonBlanks)", "Read", "Write"}, ListShown())
+        Pick("Write")
+        Assert.Equal({"Write"}, Names())
+        grid.ClickOn(button)
+        Pick("(All)")
+        Assert.Equal({"Read", "Write"}, Names())
+    End Sub
+
+    <Fact>
+    Public Sub CustomRowFiltersDialogConditionHidesTheRowsThatFail()
+        grid.DisplayLayout.Override.AllowRowFiltering = DefaultableBoolean.True
+        WhenShown("CustomRowFiltersDialog",
+            Sub(f)
+                Dim conditions As UltraGrid = DirectCast(f, CustomRowFiltersDialog).Grid
+                conditions.Rows(0).Cells("Operator").DroppedDown = True
+                Pick("Greater than")
+                conditions.Rows(0).Cells("Operand").Value = "1000"
+                f.AcceptButton.PerformClick()
+            End Sub)
+        grid.ClickOn(HeaderOf("Key").GetDescendant(GetType(FilterDropDownButtonUIElement)))
+        Pick("(Custom)")
+        Assert.Equal({"Write"}, Names())
+        grid.DisplayLayout.Bands(0).ColumnFilters(grid.DisplayLayout.Bands(0).Columns("Key")).ClearFilterConditions()
+        Assert.Equal({"Read", "Write"}, Names())
+    End Sub
+
+    <Fact>
+    Public Sub SummaryDialogAddsSummariesTheFooterShows()
+        grid.DisplayLayout.Override.AllowRowSummaries = AllowRowSummaries.BasedOnDataType
+        Assert.Null(HeaderOf("Name").GetDescendant(GetType(RowSummariesButtonUIElement)))
+        WhenShown("SummaryDialog",
+            Sub(f)
+                For Each box As String In {"sumCheckBox", "maximumCheckBox"}
+                    DirectCast(f.Controls.Find(box, True)(0), CheckBox).Checked = True
+                Next
+                f.AcceptButton.PerformClick()
+            End Sub)
+        grid.ClickOn(HeaderOf("Key").GetDescendant(GetType(RowSummariesButtonUIElement)))
+        Assert.Equal({"Sum = 2001", "Maximum = 1001"}, FooterTexts())
+    End Sub
+
+    <Fact>
+    Public Sub ComboDropsDownItsRowsAndThePickedRowGivesValueAndText()
+        Dim combo As New UltraCombo() With {.Dock = DockStyle.Top, .DataSource = table, .ValueMember = "Key", .DisplayMember = "Name"}
+        form.Controls.Add(combo)
+        combo.ToggleDropdown()
+        Application.DoEvents()
+        Dim list As Control = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.Visible AndAlso f IsNot form).Controls(0)
+        MouseUp(list, Center(combo.DisplayLayout.UIElement.GetDescendant(GetType(RowUIElement), combo.Rows(1))))
+        Assert.False(combo.IsDroppedDown)
+        Assert.Equal(1001, combo.Value)
+        Assert.Equal("Write", combo.Text)
+    End Sub
+
+    <Fact>
+    Public Sub RowsSelectWithTheMouseAndTheKeysAndTabMovesBetweenCells()
+        table.Rows.Add(Nothing, "Audit", "Admin", 1)
+        Dim selector As Func(Of Integer, UIElement) = Function(i) grid.DisplayLayout.UIElement.GetDescendant(GetType(RowSelectorUIElement), grid.Rows(i))
+        grid.ClickOn(selector(0))
+        Assert.Equal({grid.Rows(0)}, grid.Selected.Rows.Cast(Of UltraGridRow)())
+        grid.Key(Keys.Down Or Keys.Shift)
+        grid.Key(Keys.Down Or Keys.Shift)
+        Assert.Same(grid.Rows(2), grid.ActiveRow)
+        Assert.Equal(3, grid.Selected.Rows.Count)
+        grid.Key(Keys.Up)
+        Assert.Equal({grid.Rows(1)}, grid.Selected.Rows.Cast(Of UltraGridRow)())
+        Cell(1, "Name").Activate()
+        grid.Key(Keys.Tab)
+        Assert.Equal("Category", grid.ActiveCell.Column.Key)
+        grid.Key(Keys.Tab Or Keys.Shift)
+        Assert.Equal("Name", grid.ActiveCell.Column.Key)
+    End Sub
+
+    ' --- Rules the features rest on ---
+
+    <Theory>
+    <InlineData(FilterComparisionOperator.Equals, "5", "Write")>
+    <InlineData(FilterComparisionOperator.NotEquals, "5", "Read,Open")>
+    <InlineData(FilterComparisionOperator.LessThan, "5", "Read,Open")>
+    <InlineData(FilterComparisionOperator.GreaterThanOrEqualTo, "3", "Read,Write")>
+    <InlineData(FilterComparisionOperator.Like, "w*", "Write")>
+    <InlineData(FilterComparisionOperator.Match, "^R", "Read")>
+    Public Sub FilterConditionComparesTheCellWithTheOperand(ByVal op As FilterComparisionOperator, ByVal operand As String, ByVal shown As String)
+        table.Rows.Add(Nothing, "Open", "Files", DBNull.Value)
+        Dim band As UltraGridBand = grid.DisplayLayout.Bands(0)
+        band.Columns("FieldType").ValueList = Nothing
+        Dim key As String = If(op = FilterComparisionOperator.Like OrElse op = FilterComparisionOperator.Match, "Name", "FieldType")
+        band.ColumnFilters(band.Columns(key)).FilterConditions.Add(op, operand)
+        Assert.Equal(shown.Split(","c), Names())
+    End Sub
+
+    <Theory>
+    <InlineData(SummaryType.Sum, "Sum = 8")>
+    <InlineData(SummaryType.Average, "Average = 4")>
+    <InlineData(SummaryType.Minimum, "Minimum = 3")>
+    <InlineData(SummaryType.Maximum, "Maximum = 5")>
+    <InlineData(SummaryType.Count, "Count = 2")>
+    Public Sub SummaryLeavesNullCellsOut(ByVal type As SummaryType, ByVal text As String)
+        table.Rows.Add(Nothing, "Open", "Files", DBNull.Value)
+        Dim band As UltraGridBand = grid.DisplayLayout.Bands(0)
+        band.Columns("FieldType").ValueList = Nothing
+        band.Summaries.Add(type, Nothing, band.Columns("FieldType"), SummaryPosition.UseSummaryPositionColumn, band.Columns("FieldType"))
+        Assert.Equal({text}, FooterTexts())
     End Sub
 
 End Class

@@ -14,7 +14,7 @@ using Xunit;
 public partial class SecureMeTests
 {
     // Nothing listens on port 1, so every data call fails at once with a SqlException.
-    private const string NoServer = "Server=127.0.0.1,1;Database=none;User Id=sa;Password=none;Connect Timeout=2";
+    private const string NoServer = "Server=localhost,1;Database=none;User Id=sa;Password=none;Connect Timeout=2";
 
     [Fact]
     public void NewComponent_BecomesTheInstanceTheComponentReaches()

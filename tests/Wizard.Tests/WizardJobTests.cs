@@ -168,10 +168,10 @@ public class WizardJobTests
         Action<Form> fill = f =>
         {
             var boxes = Controls(f).OfType<TextBox>().ToList();
-            boxes[0].Text = "127.0.0.1,1"; boxes[1].Text = "app"; boxes[2].Text = "sa"; boxes[3].Text = "pw";
+            boxes[0].Text = "localhost,1"; boxes[1].Text = "app"; boxes[2].Text = "sa"; boxes[3].Text = "pw";
         };
         Assert.Equal(new[] { "frmSqlConnectionStringDialog" }, Answering(() => Click(w, "btnBuildConnectionString"), fill, "OK"));
-        Assert.Equal("Data Source=127.0.0.1,1;Initial Catalog=app;Integrated Security=False;User ID=sa;Password=pw", Get<TextBox>(w, "txtConnectionString").Text);
+        Assert.Equal("Data Source=localhost,1;Initial Catalog=app;Integrated Security=False;User ID=sa;Password=pw", Get<TextBox>(w, "txtConnectionString").Text);
         Type(w, "txtConnectionString", Get<TextBox>(w, "txtConnectionString").Text + ";Connect Timeout=2");
         Assert.Equal(new[] { Texts.GetString("errConnection") }, Answering(() => Click(w, "btnTestConnection"), "OK"));
         w.Close();

@@ -1,4 +1,4 @@
--- Creates the stored procedures of the SecureMe data layer. The script runs as one command, so each
+-- Creates the stored procedures of the security data layer. The script runs as one command, so each
 -- procedure is dropped if present and created again through EXEC, and the script can run again.
 -- The readers take columns by position and cast them without null checks, so rows come back with
 -- ISNULL values (a user's LockoutStart reads as 1900-01-01 when none is set).

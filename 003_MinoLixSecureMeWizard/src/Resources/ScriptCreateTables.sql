@@ -1,4 +1,4 @@
--- Creates the five SecureMe security tables. A table that already exists is left as it is, so the
+-- Creates the five security tables. A table that already exists is left as it is, so the
 -- script can run again on the same database. Column order follows what the data layer reads.
 -- The component writes NULL log texts (e.g. an empty source), so only the log's type and dates are required.
 IF OBJECT_ID('SecurityLog', 'U') IS NULL
