@@ -24,21 +24,9 @@ Public Class BandsCollection
         End Get
     End Property
 
-    Public ReadOnly Property Layout() As UltraGridLayout
-        Get
-            Return Me.layoutValue
-        End Get
-    End Property
-
     Default Public ReadOnly Property Item(ByVal index As Integer) As UltraGridBand
         Get
             Return CType(Me.GetItem(index), UltraGridBand)
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal key As String) As UltraGridBand
-        Get
-            Return CType(Me.GetItem(key), UltraGridBand)
         End Get
     End Property
 
@@ -119,12 +107,6 @@ Public Class ColumnsCollection
     Public Overrides ReadOnly Property IsReadOnly() As Boolean
         Get
             Return False
-        End Get
-    End Property
-
-    Public ReadOnly Property Band() As UltraGridBand
-        Get
-            Return Me.bandValue
         End Get
     End Property
 
@@ -222,12 +204,6 @@ Public Class LayoutsCollection
     Public Overrides ReadOnly Property IsReadOnly() As Boolean
         Get
             Return False
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal index As Integer) As UltraGridLayout
-        Get
-            Return CType(Me.GetItem(index), UltraGridLayout)
         End Get
     End Property
 

@@ -5,7 +5,7 @@ Friend Class ColumnEditorDialog
     Inherits Form
 
     Private columns As ColumnsCollection
-    Private WithEvents columnList As New CheckedListBox()
+    Private columnList As New CheckedListBox()
     Private WithEvents okButton As New Button()
     Private cancelButtonValue As New Button()
 

@@ -32,17 +32,8 @@ Public Class ColumnFiltersCollection
         End Get
     End Property
 
-    Private bandValue As UltraGridBand
-
     Friend Sub New(ByVal band As UltraGridBand)
-        Me.bandValue = band
     End Sub
-
-    Public ReadOnly Property Band() As UltraGridBand
-        Get
-            Return Me.bandValue
-        End Get
-    End Property
 
     Protected Overrides ReadOnly Property InitialCapacity() As Integer
         Get

@@ -97,21 +97,4 @@ Public Class ComboKeyActionMappings
         Next
         Return False
     End Function
-
-    Protected Overrides Function CreateActionStateMappingsCollection() As KeyActionMappingsBase.ActionStateMappingsCollection
-        Dim mappings As KeyActionMappingsBase.ActionStateMapping() = New KeyActionMappingsBase.ActionStateMapping() _
-        {
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.Dropdown, UltraComboState.DroppedDown, 0),
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.CloseDropdown, 0, UltraComboState.DroppedDown),
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.ToggleDropdown, 0, 0),
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.NextRow, 0, 0),
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.PrevRow, 0, 0),
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.FirstRow, 0, 0),
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.LastRow, 0, 0),
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.PageDown, 0, 0),
-            New KeyActionMappingsBase.ActionStateMapping(UltraComboAction.PageUp, 0, 0)
-        }
-
-        Return New KeyActionMappingsBase.ActionStateMappingsCollection(mappings)
-    End Function
 End Class

@@ -18,12 +18,6 @@ Public Class DataAreaUIElement
         Me.gridLayout = parent.Layout
     End Sub
 
-    Public ReadOnly Property Layout() As UltraGridLayout
-        Get
-            Return Me.gridLayout
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property BorderStyle() As UIElementBorderStyle
         Get
             Return UIElementBorderStyle.None

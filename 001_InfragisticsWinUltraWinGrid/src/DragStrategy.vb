@@ -35,8 +35,6 @@ Friend Class DragStrategyColumn
     Inherits DragStrategy
 
     Private bandValue As UltraGridBand
-    Private gridValue As UltraGrid
-    Private selection As Selected
     Private isDraggingGroupByButtonValue As Boolean
     Private draggedHeader As ColumnHeader = Nothing
     Private draggedGroupValue As UltraGridGroup = Nothing
@@ -47,16 +45,8 @@ Friend Class DragStrategyColumn
 
     Friend Sub New(ByVal band As UltraGridBand, ByVal grid As UltraGrid, ByVal selection As Selected, ByVal isDraggingGroupByButton As Boolean)
         Me.bandValue = band
-        Me.gridValue = grid
-        Me.selection = selection
         Me.isDraggingGroupByButtonValue = isDraggingGroupByButton
     End Sub
-
-    Friend ReadOnly Property Band() As UltraGridBand
-        Get
-            Return Me.bandValue
-        End Get
-    End Property
 
     Friend ReadOnly Property IsDraggingGroupByButton() As Boolean
         Get
@@ -71,17 +61,6 @@ Friend Class DragStrategyColumn
         Set(ByVal value As UltraGridGroup)
             Me.draggedGroupValue = value
         End Set
-    End Property
-
-    ' The headers being dragged: the selected columns, else the header the drag began on.
-    Friend ReadOnly Property Headers() As ColumnHeader()
-        Get
-            If Me.selection IsNot Nothing AndAlso Me.selection.Columns.Count > 0 Then
-                Return ToColumnHeaderArray(Me.selection.Columns.All)
-            End If
-            If Me.draggedHeader Is Nothing Then Return New ColumnHeader() {}
-            Return New ColumnHeader() {Me.draggedHeader}
-        End Get
     End Property
 
     ' Starts the drag on the header; it must belong to the strategy's band and be draggable.

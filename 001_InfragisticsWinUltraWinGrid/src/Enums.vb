@@ -111,7 +111,6 @@ Public Enum VisibleRelation
     First = 0
     Last = 1
     [Next] = 2
-    Previous = 3
 End Enum
 
 #End Region ' Cells and columns
@@ -182,10 +181,9 @@ Public Enum RowSizingArea
     RowSelectorsOnly = 1
 End Enum
 
-' Cancel reverts the row's edits when BeforeRowUpdate is cancelled; RetainData keeps them.
+' Cancel reverts the row's edits when BeforeRowUpdate is cancelled.
 Public Enum RowUpdateCancelAction
     Cancel = 0
-    RetainData = 1
 End Enum
 
 Public Enum ShowExpansionIndicator

@@ -2,17 +2,8 @@
 Public Class ColScrollRegionEventArgs
     Inherits EventArgs
 
-    Private _colScrollRegion As ColScrollRegion
-
     Public Sub New(ByVal colScrollRegion As ColScrollRegion)
-        Me._colScrollRegion = colScrollRegion
     End Sub
-
-    Public ReadOnly Property ColScrollRegion() As ColScrollRegion
-        Get
-            Return Me._colScrollRegion
-        End Get
-    End Property
 End Class
 #End Region ' ColScrollRegionEventArgs
 
@@ -20,17 +11,8 @@ End Class
 Public Class RowScrollRegionEventArgs
     Inherits EventArgs
 
-    Private _rowScrollRegion As RowScrollRegion
-
     Public Sub New(ByVal rowScrollRegion As RowScrollRegion)
-        Me._rowScrollRegion = rowScrollRegion
     End Sub
-
-    Public ReadOnly Property RowScrollRegion() As RowScrollRegion
-        Get
-            Return Me._rowScrollRegion
-        End Get
-    End Property
 End Class
 #End Region ' RowScrollRegionEventArgs
 
@@ -38,18 +20,8 @@ End Class
 Public Class RowSelectedEventArgs
     Inherits EventArgs
 
-    Private _row As UltraGridRow
-
-    ' row is Nothing when the selection was cleared.
     Public Sub New(ByVal row As UltraGridRow)
-        Me._row = row
     End Sub
-
-    Public ReadOnly Property Row() As UltraGridRow
-        Get
-            Return Me._row
-        End Get
-    End Property
 End Class
 #End Region ' RowSelectedEventArgs
 

@@ -33,14 +33,11 @@ Public Class CaptionAreaUIElement
     End Sub
 
     Protected Overrides Sub PositionChildElements()
-        Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(Me.childElementsCollection, GetType(TextUIElement), True), TextUIElement)
+        Dim oldElements As UIElementsCollection = Me.childElementsCollection
         Me.childElementsCollection = Nothing
-        Dim caption As String = CType(Me.gridLayout.Grid, Control).Text
-        If text Is Nothing Then text = New TextUIElement(Me, caption) Else text.Text = caption
+        Dim text As TextUIElement = AddTextElement(Me, oldElements, CType(Me.gridLayout.Grid, Control).Text, Me.RectInsideBorders)
         text.TextHAlign = HAlign.Center
         text.TextVAlign = VAlign.Middle
-        text.Rect = Me.RectInsideBorders
-        Me.ChildElements.Add(text)
     End Sub
 
 End Class
@@ -90,10 +87,7 @@ Public Class AddNewBoxUIElement
         Dim prompt As String = box.Prompt
         If prompt.Length > 0 Then
             Dim promptSize As Size = box.PromptSize
-            Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(TextUIElement), True), TextUIElement)
-            If text Is Nothing Then text = New TextUIElement(Me, prompt) Else text.Text = prompt
-            text.Rect = New Rectangle(x, y, promptSize.Width + 2, promptSize.Height)
-            Me.ChildElements.Add(text)
+            AddTextElement(Me, oldElements, prompt, New Rectangle(x, y, promptSize.Width + 2, promptSize.Height))
             If box.Style = AddNewBoxStyle.Compact Then
                 x += promptSize.Width + 2 + spacing
             Else
@@ -136,14 +130,11 @@ Public Class AddNewBoxUIElement
         End Property
 
         Protected Overrides Sub PositionChildElements()
-            Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(Me.childElementsCollection, GetType(TextUIElement), True), TextUIElement)
+            Dim oldElements As UIElementsCollection = Me.childElementsCollection
             Me.childElementsCollection = Nothing
-            Dim caption As String = Me.Band.AddButtonCaptionResolved
-            If text Is Nothing Then text = New TextUIElement(Me, caption) Else text.Text = caption
+            Dim text As TextUIElement = AddTextElement(Me, oldElements, Me.Band.AddButtonCaptionResolved, Me.RectInsideBorders)
             text.TextHAlign = HAlign.Center
             text.TextVAlign = VAlign.Middle
-            text.Rect = Me.RectInsideBorders
-            Me.ChildElements.Add(text)
         End Sub
 
         Protected Overrides Sub OnClick()
@@ -294,12 +285,9 @@ Public Class GroupByButtonUIElement
             area.Width = sortRect.Left - area.Left
         End If
 
-        Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(TextUIElement), True), TextUIElement)
-        If text Is Nothing Then text = New TextUIElement(Me, Me.buttonDef.Caption) Else text.Text = Me.buttonDef.Caption
+        Dim text As TextUIElement = AddTextElement(Me, oldElements, Me.buttonDef.Caption, area)
         text.TextHAlign = HAlign.Center
         text.TextVAlign = VAlign.Middle
-        text.Rect = area
-        Me.ChildElements.Add(text)
 
         If oldElements IsNot Nothing Then oldElements.Clear()
     End Sub

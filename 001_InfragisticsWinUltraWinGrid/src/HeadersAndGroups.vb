@@ -87,18 +87,8 @@ End Class
 Public Class GroupsCollection
     Inherits KeyedSubObjectsCollectionBase
 
-    Private bandValue As UltraGridBand
-    Private lastInternalID As Integer = 0
-
-    Friend Sub New(ByVal band As UltraGridBand)
-        Me.bandValue = band
+    Friend Sub New()
     End Sub
-
-    Public ReadOnly Property Band() As UltraGridBand
-        Get
-            Return Me.bandValue
-        End Get
-    End Property
 
     Protected Overrides ReadOnly Property InitialCapacity() As Integer
         Get
@@ -117,15 +107,6 @@ Public Class GroupsCollection
             Return CType(Me.GetItem(index), UltraGridGroup)
         End Get
     End Property
-
-    Friend Overloads Sub InternalAdd(ByVal group As UltraGridGroup)
-        Me.lastInternalID = Math.Max(Me.lastInternalID, group.InternalID)
-        If group.InternalID = 0 Then
-            Me.lastInternalID += 1
-            group.InternalID = Me.lastInternalID
-        End If
-        MyBase.InternalAdd(group)
-    End Sub
 
     Friend Function GetGroupFromInternalID(ByVal id As Integer) As UltraGridGroup
         For i As Integer = 0 To Me.Count - 1

@@ -111,12 +111,7 @@ Friend Class GroupByRowUIElement
         preRowArea.Rect = New Rectangle(area.Left, area.Top, indicatorWidth, area.Height)
         Me.ChildElements.Add(preRowArea)
 
-        Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(TextUIElement), True), TextUIElement)
-        Dim description As String = Me.Row.Description
-        If text Is Nothing Then text = New TextUIElement(Me, description) Else text.Text = description
-        text.TextVAlign = VAlign.Middle
-        text.Rect = New Rectangle(area.Left + indicatorWidth, area.Top, Math.Max(0, area.Width - indicatorWidth), area.Height)
-        Me.ChildElements.Add(text)
+        AddTextElement(Me, oldElements, Me.Row.Description, New Rectangle(area.Left + indicatorWidth, area.Top, Math.Max(0, area.Width - indicatorWidth), area.Height)).TextVAlign = VAlign.Middle
 
         If oldElements IsNot Nothing Then oldElements.Clear()
     End Sub
@@ -368,12 +363,9 @@ Public Class CardCaptionUIElement
     End Sub
 
     Protected Overrides Sub PositionChildElements()
-        Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(Me.childElementsCollection, GetType(TextUIElement), True), TextUIElement)
+        Dim oldElements As UIElementsCollection = Me.childElementsCollection
         Me.childElementsCollection = Nothing
-        Dim caption As String = Me.Row.CardCaption
-        If text Is Nothing Then text = New TextUIElement(Me, caption) Else text.Text = caption
-        text.Rect = Me.RectInsideBorders
-        Me.ChildElements.Add(text)
+        AddTextElement(Me, oldElements, Me.Row.CardCaption, Me.RectInsideBorders)
     End Sub
 
 End Class
@@ -596,13 +588,11 @@ Public Class FixedSummaryLineUIElement
         End Property
 
         Protected Overrides Sub PositionChildElements()
-            Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(Me.childElementsCollection, GetType(TextUIElement), True), TextUIElement)
+            Dim oldElements As UIElementsCollection = Me.childElementsCollection
             Me.childElementsCollection = Nothing
-            If text Is Nothing Then text = New TextUIElement(Me, Me.textValue) Else text.Text = Me.textValue
+            Dim text As TextUIElement = AddTextElement(Me, oldElements, Me.textValue, Me.RectInsideBorders)
             text.TextHAlign = HAlign.Right
             text.TextVAlign = VAlign.Middle
-            text.Rect = Me.RectInsideBorders
-            Me.ChildElements.Add(text)
         End Sub
 
     End Class
@@ -637,11 +627,7 @@ Public Class FreeFormSummaryAreaUIElement
             Dim lineHeight As Integer = summaryValues.LineHeight
             Dim y As Integer = Me.RectInsideBorders.Top
             For Each summary As SummarySettings In summaryValues.GetFreeFormSummaries()
-                Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(TextUIElement), True), TextUIElement)
-                Dim summaryText As String = summaryValues.GetSummaryText(summary)
-                If text Is Nothing Then text = New TextUIElement(Me, summaryText) Else text.Text = summaryText
-                text.Rect = New Rectangle(Me.RectInsideBorders.Left, y, Me.RectInsideBorders.Width, lineHeight)
-                Me.ChildElements.Add(text)
+                AddTextElement(Me, oldElements, summaryValues.GetSummaryText(summary), New Rectangle(Me.RectInsideBorders.Left, y, Me.RectInsideBorders.Width, lineHeight))
                 y += lineHeight
             Next
         End If
@@ -679,7 +665,7 @@ Public Class SummaryFooterCaptionUIElement
 
     ' "Grand Summaries" under the top level rows, "Summaries for ..." under a parent row.
     Protected Overrides Sub PositionChildElements()
-        Dim text As TextUIElement = CType(UIElement.ExtractExistingElement(Me.childElementsCollection, GetType(TextUIElement), True), TextUIElement)
+        Dim oldElements As UIElementsCollection = Me.childElementsCollection
         Me.childElementsCollection = Nothing
 
         Dim parentRow As UltraGridRow = Me.Rows.ParentRow
@@ -691,10 +677,20 @@ Public Class SummaryFooterCaptionUIElement
         Else
             caption = "Summaries for " & Me.Rows.Band.Header.Caption
         End If
-
-        If text Is Nothing Then text = New TextUIElement(Me, caption) Else text.Text = caption
-        text.Rect = Me.RectInsideBorders
-        Me.ChildElements.Add(text)
+        AddTextElement(Me, oldElements, caption, Me.RectInsideBorders)
     End Sub
 
 End Class
+
+' The text element taken from oldElements (or a new one) showing text in rect, added to parent.
+Friend Module TextElements
+
+    Friend Function AddTextElement(ByVal parent As UIElement, ByVal oldElements As UIElementsCollection, ByVal text As String, ByVal rect As Rectangle) As TextUIElement
+        Dim element As TextUIElement = CType(UIElement.ExtractExistingElement(oldElements, GetType(TextUIElement), True), TextUIElement)
+        If element Is Nothing Then element = New TextUIElement(parent, text) Else element.Text = text
+        element.Rect = rect
+        parent.ChildElements.Add(element)
+        Return element
+    End Function
+
+End Module

@@ -68,14 +68,6 @@ Public MustInherit Class ScrollRegionsCollectionBase
         MyBase.InternalInsert(Math.Max(0, Math.Min(index, Me.Count)), region)
     End Sub
 
-    Friend Overloads Sub InternalRemove(ByVal region As ScrollRegionBase)
-        MyBase.InternalRemove(region)
-    End Sub
-
-    Friend Overloads Sub InternalClear()
-        MyBase.InternalClear()
-    End Sub
-
     Friend Function AreScrollbarsVisible(ByVal assumeOtherScrollbarsVisible As Boolean) As Boolean
         For i As Integer = 0 To Me.Count - 1
             Dim region As ScrollRegionBase = CType(Me.GetItem(i), ScrollRegionBase)

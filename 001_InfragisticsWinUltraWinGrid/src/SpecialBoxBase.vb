@@ -55,12 +55,6 @@ Public MustInherit Class SpecialBoxBase
         End Get
     End Property
 
-    ' Sets the layout of a deserialized box and ties its appearance to the layout's.
-    Friend Sub InitLayout(ByVal layout As UltraGridLayout)
-        Me.layoutValue = layout
-        Me.OnInitLayout()
-    End Sub
-
     Friend Overridable Sub OnInitLayout()
         If Me.appearanceHolder IsNot Nothing AndAlso Me.layoutValue IsNot Nothing Then
             Me.appearanceHolder.Collection = Me.layoutValue.Appearances
@@ -110,28 +104,6 @@ Public MustInherit Class SpecialBoxBase
     Public Sub ResetPrompt()
         Me.Prompt = Nothing
     End Sub
-
-    Public Property Appearance() As AppearanceBase
-        Get
-            If Me.appearanceHolder Is Nothing Then
-                Me.appearanceHolder = New AppearanceHolder()
-                AddHandler Me.appearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
-            End If
-            If Me.layoutValue IsNot Nothing Then Me.appearanceHolder.Collection = Me.layoutValue.Appearances
-            Return Me.appearanceHolder.Appearance
-        End Get
-        Set(ByVal value As AppearanceBase)
-            If Me.appearanceHolder Is Nothing OrElse Not Me.appearanceHolder.HasAppearance OrElse Me.appearanceHolder.Appearance IsNot value Then
-                If Me.appearanceHolder Is Nothing Then
-                    Me.appearanceHolder = New AppearanceHolder()
-                    AddHandler Me.appearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
-                End If
-                If Me.layoutValue IsNot Nothing Then Me.appearanceHolder.Collection = Me.layoutValue.Appearances
-                Me.appearanceHolder.Appearance = value
-                Me.NotifyPropChange(PropertyIds.Appearance)
-            End If
-        End Set
-    End Property
 
     <Browsable(False)> _
     Public ReadOnly Property HasAppearance() As Boolean

@@ -8,27 +8,17 @@ Imports Infragistics.Win
 Public Class SummarySettings
     Inherits SubObjectBase
 
-    Private bandValue As UltraGridBand
     Private summaryTypeValue As SummaryType
-    Private calculatorValue As ICustomSummaryCalculator
     Private sourceColumnValue As UltraGridColumn
     Private positionValue As SummaryPosition
     Private positionColumnValue As UltraGridColumn
 
-    Friend Sub New(ByVal band As UltraGridBand, ByVal summaryType As SummaryType, ByVal calculator As ICustomSummaryCalculator, ByVal sourceColumn As UltraGridColumn, ByVal position As SummaryPosition, ByVal positionColumn As UltraGridColumn)
-        Me.bandValue = band
+    Friend Sub New(ByVal summaryType As SummaryType, ByVal sourceColumn As UltraGridColumn, ByVal position As SummaryPosition, ByVal positionColumn As UltraGridColumn)
         Me.summaryTypeValue = summaryType
-        Me.calculatorValue = calculator
         Me.sourceColumnValue = sourceColumn
         Me.positionValue = position
         Me.positionColumnValue = positionColumn
     End Sub
-
-    Public ReadOnly Property Band() As UltraGridBand
-        Get
-            Return Me.bandValue
-        End Get
-    End Property
 
     Public ReadOnly Property SummaryType() As SummaryType
         Get
@@ -36,21 +26,9 @@ Public Class SummarySettings
         End Get
     End Property
 
-    Public ReadOnly Property CustomSummaryCalculator() As ICustomSummaryCalculator
-        Get
-            Return Me.calculatorValue
-        End Get
-    End Property
-
     Public ReadOnly Property SourceColumn() As UltraGridColumn
         Get
             Return Me.sourceColumnValue
-        End Get
-    End Property
-
-    Public ReadOnly Property SummaryPosition() As SummaryPosition
-        Get
-            Return Me.positionValue
         End Get
     End Property
 
@@ -156,7 +134,7 @@ Public Class SummarySettingsCollection
     End Property
 
     Public Function Add(ByVal summaryType As SummaryType, ByVal calculator As ICustomSummaryCalculator, ByVal sourceColumn As UltraGridColumn, ByVal position As SummaryPosition, ByVal positionColumn As UltraGridColumn) As SummarySettings
-        Dim summary As New SummarySettings(Me.bandValue, summaryType, calculator, sourceColumn, position, positionColumn)
+        Dim summary As New SummarySettings(summaryType, sourceColumn, position, positionColumn)
         MyBase.InternalAdd(summary)
         Me.OnSummariesChanged()
         Return summary

@@ -19,7 +19,6 @@ Public MustInherit Class UltraDropDownBase
     Private popupHost As Control = Nothing
     Private popupHostParent As Control = Nothing
     Private selectedIndexValue As Integer = -1
-    Private dropDownWidthValue As Integer = -1
 
     ' The row the combo shows as selected.
     Protected currentActiveRow As UltraGridRow = Nothing
@@ -187,17 +186,6 @@ Public MustInherit Class UltraDropDownBase
         End Get
     End Property
 
-    ' Width of the drop-down; -1 takes the width it is dropped down for.
-    <DefaultValue(-1)> _
-    Public Property DropDownWidth() As Integer
-        Get
-            Return Me.dropDownWidthValue
-        End Get
-        Set(ByVal value As Integer)
-            Me.dropDownWidthValue = value
-        End Set
-    End Property
-
     ' Shows the rows in a window below the given screen rectangle.
     Private Sub DropDownList(ByVal rect As Rectangle, ByVal selectedIndex As Integer)
         If Me.IsDroppedDown OrElse Me.FireBeforeDropDown() Then
@@ -227,7 +215,7 @@ Public MustInherit Class UltraDropDownBase
         End If
         Dim headerHeight As Integer = If(Me.DisplayLayout.Bands.Count > 0, Me.DisplayLayout.Bands(0).GetTotalHeaderHeight, 0)
         Dim visibleRows As Integer = Math.Max(1, Math.Min(MAX_DROPDOWN_ROWS, Me.Rows.Count))
-        Dim width As Integer = If(Me.dropDownWidthValue > 0, Me.dropDownWidthValue, Math.Max(rect.Width, Me.DisplayLayout.GetOverallExtent(Nothing) + SystemInformation.VerticalScrollBarWidth + 4))
+        Dim width As Integer = Math.Max(rect.Width, Me.DisplayLayout.GetOverallExtent(Nothing) + SystemInformation.VerticalScrollBarWidth + 4)
         Dim height As Integer = headerHeight + visibleRows * rowHeight + 4
 
         Dim area As Rectangle = Screen.FromRectangle(rect).WorkingArea
@@ -472,38 +460,19 @@ Friend Class ComboDropDownControl
 End Class
 
 ''' <summary>
-''' Counts which combo events are being raised, so that an event is not raised from within
-''' its own handlers.
+''' The combo's events in progress; an event fires only while the combo lives.
 ''' </summary>
 Public Class ComboEventManager
+    Inherits InProgressEvents(Of ComboEventIds)
 
     Private combo As UltraCombo
-    Private inProgressCounts As New Dictionary(Of ComboEventIds, Integer)()
 
     Friend Sub New(ByVal combo As UltraCombo)
         Me.combo = combo
     End Sub
 
-    Friend Function InProgress(ByVal id As ComboEventIds) As Boolean
-        Dim count As Integer = 0
-        Return Me.inProgressCounts.TryGetValue(id, count) AndAlso count > 0
-    End Function
-
     Friend Function CanFireEvent(ByVal id As ComboEventIds) As Boolean
         Return Not Me.InProgress(id) AndAlso Not Me.combo.IsDisposed
     End Function
-
-    Friend Sub IncrementInProgress(ByVal id As ComboEventIds)
-        Dim count As Integer = 0
-        Me.inProgressCounts.TryGetValue(id, count)
-        Me.inProgressCounts(id) = count + 1
-    End Sub
-
-    Friend Sub DecrementInProgress(ByVal id As ComboEventIds)
-        Dim count As Integer = 0
-        If Me.inProgressCounts.TryGetValue(id, count) AndAlso count > 0 Then
-            Me.inProgressCounts(id) = count - 1
-        End If
-    End Sub
 
 End Class

@@ -13,7 +13,7 @@ Public Class UltraGrid
 
 #Region "Member Variables"
 
-    Private eventManagerValue As GridEventManager = Nothing
+    Private eventManagerValue As InProgressEvents(Of GridEventIds) = Nothing
     Private keyActionMappingsValue As GridKeyActionMappings = Nothing
     Private selectedValue As Selected = Nothing
     Private layoutsValue As LayoutsCollection = Nothing
@@ -78,10 +78,10 @@ Public Class UltraGrid
         End Get
     End Property
 
-    Friend ReadOnly Property EventManager() As GridEventManager
+    Friend ReadOnly Property EventManager() As InProgressEvents(Of GridEventIds)
         Get
             If Me.eventManagerValue Is Nothing Then
-                Me.eventManagerValue = New GridEventManager(Me)
+                Me.eventManagerValue = New InProgressEvents(Of GridEventIds)()
             End If
             Return Me.eventManagerValue
         End Get
@@ -163,7 +163,7 @@ Public Class UltraGrid
     Friend ReadOnly Property PrintManager() As PrintManager
         Get
             If Me.printManagerValue Is Nothing Then
-                Me.printManagerValue = New PrintManager(Me)
+                Me.printManagerValue = New PrintManager()
             End If
             Return Me.printManagerValue
         End Get
@@ -874,30 +874,25 @@ Public Class UltraGrid
 End Class
 
 ''' <summary>
-''' Counts which grid events are being raised, so that an event is not raised from within
-''' its own handlers.
+''' Counts which events (of the grid or the combo) are being raised, so that an event is not
+''' raised from within its own handlers.
 ''' </summary>
-Friend Class GridEventManager
+Public Class InProgressEvents(Of TEventId)
 
-    Private grid As UltraGrid
-    Private inProgressCounts As New Dictionary(Of GridEventIds, Integer)()
+    Private inProgressCounts As New Dictionary(Of TEventId, Integer)()
 
-    Friend Sub New(ByVal grid As UltraGrid)
-        Me.grid = grid
-    End Sub
-
-    Friend Function InProgress(ByVal id As GridEventIds) As Boolean
+    Friend Function InProgress(ByVal id As TEventId) As Boolean
         Dim count As Integer = 0
         Return Me.inProgressCounts.TryGetValue(id, count) AndAlso count > 0
     End Function
 
-    Friend Sub IncrementInProgress(ByVal id As GridEventIds)
+    Friend Sub IncrementInProgress(ByVal id As TEventId)
         Dim count As Integer = 0
         Me.inProgressCounts.TryGetValue(id, count)
         Me.inProgressCounts(id) = count + 1
     End Sub
 
-    Friend Sub DecrementInProgress(ByVal id As GridEventIds)
+    Friend Sub DecrementInProgress(ByVal id As TEventId)
         Dim count As Integer = 0
         If Me.inProgressCounts.TryGetValue(id, count) AndAlso count > 0 Then
             Me.inProgressCounts(id) = count - 1
@@ -910,12 +905,6 @@ End Class
 ''' Printing state of a grid. The grid is not printed here, so no page is ever current.
 ''' </summary>
 Friend Class PrintManager
-
-    Private grid As UltraGrid
-
-    Friend Sub New(ByVal grid As UltraGrid)
-        Me.grid = grid
-    End Sub
 
     Friend ReadOnly Property CurrentPrintingPage() As Point
         Get

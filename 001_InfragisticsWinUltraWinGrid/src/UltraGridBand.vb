@@ -333,7 +333,7 @@ Public Class UltraGridBand
     Public ReadOnly Property Groups() As GroupsCollection
         Get
             If Me._groups Is Nothing Then
-                Me._groups = New GroupsCollection(Me)
+                Me._groups = New GroupsCollection()
             End If
             Return Me._groups
         End Get

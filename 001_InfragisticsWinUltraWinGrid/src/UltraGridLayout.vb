@@ -16,7 +16,6 @@ Public Class UltraGridLayout
     Private bandsValue As BandsCollection = Nothing
     Private bandsSerializerValue As BandsSerializer = Nothing
     Private overrideValue As UltraGridOverride = Nothing
-    Private appearanceValue As Appearance = Nothing
     Private captionAppearanceValue As Appearance = Nothing
     Private appearancesValue As AppearancesCollection = Nothing
     Private valueListsValue As ValueListsCollection = Nothing
@@ -947,27 +946,14 @@ Public Class UltraGridLayout
         End Get
     End Property
 
-    Public ReadOnly Property Appearance() As AppearanceBase
-        Get
-            If Me.appearanceValue Is Nothing Then
-                Me.appearanceValue = New Appearance()
-                AddHandler Me.appearanceValue.SubObjectPropChanged, Me.SubObjectPropChangeHandler
-            End If
-            Return Me.appearanceValue
-        End Get
-    End Property
-
     Friend Sub MergeOverrideAppearances(ByRef appData As AppearanceData, ByRef context As ResolveAppearanceContext, ByVal index As UltraGridOverride.OverrideAppearanceIndex)
         If Me.overrideValue IsNot Nothing Then
             Me.overrideValue.MergeAppearance(index, appData, context.UnresolvedProps)
         End If
     End Sub
 
-    ' The layout's own appearance, then the built-in look of the grid's parts.
+    ' The built-in look of the grid's parts.
     Friend Sub ResolveAppearance(ByRef appData As AppearanceData, ByRef context As ResolveAppearanceContext)
-        If Me.appearanceValue IsNot Nothing Then
-            Me.appearanceValue.MergeData(appData, context.UnresolvedProps)
-        End If
         If context.UnresolvedProps = AppearancePropFlags.None Then
             Return
         End If

@@ -12,8 +12,8 @@ namespace ADOX
 {
     public enum DataTypeEnum { adInteger = 3, adDate = 7, adBoolean = 11, adVarWChar = 202 }
     public enum KeyTypeEnum { adKeyPrimary = 1, adKeyForeign = 2, adKeyUnique = 3 }
-    [Flags] public enum ColumnAttributesEnum { adColFixed = 1, adColNullable = 2 }
-    public enum AllowNullsEnum { adIndexNullsAllow = 0, adIndexNullsDisallow = 1, adIndexNullsIgnore = 2, adIndexNullsIgnoreAny = 4 }
+    [Flags] public enum ColumnAttributesEnum { adColNullable = 2 }
+    public enum AllowNullsEnum { adIndexNullsDisallow = 1 }
 
     public class Catalog
     {
@@ -25,7 +25,6 @@ namespace ADOX
 
         public object ActiveConnection
         {
-            get { return conn; }
             set { conn = (ADODB.Connection)value; }
         }
 

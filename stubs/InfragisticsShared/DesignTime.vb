@@ -14,28 +14,22 @@ Namespace Infragistics.Shared
         Inherits System.Drawing.Design.UITypeEditor
     End Class
 
-    ' Names a property page (by type or type name) and the caption of its tab.
+    ' Names a property page (by type or type name) and the caption of its tab; only the caption is read.
     Public Class UltraPropertyPageAttribute
         Inherits Attribute
-        Private ReadOnly _tabCaption As String, _pageTypeName As String
+        Private ReadOnly _tabCaption As String
 
         Public Sub New(tabCaption As String, pageType As Type)
-            Me.New(tabCaption, pageType.AssemblyQualifiedName)
+            _tabCaption = tabCaption
         End Sub
 
         Public Sub New(tabCaption As String, pageTypeName As String)
-            _tabCaption = tabCaption : _pageTypeName = pageTypeName
+            _tabCaption = tabCaption
         End Sub
 
         Public Overridable ReadOnly Property TabCaption As String
             Get
                 Return _tabCaption
-            End Get
-        End Property
-
-        Public ReadOnly Property PageTypeName As String
-            Get
-                Return _pageTypeName
             End Get
         End Property
     End Class

@@ -21,31 +21,20 @@ Namespace Infragistics.Shared
     Public MustInherit Class UltraProductInfoBase
     End Class
 
+    ' A product whose licence covers a component; nothing reads its details here.
     Public Class UltraProductInfo
         Inherits UltraProductInfoBase
-        Public ReadOnly Name As String, ProductName As String, ProductCode As String, ProductId As Guid
-        Public ReadOnly IsSuite As Boolean, MajorVersion As Integer, MinorVersion As Integer
 
         Public Sub New(name As String, productName As String, productCode As String, productId As Guid, isSuite As Boolean, majorVersion As Integer, minorVersion As Integer)
-            Me.Name = name : Me.ProductName = productName : Me.ProductCode = productCode : Me.ProductId = productId
-            Me.IsSuite = isSuite : Me.MajorVersion = majorVersion : Me.MinorVersion = minorVersion
         End Sub
     End Class
 
     ' Names the component and the products whose licence covers it.
     Public MustInherit Class UltraLicenseBaseAttribute
         Inherits Attribute
-        Private ReadOnly _componentName As String
 
         Public Sub New(componentName As String)
-            _componentName = componentName
         End Sub
-
-        Public ReadOnly Property ComponentName As String
-            Get
-                Return _componentName
-            End Get
-        End Property
 
         Public MustOverride Function GetLicensedWithProducts() As UltraProductInfoBase()
     End Class

@@ -384,78 +384,6 @@ Namespace Infragistics.Win
         Inherits SubObjectBase
         Private data As New AppearanceData()
 
-        Public Property BackColor As Color
-            Get
-                Return data.BackColor
-            End Get
-            Set(value As Color)
-                data.BackColor = value : NotifyPropChange(AppearancePropIds.BackColor)
-            End Set
-        End Property
-
-        Public Property BackColor2 As Color
-            Get
-                Return data.BackColor2
-            End Get
-            Set(value As Color)
-                data.BackColor2 = value : NotifyPropChange(AppearancePropIds.BackColor2)
-            End Set
-        End Property
-
-        Public Property BackColorDisabled As Color
-            Get
-                Return data.BackColorDisabled
-            End Get
-            Set(value As Color)
-                data.BackColorDisabled = value : NotifyPropChange(AppearancePropIds.BackColorDisabled)
-            End Set
-        End Property
-
-        Public Property BackGradientStyle As GradientStyle
-            Get
-                Return data.BackGradientStyle
-            End Get
-            Set(value As GradientStyle)
-                data.BackGradientStyle = value : NotifyPropChange(AppearancePropIds.BackGradientStyle)
-            End Set
-        End Property
-
-        Public Property BorderColor As Color
-            Get
-                Return data.BorderColor
-            End Get
-            Set(value As Color)
-                data.BorderColor = value : NotifyPropChange(AppearancePropIds.BorderColor)
-            End Set
-        End Property
-
-        Public Property ForeColor As Color
-            Get
-                Return data.ForeColor
-            End Get
-            Set(value As Color)
-                data.ForeColor = value : NotifyPropChange(AppearancePropIds.ForeColor)
-            End Set
-        End Property
-
-        Public Property ForeColorDisabled As Color
-            Get
-                Return data.ForeColorDisabled
-            End Get
-            Set(value As Color)
-                data.ForeColorDisabled = value : NotifyPropChange(AppearancePropIds.ForeColorDisabled)
-            End Set
-        End Property
-
-        Public Property Cursor As Cursor
-            Get
-                Return data.Cursor
-            End Get
-            Set(value As Cursor)
-                data.Cursor = value : NotifyPropChange(AppearancePropIds.Cursor)
-            End Set
-        End Property
-
         ' Created on first use; changes to its parts are reported as FontData changes.
         Public ReadOnly Property FontData As FontData
             Get
@@ -474,57 +402,12 @@ Namespace Infragistics.Win
             End Set
         End Property
 
-        Public Property ImageBackground As Image
-            Get
-                Return data.ImageBackground
-            End Get
-            Set(value As Image)
-                data.ImageBackground = value : NotifyPropChange(AppearancePropIds.ImageBackground)
-            End Set
-        End Property
-
-        Public Property ImageBackgroundStyle As ImageBackgroundStyle
-            Get
-                Return data.ImageBackgroundStyle
-            End Get
-            Set(value As ImageBackgroundStyle)
-                data.ImageBackgroundStyle = value : NotifyPropChange(AppearancePropIds.ImageBackgroundStyle)
-            End Set
-        End Property
-
-        Public Property ImageHAlign As HAlign
-            Get
-                Return data.ImageHAlign
-            End Get
-            Set(value As HAlign)
-                data.ImageHAlign = value : NotifyPropChange(AppearancePropIds.ImageHAlign)
-            End Set
-        End Property
-
-        Public Property ImageVAlign As VAlign
-            Get
-                Return data.ImageVAlign
-            End Get
-            Set(value As VAlign)
-                data.ImageVAlign = value : NotifyPropChange(AppearancePropIds.ImageVAlign)
-            End Set
-        End Property
-
         Public Property TextHAlign As HAlign
             Get
                 Return data.TextHAlign
             End Get
             Set(value As HAlign)
                 data.TextHAlign = value : NotifyPropChange(AppearancePropIds.TextHAlign)
-            End Set
-        End Property
-
-        Public Property TextVAlign As VAlign
-            Get
-                Return data.TextVAlign
-            End Get
-            Set(value As VAlign)
-                data.TextVAlign = value : NotifyPropChange(AppearancePropIds.TextVAlign)
             End Set
         End Property
 
@@ -568,16 +451,6 @@ Namespace Infragistics.Win
         Public Overrides ReadOnly Property IsReadOnly As Boolean
             Get
                 Return False
-            End Get
-        End Property
-
-        Public Function Add(appearance As AppearanceBase) As Integer
-            Return Me.InternalAdd(appearance)
-        End Function
-
-        Default Public ReadOnly Property Item(index As Integer) As AppearanceBase
-            Get
-                Return DirectCast(Me.GetItem(index), AppearanceBase)
             End Get
         End Property
     End Class

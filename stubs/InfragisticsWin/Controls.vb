@@ -300,7 +300,6 @@ Namespace Infragistics.Win
 
         Private ReadOnly owner As Control
         Private strategy As Object
-        Private dragTypeValue As [Enum]
         Private image As Bitmap
         Private shape As Region
         Private window As Form
@@ -315,15 +314,8 @@ Namespace Infragistics.Win
             End Get
         End Property
 
-        Public ReadOnly Property DragType As [Enum]
-            Get
-                Return dragTypeValue
-            End Get
-        End Property
-
         Public Sub Setup(dragStrategy As Object, dragType As [Enum])
             strategy = dragStrategy
-            dragTypeValue = dragType
         End Sub
 
         ' The image to show (width x height), limited to region when one is given.

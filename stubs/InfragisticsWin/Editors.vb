@@ -30,19 +30,12 @@ Namespace Infragistics.Win
     ' A mouse press on an editor's element, handed to the owner first (EatMessage stops it there).
     Public Class EmbeddableMouseDownEventArgs
         Inherits EventArgs
-        Private ReadOnly _element As EmbeddableUIElementBase
         Private ReadOnly _isButton As Boolean
         Private ReadOnly _mouseArgs As MouseEventArgs
 
         Public Sub New(element As EmbeddableUIElementBase, isButton As Boolean, mouseArgs As MouseEventArgs)
-            _element = element : _isButton = isButton : _mouseArgs = mouseArgs
+            _isButton = isButton : _mouseArgs = mouseArgs
         End Sub
-
-        Public ReadOnly Property Element As EmbeddableUIElementBase
-            Get
-                Return _element
-            End Get
-        End Property
 
         ' Whether the press was on the editor's button part (drop-down button, check box).
         Public ReadOnly Property IsButton As Boolean
@@ -328,7 +321,7 @@ Namespace Infragistics.Win
         Private ReadOnly editorValue As EmbeddableEditorBase
         Private ownerValue As EmbeddableEditorOwnerBase
         Private ownerContextValue As Object
-        Protected includeEditElements, reserveSpaceForEditElements, drawAsActive As Boolean
+        Protected includeEditElements, reserveSpaceForEditElements As Boolean
 
         Protected Sub New(parent As UIElement, editor As EmbeddableEditorBase)
             MyBase.New(parent)
@@ -342,7 +335,6 @@ Namespace Infragistics.Win
             ownerContextValue = ownerContext
             Me.includeEditElements = includeEditElements
             Me.reserveSpaceForEditElements = reserveSpaceForEditElements
-            Me.drawAsActive = drawAsActive
             Me.DirtyChildElements(False)
         End Sub
 

@@ -26,17 +26,9 @@ Namespace Infragistics.Win
     ' A text provider for one element: single-line text without padding unless overridden.
     Public MustInherit Class TextProviderBase
         Implements IUIElementTextProvider
-        Private ReadOnly _element As UIElement
 
         Protected Sub New(element As UIElement)
-            _element = element
         End Sub
-
-        Public ReadOnly Property Element As UIElement
-            Get
-                Return _element
-            End Get
-        End Property
 
         Public Overridable Function GetText(element As DependentTextUIElement) As String Implements IUIElementTextProvider.GetText
             Return String.Empty
@@ -386,12 +378,6 @@ Namespace Infragistics.Win
             Me.provider = provider
             Me.DirtyChildElements(False)
         End Sub
-
-        Public ReadOnly Property TextProvider As IUIElementTextProvider
-            Get
-                Return provider
-            End Get
-        End Property
 
         Private ReadOnly Property ElementProvider As IUIElementProvider
             Get

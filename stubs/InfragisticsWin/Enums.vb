@@ -62,7 +62,6 @@ Namespace Infragistics.Win
     Public Enum GradientStyle
         None = 0
         Vertical = 1
-        Horizontal = 2
     End Enum
 
     Public Enum ImageBackgroundStyle
@@ -141,27 +140,12 @@ Namespace Infragistics.Win
     End Enum
 
     ' Property ids an Appearance reports in its change notifications. FontData (4) and Image (9)
-    ' change sizes; BackColor, ForeColor, BorderColor, BackColor2 (5-8) only colours.
+    ' change sizes; BackColor (5) only colours.
     Public Enum AppearancePropIds
         TextHAlign = 0
-        TextVAlign = 1
-        ImageHAlign = 2
-        ImageVAlign = 3
         FontData = 4
         BackColor = 5
-        ForeColor = 6
-        BorderColor = 7
-        BackColor2 = 8
         Image = 9
-        BackColorDisabled = 10
-        ForeColorDisabled = 11
-        BackGradientStyle = 12
-        BorderColor3DBase = 13
-        Cursor = 14
-        ImageBackground = 15
-        ImageBackgroundStyle = 16
-        ImageBackgroundOrigin = 17
-        ThemedElementAlpha = 18
     End Enum
 
 End Namespace

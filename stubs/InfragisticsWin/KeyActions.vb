@@ -41,18 +41,6 @@ Namespace Infragistics.Win
             End Get
         End Property
 
-        Public ReadOnly Property SpecialKeysDisallowed As SpecialKeys
-            Get
-                Return _specialDisallowed
-            End Get
-        End Property
-
-        Public ReadOnly Property SpecialKeysRequired As SpecialKeys
-            Get
-                Return _specialRequired
-            End Get
-        End Property
-
         Friend Function Matches(state As Long, special As SpecialKeys) As Boolean
             Return (state And _stateRequired) = _stateRequired AndAlso (state And _stateDisallowed) = 0 AndAlso
                 (special And _specialRequired) = _specialRequired AndAlso (special And _specialDisallowed) = 0
@@ -66,7 +54,6 @@ Namespace Infragistics.Win
 
         Private ReadOnly items As ArrayList
         Private loaded As Boolean
-        Private actionStates As ActionStateMappingsCollection
 
         Protected Sub New(initialCapacity As Integer)
             items = New ArrayList(Math.Max(0, initialCapacity))
@@ -93,11 +80,6 @@ Namespace Infragistics.Win
         Public Sub Add(mapping As KeyActionMappingBase)
             Me.VerifyMappingsAreLoaded()
             items.Add(mapping)
-        End Sub
-
-        Public Sub Remove(mapping As KeyActionMappingBase)
-            Me.VerifyMappingsAreLoaded()
-            items.Remove(mapping)
         End Sub
 
         ' Empties the table; the default mappings are not loaded again.
@@ -143,66 +125,21 @@ Namespace Infragistics.Win
             Return False
         End Function
 
-        ' Whether an entry of the action-state table for actionCode holds in currentState.
-        Public Function IsActionAllowed(actionCode As [Enum], currentState As Long) As Boolean
-            If actionStates Is Nothing Then actionStates = Me.CreateActionStateMappingsCollection()
-            For i As Integer = 0 To actionStates.Count - 1
-                Dim m As ActionStateMapping = actionStates(i)
-                If Object.Equals(m.ActionCode, actionCode) AndAlso (currentState And m.StateRequired) = m.StateRequired AndAlso (currentState And m.StateDisallowed) = 0 Then Return True
-            Next
-            Return False
-        End Function
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Me.VerifyMappingsAreLoaded()
             Return items.GetEnumerator()
         End Function
 
+        ' The action-state table a derived class builds; the grid and the combo test actions
+        ' against their key entries, so nothing here reads it.
         Public Class ActionStateMapping
-            Private ReadOnly _actionCode As [Enum]
-            Private ReadOnly _stateDisallowed, _stateRequired As Long
-
             Public Sub New(actionCode As [Enum], stateDisallowed As Long, stateRequired As Long)
-                _actionCode = actionCode : _stateDisallowed = stateDisallowed : _stateRequired = stateRequired
             End Sub
-
-            Public ReadOnly Property ActionCode As [Enum]
-                Get
-                    Return _actionCode
-                End Get
-            End Property
-
-            Public ReadOnly Property StateDisallowed As Long
-                Get
-                    Return _stateDisallowed
-                End Get
-            End Property
-
-            Public ReadOnly Property StateRequired As Long
-                Get
-                    Return _stateRequired
-                End Get
-            End Property
         End Class
 
         Public Class ActionStateMappingsCollection
-            Private ReadOnly mappings As ActionStateMapping()
-
             Public Sub New(mappings As ActionStateMapping())
-                Me.mappings = If(mappings, New ActionStateMapping() {})
             End Sub
-
-            Public ReadOnly Property Count As Integer
-                Get
-                    Return mappings.Length
-                End Get
-            End Property
-
-            Default Public ReadOnly Property Item(index As Integer) As ActionStateMapping
-                Get
-                    Return mappings(index)
-                End Get
-            End Property
         End Class
     End Class
 

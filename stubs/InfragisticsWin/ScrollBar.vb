@@ -6,7 +6,6 @@ Namespace Infragistics.Win.UltraWinScrollBar
     Public Class ScrollBarInfo
         Implements IDisposable
 
-        Private ReadOnly ownerControl As Control
         Private ReadOnly orientationValue As Orientation
         Private minimumValue, valueValue As Integer
         Private maximumValue As Integer = 100
@@ -21,7 +20,6 @@ Namespace Infragistics.Win.UltraWinScrollBar
         Friend Event Changed As EventHandler
 
         Public Sub New(control As Control, orientation As Orientation, scrollBarLook As Object)
-            ownerControl = control
             orientationValue = orientation
             Me.ScrollBarLook = scrollBarLook
         End Sub
@@ -29,12 +27,6 @@ Namespace Infragistics.Win.UltraWinScrollBar
         Public ReadOnly Property Orientation As Orientation
             Get
                 Return orientationValue
-            End Get
-        End Property
-
-        Public ReadOnly Property Control As Control
-            Get
-                Return ownerControl
             End Get
         End Property
 
@@ -197,12 +189,6 @@ Namespace Infragistics.Win.UltraWinScrollBar
             MyBase.New(parent)
             Me.Reset(scrollBarInfo)
         End Sub
-
-        Public ReadOnly Property ScrollBarInfo As ScrollBarInfo
-            Get
-                Return info
-            End Get
-        End Property
 
         Public Sub Reset(scrollBarInfo As ScrollBarInfo)
             If info IsNot Nothing Then RemoveHandler info.Changed, AddressOf OnInfoChanged

@@ -10,17 +10,9 @@ Namespace Infragistics.Win
 
     Public Class UIElementEventArgs
         Inherits EventArgs
-        Private ReadOnly _element As UIElement
 
         Public Sub New(element As UIElement)
-            _element = element
         End Sub
-
-        Public ReadOnly Property Element As UIElement
-            Get
-                Return _element
-            End Get
-        End Property
     End Class
 
     ' The child elements of an element, in drawing order (later ones are on top).
@@ -55,10 +47,6 @@ Namespace Infragistics.Win
             items.RemoveAt(index)
         End Sub
 
-        Public Function Contains(element As UIElement) As Boolean
-            Return items.Contains(element)
-        End Function
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return items.GetEnumerator()
         End Function
@@ -83,10 +71,10 @@ Namespace Infragistics.Win
 
     Public Structure MouseMessageInfo
         Private ReadOnly _buttons As MouseButtons
-        Private ReadOnly _x, _y, _clicks As Integer
+        Private ReadOnly _x, _y As Integer
 
         Public Sub New(e As MouseEventArgs)
-            _buttons = e.Button : _x = e.X : _y = e.Y : _clicks = e.Clicks
+            _buttons = e.Button : _x = e.X : _y = e.Y
         End Sub
 
         Public ReadOnly Property Buttons As MouseButtons
@@ -104,12 +92,6 @@ Namespace Infragistics.Win
         Public ReadOnly Property Y As Integer
             Get
                 Return _y
-            End Get
-        End Property
-
-        Public ReadOnly Property Clicks As Integer
-            Get
-                Return _clicks
             End Get
         End Property
     End Structure
@@ -165,15 +147,14 @@ Namespace Infragistics.Win
         Private ReadOnly _cache As DrawCache
         Private ReadOnly _usesThemes As Boolean
         Private _appearance As AppearanceData
-        Private _element As UIElement
 
         Friend Sub New(graphics As Graphics, invalidRect As Rectangle, cache As DrawCache, usesThemes As Boolean)
             _graphics = graphics : _invalidRect = invalidRect : _cache = cache : _usesThemes = usesThemes
         End Sub
 
-        Friend Function ForElement(element As UIElement, appearance As AppearanceData) As UIElementDrawParams
+        Friend Function WithAppearance(appearance As AppearanceData) As UIElementDrawParams
             Dim p As UIElementDrawParams = Me
-            p._element = element : p._appearance = appearance
+            p._appearance = appearance
             Return p
         End Function
 
@@ -192,12 +173,6 @@ Namespace Infragistics.Win
         Public ReadOnly Property AppearanceData As AppearanceData
             Get
                 Return _appearance
-            End Get
-        End Property
-
-        Public ReadOnly Property Element As UIElement
-            Get
-                Return _element
             End Get
         End Property
 
@@ -767,7 +742,7 @@ Namespace Infragistics.Win
                 Dim app As New AppearanceData()
                 Dim flags As AppearancePropFlags = AppearancePropFlags.AllRender
                 Me.InitAppearance(app, flags)
-                Dim dp As UIElementDrawParams = parentParams.ForElement(Me, app)
+                Dim dp As UIElementDrawParams = parentParams.WithAppearance(app)
                 If Not (dp.UsesThemes AndAlso Me.DrawTheme(dp)) Then
                     Me.DrawBackColor(dp)
                     Me.DrawImageBackground(dp)

@@ -149,10 +149,6 @@ Namespace Infragistics.Win
             owner.OnItemsChanged()
         End Sub
 
-        Public Function IndexOf(item As ValueListItem) As Integer
-            Return items.IndexOf(item)
-        End Function
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return items.GetEnumerator()
         End Function
@@ -166,7 +162,6 @@ Namespace Infragistics.Win
 
         Private ReadOnly items As ValueListItemsCollection
         Private displayStyleValue As ValueListDisplayStyle
-        Private contentsVersionValue As Integer
         Private selectedIndex As Integer = -1
         <NonSerialized> Private appearancesValue As AppearancesCollection
         <NonSerialized> Friend InternalIDValue As Integer
@@ -185,17 +180,9 @@ Namespace Infragistics.Win
         <AttributeUsage(AttributeTargets.Class Or AttributeTargets.Property)>
         Public Class ValueListBindable
             Inherits Attribute
-            Private ReadOnly bindableValue As Boolean
 
             Public Sub New(bindable As Boolean)
-                bindableValue = bindable
             End Sub
-
-            Public ReadOnly Property Bindable As Boolean
-                Get
-                    Return bindableValue
-                End Get
-            End Property
         End Class
 
         Public ReadOnly Property ValueListItems As ValueListItemsCollection
@@ -232,14 +219,8 @@ Namespace Infragistics.Win
             End Get
         End Property
 
-        Public ReadOnly Property ContentsVersion As Integer
-            Get
-                Return contentsVersionValue
-            End Get
-        End Property
-
+        ' The contents changed: an open drop-down shows the items again.
         Public Sub BumpContentsVersion()
-            contentsVersionValue += 1
             If dropDownWindow IsNot Nothing AndAlso dropDownWindow.Visible Then dropDownWindow.LoadItems()
         End Sub
 
@@ -516,11 +497,6 @@ Namespace Infragistics.Win
             valueList.InternalIDValue = lastID
             Return valueList
         End Function
-
-        Public Sub Remove(valueList As ValueList)
-            Me.InternalRemove(valueList)
-            valueList.InternalIDValue = 0
-        End Sub
 
         Default Public ReadOnly Property Item(index As Integer) As ValueList
             Get

@@ -10,7 +10,6 @@ namespace MinoLix.SecureMe.Services.SqlClient
 	[Serializable]
 	public class _SecurityLog_ByUserRow : _SecurityLog_ByDateRow
 	{
-		public _SecurityLog_ByUserRow() { }
 		public _SecurityLog_ByUserRow(SqlDataReader reader) : base(reader) { }
 	}
 
@@ -20,7 +19,6 @@ namespace MinoLix.SecureMe.Services.SqlClient
 	[Serializable]
 	public class _SecurityLog_ByDescriptionRow : _SecurityLog_ByDateRow
 	{
-		public _SecurityLog_ByDescriptionRow() { }
 		public _SecurityLog_ByDescriptionRow(SqlDataReader reader) : base(reader) { }
 	}
 
@@ -30,8 +28,6 @@ namespace MinoLix.SecureMe.Services.SqlClient
 	[Serializable]
 	public class _SecurityUsers_GetUserListItemsRow
 	{
-		public _SecurityUsers_GetUserListItemsRow() { }
-
 		public _SecurityUsers_GetUserListItemsRow(SqlDataReader reader)
 		{
 			if (!reader.IsDBNull(0)) SecurityUsers_ID = reader.GetInt32(0);
@@ -54,8 +50,6 @@ namespace MinoLix.SecureMe.Services.SqlClient
 	[Serializable]
 	public class usp_SelectSecurityUserRow : usp_SelectSecurityUsersAllRow
 	{
-		public usp_SelectSecurityUserRow() { }
-		public usp_SelectSecurityUserRow(SqlDataReader reader) : base(reader) { }
 	}
 
 	/// <summary>
@@ -64,31 +58,25 @@ namespace MinoLix.SecureMe.Services.SqlClient
 	[Serializable]
 	public class usp_SelectSecurityUsersPagedRow : usp_SelectSecurityUsersAllRow
 	{
-		public usp_SelectSecurityUsersPagedRow() { }
-		public usp_SelectSecurityUsersPagedRow(SqlDataReader reader) : base(reader) { }
 	}
 
 	/// <summary>
-	/// Role rows. Columns by position: ID, Name, Authorization, Application, Description.
+	/// Role rows. Columns by position: ID, Name, Authorization, Application (not read), Description.
 	/// </summary>
 	[Serializable]
 	public class usp_SelectSecurityRolesAllRow
 	{
-		public usp_SelectSecurityRolesAllRow() { }
-
 		public usp_SelectSecurityRolesAllRow(SqlDataReader reader)
 		{
 			if (!reader.IsDBNull(0)) SecurityRoles_ID = reader.GetInt32(0);
 			if (!reader.IsDBNull(1)) SecurityRoles_Name = reader.GetString(1);
 			if (!reader.IsDBNull(2)) SecurityRoles_Authorization = reader.GetString(2);
-			if (!reader.IsDBNull(3)) SecurityRoles_Application = reader.GetString(3);
 			if (!reader.IsDBNull(4)) SecurityRoles_Description = reader.GetString(4);
 		}
 
 		public SqlInt32 SecurityRoles_ID { get; set; }
 		public SqlString SecurityRoles_Name { get; set; }
 		public SqlString SecurityRoles_Authorization { get; set; }
-		public SqlString SecurityRoles_Application { get; set; }
 		public SqlString SecurityRoles_Description { get; set; }
 	}
 
@@ -98,7 +86,6 @@ namespace MinoLix.SecureMe.Services.SqlClient
 	[Serializable]
 	public class usp_SelectSecurityRolesBySecurityRoles_NameRow : usp_SelectSecurityRolesAllRow
 	{
-		public usp_SelectSecurityRolesBySecurityRoles_NameRow() { }
 		public usp_SelectSecurityRolesBySecurityRoles_NameRow(SqlDataReader reader) : base(reader) { }
 	}
 
@@ -108,26 +95,21 @@ namespace MinoLix.SecureMe.Services.SqlClient
 	[Serializable]
 	public class _SecurityUserRoles_GetUserRolesRow : usp_SelectSecurityRolesAllRow
 	{
-		public _SecurityUserRoles_GetUserRolesRow() { }
 		public _SecurityUserRoles_GetUserRolesRow(SqlDataReader reader) : base(reader) { }
 	}
 
 	/// <summary>
-	/// Stored policy rows. Columns by position: ID, Key, Value.
+	/// Stored policy rows. Columns by position: ID (not read), Key, Value.
 	/// </summary>
 	[Serializable]
 	public class usp_SelectSecurityPoliciesAllRow
 	{
-		public usp_SelectSecurityPoliciesAllRow() { }
-
 		public usp_SelectSecurityPoliciesAllRow(SqlDataReader reader)
 		{
-			if (!reader.IsDBNull(0)) SecurityPolicies_ID = reader.GetInt32(0);
 			if (!reader.IsDBNull(1)) SecurityPolicies_Key = reader.GetInt32(1);
 			if (!reader.IsDBNull(2)) SecurityPolicies_Value = reader.GetString(2);
 		}
 
-		public SqlInt32 SecurityPolicies_ID { get; set; }
 		public SqlInt32 SecurityPolicies_Key { get; set; }
 		public SqlString SecurityPolicies_Value { get; set; }
 	}

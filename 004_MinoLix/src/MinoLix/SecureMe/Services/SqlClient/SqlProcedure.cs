@@ -14,7 +14,6 @@ namespace MinoLix.SecureMe.Services.SqlClient
 	{
 		protected string _connectionString = string.Empty;
 		protected int _returnValue;
-		protected int _recordsAffected = -1;
 
 		protected SqlProcedure(string connectionString)
 		{
@@ -30,11 +29,6 @@ namespace MinoLix.SecureMe.Services.SqlClient
 		public int ReturnValue
 		{
 			get { return _returnValue; }
-		}
-
-		public int RecordsAffected
-		{
-			get { return _recordsAffected; }
 		}
 
 		/// <summary>
@@ -84,7 +78,7 @@ namespace MinoLix.SecureMe.Services.SqlClient
 				connection.Open();
 				if (readRow == null)
 				{
-					_recordsAffected = command.ExecuteNonQuery();
+					command.ExecuteNonQuery();
 				}
 				else
 				{
@@ -92,8 +86,6 @@ namespace MinoLix.SecureMe.Services.SqlClient
 					{
 						while (reader.Read())
 							readRow(reader);
-						reader.Close();
-						_recordsAffected = reader.RecordsAffected;
 					}
 				}
 				if (returnValue.Value != null && !(returnValue.Value is DBNull))
