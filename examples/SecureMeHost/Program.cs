@@ -47,14 +47,19 @@ internal static class Program
 
     private static bool TakesArgument(string word)
     {
-        return Array.IndexOf(new[] { "licence", "edituser", "editrole", "deleteuser", "deleterole", "log", "authorized", "authorizedgui" }, word) >= 0;
+        return Array.IndexOf(new[] { "licence", "addauthorization", "addfield", "edituser", "editrole", "deleteuser", "deleterole", "log", "authorized", "authorizedgui" }, word) >= 0;
     }
+
+    // Authorizations get the ids 1, 2, ... in the order the words give them.
+    private static int authorizations;
 
     private static object Call(SecureMeInterop secureMe, string word, string arg)
     {
         switch (word)
         {
             case "licence": secureMe.SetLicenseKey(arg); return null;
+            case "addauthorization": secureMe.AddAuthorization(++authorizations, arg, string.Empty, string.Empty); return null;
+            case "addfield": secureMe.AddUserCustomField(arg, arg, FieldType.Text); return null;
             case "logon": return secureMe.ShowLogOn();
             case "logoff": secureMe.LogOff(); return null;
             case "console": secureMe.ShowSecurityConsole(); return null;

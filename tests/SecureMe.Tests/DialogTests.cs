@@ -1,4 +1,7 @@
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
+using System.Threading;
 using System.Windows.Forms;
 using MinoLix.Controls.FlexForm.Controls;
 using MinoLix.SecureMe;
@@ -124,15 +127,72 @@ public partial class SecureMeTests
         Assert.Equal(new[] { 1, 2 }, role.Authorizations.Select(a => a.Id).OrderBy(i => i));
     }
 
-    [Fact]
-    public void Console_EnablesOnlyTheTabsAskedFor()
+    private static FieldInfo Field(Form form, string name)
     {
-        ComponentCreator.NewComponent();
-        using (var console = new Views.MainForm(true, false, false, false))
-        {
-            TabControl tabs = console.Controls.OfType<Management.ManagementPanel>().Single().Controls.OfType<TabControl>().Single();
+        return form.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance);
+    }
 
-            Assert.Equal(new[] { true, false, false, false }, tabs.TabPages.Cast<TabPage>().Select(t => t.Enabled));
+    // Every 200 ms, on the window thread: fills the open dialog's text boxes (by field name) with the next
+    // step's values and presses OK; closes any other window (a message box), and all once no step is left.
+    private static void Answer(params string[][] steps)
+    {
+        Queue<string[]> queue = new Queue<string[]>(steps);
+        MethodInvoker step = delegate
+        {
+            Form top = Application.OpenForms.Cast<Form>().LastOrDefault();
+            if (top == null)
+                return;
+            if (queue.Count == 0 || Field(top, queue.Peek()[0]) == null)
+            {
+                top.Close();
+                return;
+            }
+            string[] values = queue.Dequeue();
+            for (int i = 0; i < values.Length; i += 2)
+                ((TextBox)Field(top, values[i]).GetValue(top)).Text = values[i + 1];
+            ((Button)top.AcceptButton).PerformClick();
+        };
+        new Thread(delegate ()
+        {
+            while (queue.Count > 0 || Application.OpenForms.Count > 0)
+            {
+                Thread.Sleep(200);
+                Form any = Application.OpenForms.Cast<Form>().FirstOrDefault();
+                if (any != null && any.IsHandleCreated)
+                    any.BeginInvoke(step);
+            }
+        }) { IsBackground = true }.Start();
+    }
+
+    [Fact]
+    public void LogOnAndChangePasswordDialogs_StayOpenAfterARejectedTry()
+    {
+        ISecureMe component = NewComponentOnDatabase();
+        AddUser("ann", "Secret1!", u => u.ResetPassword = true);
+
+        Answer(new[] { "textBoxUserName", "ann", "textBoxPassword", "wrong" }, new[] { "textBoxPassword", "Secret1!" },
+            new[] { "textPassword", "Newer2!x", "PasswordVerify", "Newer2!y" }, new[] { "PasswordVerify", "Newer2!x" });
+        Assert.Equal("ann", component.ShowLogOn().UserName);
+        Assert.Equal(LogonAttemptResult.LogOnSuccessful, Logon(component.GetLogonSession(), "ann", "Newer2!x"));
+    }
+
+    [Fact]
+    public void Console_EnablesOnlyTheTabsAskedFor_AndShowsTheAuditTrailsButtons()
+    {
+        NewComponentOnDatabase();
+        using (var console = new Views.MainForm(true, false, false, true))
+        {
+            Management.ManagementPanel panel = console.Controls.OfType<Management.ManagementPanel>().Single();
+            TabControl tabs = panel.Controls.OfType<TabControl>().Single();
+
+            Assert.Equal(new[] { true, false, false, true }, tabs.TabPages.Cast<TabPage>().Select(t => t.Enabled));
+            Shown(console);
+            tabs.SelectedIndex = 3;
+            foreach (string name in new[] { "btnSearch", "btnPurge" })
+            {
+                Control button = (Control)typeof(Management.ManagementPanel).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(panel);
+                Assert.True(tabs.SelectedTab.RectangleToScreen(tabs.SelectedTab.ClientRectangle).Contains(button.RectangleToScreen(button.ClientRectangle)), name);
+            }
         }
     }
 }

@@ -47,14 +47,11 @@ public partial class SecureMeTests
         }
     }
 
-    // InsertUser is refused by the server (see NewUser_IsStored), so the row is put in with the stored
-    // form of the password; the other fields go through UpdateUser.
+    // Stores a user as the user editor does, then changes the other fields through UpdateUser.
     private static SecureUser AddUser(string userName, string password, Action<SecureUser> change = null)
     {
-        Execute(ComponentCreator.Client.ConnectionString, "INSERT INTO SecurityUsers (SecurityUsers_UserName, SecurityUsers_Password, " +
-            "SecurityUsers_ResetPwd, SecurityUsers_Disabled, SecurityUsers_NoPwdExpiration) VALUES (@name, @password, 0, 0, 0)",
-            new SqlParameter("@name", userName), new SqlParameter("@password", ComponentCreator.Client.Decrypt(password)));
         IUserService users = ServiceCreator.GetUserService();
+        users.InsertUser(new SecureUser { UserName = userName, Password = password });
         SecureUser user = (SecureUser)users.GetUser(userName);
         if (change != null)
         {
@@ -149,7 +146,7 @@ public partial class SecureMeTests
         Assert.Equal(LogonAttemptResult.PasswordNotUnique, Logon(component.GetLogonSession(), "ann", "Secret1!"));
     }
 
-    [Fact(Skip = "usp_InsertSecurityUser: the server refuses a parameter name the wrapper sends (error 8145)")]
+    [Fact]
     public void NewUser_IsStored()
     {
         NewComponentOnDatabase();

@@ -88,7 +88,6 @@ namespace LogOnForms
             // 
             // buttonOK
             // 
-            buttonOK.DialogResult = DialogResult.OK;
             resources.ApplyResources(buttonOK, TextHelpers.DecodeBase64Unicode("YgB0AG4ATwBLAA=="));
             buttonOK.Name = TextHelpers.DecodeBase64Unicode("YgB0AG4ATwBLAA==");
             buttonOK.UseVisualStyleBackColor = true;
@@ -235,9 +234,9 @@ namespace LogOnForms
         private void buttonOK_Click(object sender, EventArgs e)
         {
             IUser userLogon;
-            // The result decides whether the dialog stays open. Setting DialogResult to None
-            // cancels the automatic close from the OK button. Cancel closes the dialog without a
-            // user.
+            // The result decides whether the dialog stays open. A rejected attempt leaves
+            // DialogResult None, so the user can try again; Cancel closes the dialog without a
+            // user, and every other result reaches the end and closes it with OK.
             LogonAttemptResult attemptResult = mLogonSession.UserLogon(textBoxUserName.Text, textBoxPassword.Text, out userLogon, overrideCurrentUser);
 
             switch (attemptResult)
@@ -292,19 +291,19 @@ namespace LogOnForms
                     return;
                 case LogonAttemptResult.PasswordNeedsReset:
                     // The user counts as signed in only if the password change dialog returns OK.
-                    // Otherwise control falls out of the switch with DialogResult still OK, so the
-                    // dialog closes while AuthenticatedUser stays unset.
+                    // Otherwise control also falls out of the switch, so the dialog closes with OK
+                    // while AuthenticatedUser stays unset.
                     if (ChangePassword(userLogon))
                     {
                         AuthenticatedUser = userLogon;
-                        return;
+                        break;
                     }
                     break;
                 case LogonAttemptResult.PasswordExpired:
                     if (ChangePassword(userLogon))
                     {
                         AuthenticatedUser = userLogon;
-                        return;
+                        break;
                     }
                     break;
                 case LogonAttemptResult.LogOnSuccessful:
@@ -324,22 +323,23 @@ namespace LogOnForms
                             if (ChangePassword(userLogon))
                             {
                                 AuthenticatedUser = userLogon;
-                                return;
+                                break;
                             }
                         }
                         else
                         {
                             AuthenticatedUser = userLogon;
-                            return;
+                            break;
                         }
                     }
                     else
                     {
                         AuthenticatedUser = userLogon; 
-                        return;
+                        break;
                     }
                     break; // to satisfy compiler
             }
+            DialogResult = DialogResult.OK;
         }
 
         private bool ChangePassword(IUser user)

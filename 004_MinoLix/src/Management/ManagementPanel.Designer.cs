@@ -650,7 +650,7 @@ namespace Management {
             // ManagementPanel
             // 
             this.AutoScaleDimensions = new SizeF(6f, 13f);
-            this.AutoScaleMode = AutoScaleMode.Font;
+            this.AutoScaleMode = AutoScaleMode.Inherit;
             this.Controls.Add(this.tabControl);
             this.MinimumSize = new Size(771, 386);
             this.Name = TextHelpers.DecodeBase64Unicode("UwBlAGMAdQByAGkAdAB5AEMAbwBuAHMAbwBsAGUAQwBvAG4AdAByAG8AbAA=");

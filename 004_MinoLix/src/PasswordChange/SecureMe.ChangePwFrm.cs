@@ -55,9 +55,9 @@ namespace PasswordChange
         #region Event handlers
 
         /// <summary>
-        /// okButton has DialogResult OK, so the form closes after this handler unless a branch
-        /// resets DialogResult to None. Every rejected attempt does that to keep the dialog open
-        /// for another try.
+        /// okButton sets DialogResult OK, and so closes the form, only when the password was
+        /// updated or the service gave another result. Every rejected attempt leaves DialogResult
+        /// None to keep the dialog open for another try.
         /// </summary>
         private void okButton_Click(object sender, System.EventArgs e)
         {
@@ -69,9 +69,9 @@ namespace PasswordChange
                 // turns each result into a message.
                 switch (this.logonSession.UpdatePassword(this.userName, this.textPassword.Text))
                 {
-                    // On success DialogResult stays OK, so the dialog closes.
+                    // On success DialogResult becomes OK, so the dialog closes.
                     case MinoLix.SecureMe.Services.PasswordUpdateAttemptResult.PasswordWasUpdated:
-                        { break; }
+                        { base.DialogResult = DialogResult.OK; break; }
                     case MinoLix.SecureMe.Services.PasswordUpdateAttemptResult.PasswordWasAlreadyUsed:
                         {
                             MessageBox.Show(LocalizedStrings.PasswordAlreadyUsedText, LocalizedStrings.LocalizedText39, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
@@ -96,10 +96,11 @@ namespace PasswordChange
                             base.DialogResult = DialogResult.None;
                             break;
                         }
-                    // Any other result also leaves DialogResult OK and closes the dialog without a
+                    // Any other result also sets DialogResult OK and closes the dialog without a
                     // message.
                     default:
                         {
+                            base.DialogResult = DialogResult.OK;
                             break;
                         }
                 }
@@ -198,7 +199,6 @@ namespace PasswordChange
             // 
             // okButton
             // 
-            this.okButton.DialogResult = System.Windows.Forms.DialogResult.OK;
             resources.ApplyResources(this.okButton, TextHelpers.DecodeBase64Unicode("YgB0AG4ATwBLAA=="));
             this.okButton.Name = TextHelpers.DecodeBase64Unicode("YgB0AG4ATwBLAA==");
             this.okButton.UseVisualStyleBackColor = true;

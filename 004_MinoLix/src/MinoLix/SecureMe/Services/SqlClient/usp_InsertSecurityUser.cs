@@ -329,7 +329,7 @@ namespace MinoLix.SecureMe.Services.SqlClient
 				{
 					prm_securityUsers_UserName.Value = SecurityUsers_UserName;
 				}
-				SqlParameter prm_securityUsers_Password = cmd.Parameters.Add(Utilities.TextHelpers.DecodeBase64Unicode("QABIKAUQIuO9AAGUeSW7WXpLLQZlAMDDcrQiSL7KTAZeTSZTqyH3XS1PeuVbLY=="), SqlDbType.VarChar);
+				SqlParameter prm_securityUsers_Password = cmd.Parameters.Add(Utilities.TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8AUABhAHMAcwB3AG8AcgBkAA=="), SqlDbType.VarChar);
 				prm_securityUsers_Password.Direction = ParameterDirection.Input;
 				// The password and password-history parameters are declared 350 characters wide.
 				// SqlClient cuts longer input to this Size instead of failing.
@@ -365,7 +365,7 @@ namespace MinoLix.SecureMe.Services.SqlClient
 				// SqlDbType.DateTime maps to the database datetime type. A SqlDateTime cannot hold
 				// values outside that type's range, so out-of-range dates fail when the property
 				// is built, not here.
-				SqlParameter prm_securityUsers_PasswordDate = cmd.Parameters.Add(Utilities.TextHelpers.DecodeBase64Unicode("QABVDQRZHcH5PLFVeTH2QHkQFSNiKNHEsvKjMQ0HIENiWPIPkfE5IS7FnkAgHYLEOWF8LCQL"), SqlDbType.DateTime);
+				SqlParameter prm_securityUsers_PasswordDate = cmd.Parameters.Add(Utilities.TextHelpers.DecodeBase64Unicode("QABTAGUAYwB1AHIAaQB0AHkAVQBzAGUAcgBzAF8AUABhAHMAcwB3AG8AcgBkAEQAYQB0AGUA"), SqlDbType.DateTime);
 				prm_securityUsers_PasswordDate.Direction = ParameterDirection.Input;
 				if (_securityUsers_PasswordDateSet || !SecurityUsers_PasswordDate.IsNull)
 				{
