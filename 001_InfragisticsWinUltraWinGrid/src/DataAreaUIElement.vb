@@ -231,6 +231,11 @@ Public Class RowColRegionIntersectionUIElement
         End If
 
         Dim rows As VisibleRowsCollection = rsr.VisibleRows
+        ' Without a visible row (a filter hid them all) band 0's headers still show, so the
+        ' filter can be changed back.
+        If rows.Count = 0 AndAlso fixedHeaderHeight <= 0 AndAlso layout.Bands.Count > 0 Then
+            Me.AddBandHeaders(oldElements, layout.Bands(0), rsr.Origin, layout.Bands(0).GetTotalHeaderHeight, layout.Rows)
+        End If
         For i As Integer = 0 To rows.Count - 1
             Dim vr As VisibleRow = rows(i)
             Dim row As UltraGridRow = vr.Row

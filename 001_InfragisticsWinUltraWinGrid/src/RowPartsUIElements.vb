@@ -466,9 +466,10 @@ Public Class FilterDropDownButtonUIElement
         End Using
     End Sub
 
-    ' The press stays with the button, so the header neither sorts nor starts a drag.
+    ' The press stays with the button, so the header neither sorts nor starts a drag; a press
+    ' on the header's sizing edge is left to the header.
     Protected Overrides Function OnMouseDown(ByVal e As MouseEventArgs, ByVal adjustableArea As Boolean, ByRef captureMouseForElement As UIElement) As Boolean
-        Return e.Button = MouseButtons.Left
+        Return e.Button = MouseButtons.Left AndAlso Not adjustableArea
     End Function
 
     Protected Overrides Sub OnClick()

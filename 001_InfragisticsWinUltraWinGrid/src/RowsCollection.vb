@@ -151,9 +151,9 @@ Public Class RowsCollection
             ' Don't allocate the summaries collection just for the sake of dirtying it.
             Dim dirtySummaries As Boolean = Me.HasSummaryValuesAllocated AndAlso Me.HasSummaryValues
 
-            Dim rows As RowsCollection = If(Me.ParentRow IsNot Nothing, Me.ParentRow.ParentCollection, Nothing)
-            ' Every ancestor collection with summaries is told that this band changed. The
-            ' data area is redrawn if any of them reported dirty summaries.
+            ' This collection and every ancestor collection with summaries are told that this
+            ' band changed. The data area is redrawn if any of them reported dirty summaries.
+            Dim rows As RowsCollection = Me
             While rows IsNot Nothing
                 If rows.HasSummaryValuesAllocated AndAlso rows.HasSummaryValues Then
                     dirtySummaries = If(rows.SummaryValues.DirtySummaryValues(Me.Band), True, dirtySummaries)

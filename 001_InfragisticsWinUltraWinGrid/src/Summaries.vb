@@ -95,10 +95,10 @@ Public Class SummarySettings
         Next
     End Sub
 
-    ' "Sum = 12".
+    ' "Sum = 12"; decimal values show with at most two decimals ("Average = 24.67").
     Friend Function GetText(ByVal rows As RowsCollection) As String
         Dim value As Object = Me.Calculate(rows)
-        Return String.Format("{0} = {1}", Me.summaryTypeValue, If(value Is Nothing, String.Empty, value.ToString()))
+        Return String.Format("{0} = {1}", Me.summaryTypeValue, If(value Is Nothing, String.Empty, If(TypeOf value Is Decimal, CDec(value).ToString("0.##"), value.ToString())))
     End Function
 
 End Class

@@ -2433,6 +2433,10 @@ Public Class UltraCombo
         Me.currentActiveRow = newActiveRow
         Me.lastIndex = Me.currentActiveRow.Index
 
+        ' The Value setter below makes the row active again from within; only this outer call
+        ' raises RowSelected.
+        Dim nested As Boolean = Me.dontCheckValueBeingOldValue
+
         ' This forces the Value setter past its same-value checks, so selecting a row always
         ' resyncs the text and index and raises ValueChanged.
         Me.dontCheckValueBeingOldValue = True
@@ -2442,6 +2446,10 @@ Public Class UltraCombo
         Finally
             Me.dontCheckValueBeingOldValue = False
         End Try
+
+        If Not nested Then
+            Me.FireRowSelected(New RowSelectedEventArgs(newActiveRow))
+        End If
 
         Return True
     End Function

@@ -441,6 +441,17 @@ Friend Class ComboDropDownControl
         Me.combo.DisplayLayout.DirtyGridElement(True)
     End Sub
 
+    ' The open list has the focus; its keys go to the combo, as they do while the list is
+    ' closed (Down moves, Enter picks).
+    Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+        Return True
+    End Function
+
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        MyBase.OnKeyDown(e)
+        Me.combo.OnKeyDownForwarded(e)
+    End Sub
+
     Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
         MyBase.OnMouseUp(e)
         If e.Button <> MouseButtons.Left Then

@@ -264,10 +264,13 @@ Public Class UltraGrid
         Me.inOnLeave = True
         Try
             Dim cell As UltraGridCell = Me.ActiveCell
+            Dim stillInEdit As Boolean = False
             If cell IsNot Nothing AndAlso cell.IsInEditMode Then
-                cell.ExitEditMode()
+                stillInEdit = cell.ExitEditMode()
             End If
-            If Me.updateModeValue = UpdateMode.OnCellChangeOrLostFocus AndAlso Me.ActiveRow IsNot Nothing AndAlso Me.ActiveRow.DataChanged AndAlso Not Me.ActiveRow.IsAddRow Then
+            ' A value the cell could not take has shown its data error and kept the cell in edit
+            ' mode, so the row is not updated with it.
+            If Not stillInEdit AndAlso Me.updateModeValue = UpdateMode.OnCellChangeOrLostFocus AndAlso Me.ActiveRow IsNot Nothing AndAlso Me.ActiveRow.DataChanged AndAlso Not Me.ActiveRow.IsAddRow Then
                 Me.ActiveRow.Update()
             End If
         Finally

@@ -1280,6 +1280,8 @@ Public Class UltraGridLayout
         AddHandler editor.KeyPress, AddressOf Me.OnEditorKeyPress
         AddHandler editor.KeyUp, AddressOf Me.OnEditorKeyUp
         AddHandler editor.BeforeExitEditMode, AddressOf Me.OnEditorBeforeExitEditMode
+        AddHandler editor.BeforeDropDown, AddressOf Me.OnEditorBeforeDropDown
+        AddHandler editor.SelectionChangeCommitted, AddressOf Me.OnEditorSelectionChangeCommitted
     End Sub
 
     Friend Sub UnHookFromEditor()
@@ -1290,6 +1292,8 @@ Public Class UltraGridLayout
         RemoveHandler Me.hookedEditor.KeyPress, AddressOf Me.OnEditorKeyPress
         RemoveHandler Me.hookedEditor.KeyUp, AddressOf Me.OnEditorKeyUp
         RemoveHandler Me.hookedEditor.BeforeExitEditMode, AddressOf Me.OnEditorBeforeExitEditMode
+        RemoveHandler Me.hookedEditor.BeforeDropDown, AddressOf Me.OnEditorBeforeDropDown
+        RemoveHandler Me.hookedEditor.SelectionChangeCommitted, AddressOf Me.OnEditorSelectionChangeCommitted
         Me.hookedEditor = Nothing
     End Sub
 
@@ -1308,6 +1312,27 @@ Public Class UltraGridLayout
     Private Sub OnEditorKeyUp(ByVal sender As Object, ByVal e As KeyEventArgs)
         If Me.gridValue IsNot Nothing Then
             Me.gridValue.OnKeyUpForwarded(e)
+        End If
+    End Sub
+
+    ' The edited cell's value list drops down only when BeforeCellListDropDown lets it.
+    Private Sub OnEditorBeforeDropDown(ByVal sender As Object, ByVal e As CancelEventArgs)
+        Dim cell As UltraGridCell = Me.CellInEditMode
+        Dim grid As UltraGrid = TryCast(Me.gridValue, UltraGrid)
+        If cell Is Nothing OrElse grid Is Nothing Then
+            Return
+        End If
+        Dim args As New CancelableCellEventArgs(cell)
+        grid.FireBeforeCellListDropDown(args)
+        e.Cancel = args.Cancel
+    End Sub
+
+    ' An item picked from the edited cell's value list raises CellListSelect.
+    Private Sub OnEditorSelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs)
+        Dim cell As UltraGridCell = Me.CellInEditMode
+        Dim grid As UltraGrid = TryCast(Me.gridValue, UltraGrid)
+        If cell IsNot Nothing AndAlso grid IsNot Nothing Then
+            grid.FireCellListSelect(New CellEventArgs(cell))
         End If
     End Sub
 

@@ -97,6 +97,9 @@ Namespace Infragistics.Win
         Public Event KeyUp As KeyEventHandler
         Public Event BeforeExitEditMode As BeforeExitEditModeEventHandler
         Public Event AfterExitEditMode As EventHandler
+        ' Before the editor's list drops down (Cancel keeps it closed), and when an item of it is picked.
+        Public Event BeforeDropDown As CancelEventHandler
+        Public Event SelectionChangeCommitted As EventHandler
 
         Public ReadOnly Property ElementBeingEdited As EmbeddableUIElementBase
             Get
@@ -291,6 +294,17 @@ Namespace Infragistics.Win
 
         Protected Sub OnValueChanged()
             RaiseEvent ValueChanged(Me, EventArgs.Empty)
+        End Sub
+
+        ' True when a BeforeDropDown handler keeps the list closed.
+        Protected Function RaiseBeforeDropDown() As Boolean
+            Dim e As New CancelEventArgs()
+            RaiseEvent BeforeDropDown(Me, e)
+            Return e.Cancel
+        End Function
+
+        Protected Sub RaiseSelectionChangeCommitted()
+            RaiseEvent SelectionChangeCommitted(Me, EventArgs.Empty)
         End Sub
 
         Friend Sub RaiseKeyDown(e As KeyEventArgs)
@@ -711,7 +725,7 @@ Namespace Infragistics.Win
             Dim element As EmbeddableUIElementBase = Me.ElementBeingEdited
             Dim list As IValueList = Me.ValueListOf(element)
             Dim host As Control = element?.ControlElement?.DisplayControlOrOwner
-            If list Is Nothing OrElse host Is Nothing Then Return
+            If list Is Nothing OrElse host Is Nothing OrElse Me.RaiseBeforeDropDown() Then Return
             activeList = list
             list.Activate(Me)
             Dim index As Integer = -1
@@ -789,6 +803,7 @@ Namespace Infragistics.Win
             If index < 0 Then Return
             textBox.Text = activeList.GetText(index)
             textBox.SelectAll()
+            Me.RaiseSelectionChangeCommitted()
         End Sub
 
         Private Sub ResolveValueListAppearance(ByRef appData As AppearanceData, requestedProps As AppearancePropFlags) Implements IValueListOwner.ResolveValueListAppearance

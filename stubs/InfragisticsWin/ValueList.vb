@@ -387,6 +387,7 @@ Namespace Infragistics.Win
                 Me.TopMost = True
                 box = New ListBox() With {.Dock = DockStyle.Fill, .IntegralHeight = False, .BorderStyle = BorderStyle.FixedSingle}
                 AddHandler box.MouseUp, AddressOf OnBoxMouseUp
+                AddHandler box.KeyDown, AddressOf OnBoxKeyDown
                 Me.Controls.Add(box)
             End Sub
 
@@ -452,6 +453,20 @@ Namespace Infragistics.Win
             Private Sub OnBoxMouseUp(sender As Object, e As MouseEventArgs)
                 Dim index As Integer = box.IndexFromPoint(e.Location)
                 If e.Button = MouseButtons.Left AndAlso index >= 0 Then list.CommitSelection(index)
+            End Sub
+
+            ' The list has the focus while it is open: Down and Up move its selection (the owner is
+            ' told), Enter picks the selected item.
+            Private Sub OnBoxKeyDown(sender As Object, e As KeyEventArgs)
+                Select Case e.KeyCode
+                    Case Keys.Down, Keys.Up
+                        list.SelectedItemIndex = Math.Max(0, Math.Min(list.items.Count - 1, list.selectedIndex + If(e.KeyCode = Keys.Down, 1, -1)))
+                    Case Keys.Enter
+                        If list.selectedIndex >= 0 Then list.CommitSelection(list.selectedIndex)
+                    Case Else
+                        Return
+                End Select
+                e.Handled = True
             End Sub
 
             ' A button press outside the list closes it.

@@ -87,14 +87,18 @@ Public Class GridTests
         c.SelText = text.Substring(1)
     End Sub
 
-    ' The texts of the value list window that is open.
-    Private Function ListShown() As String()
+    ' The list box of the value list window that is open.
+    Private Shared Function OpenList() As ListBox
         For Each f As Form In Application.OpenForms
-            If f.Visible AndAlso f.Controls.Count = 1 AndAlso TypeOf f.Controls(0) Is ListBox Then
-                Return DirectCast(f.Controls(0), ListBox).Items.Cast(Of String)().ToArray()
-            End If
+            If f.Visible AndAlso f.Controls.Count = 1 AndAlso TypeOf f.Controls(0) Is ListBox Then Return DirectCast(f.Controls(0), ListBox)
         Next
         Return Nothing
+    End Function
+
+    ' The texts of the value list window that is open.
+    Private Function ListShown() As String()
+        Dim box As ListBox = OpenList()
+        Return If(box Is Nothing, Nothing, box.Items.Cast(Of String)().ToArray())
     End Function
 
     <Fact>
@@ -126,6 +130,21 @@ Public Class GridTests
     Public Sub FieldTypeCellDropsDownItsFiveTypes()
         Cell(0, "FieldType").DroppedDown = True
         Assert.Equal({"Bool", "Date", "Money", "Number", "Text"}, ListShown())
+    End Sub
+
+    <Fact>
+    Public Sub ValueListPicksByKeysAndRaisesTheGridsListEvents()
+        categories.ValueListItems.Add("Admin", "Admin")
+        Dim picked As UltraGridCell = Nothing
+        AddHandler grid.BeforeCellListDropDown, Sub(s, e) e.Cancel = e.Cell.Column.Key = "FieldType"
+        AddHandler grid.CellListSelect, Sub(s, e) picked = e.Cell
+        Cell(0, "FieldType").DroppedDown = True
+        Assert.Null(ListShown())
+        Cell(0, "Category").DroppedDown = True
+        PressKeys(OpenList(), Keys.Down, Keys.Enter)
+        Assert.Same(Cell(0, "Category"), picked)
+        grid.Act(UltraGridAction.ExitEditMode)
+        Assert.Equal("Admin", table.Rows(0)("Category"))
     End Sub
 
     <Fact>
@@ -214,18 +233,24 @@ Public Class GridTests
 
     ' A click on an item of the open value list window.
     Private Shared Sub Pick(ByVal text As String)
-        For Each f As Form In Application.OpenForms
-            Dim box As ListBox = If(f.Visible AndAlso f.Controls.Count = 1, TryCast(f.Controls(0), ListBox), Nothing)
-            If box Is Nothing Then Continue For
-            Dim r As Rectangle = box.GetItemRectangle(box.Items.IndexOf(text))
-            MouseUp(box, New Point(r.X + 2, r.Y + 2))
-            Return
-        Next
-        Throw New InvalidOperationException("no list")
+        Dim box As ListBox = OpenList()
+        Dim r As Rectangle = box.GetItemRectangle(box.Items.IndexOf(text))
+        MouseUp(box, New Point(r.X + 2, r.Y + 2))
     End Sub
 
     Private Shared Sub MouseUp(ByVal control As Control, ByVal p As Point)
-        GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0)})
+        Raise(control, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+    End Sub
+
+    ' Keys pressed in a window that has the focus.
+    Private Shared Sub PressKeys(ByVal control As Control, ByVal ParamArray keys As Keys())
+        For Each k As Keys In keys
+            Raise(control, "OnKeyDown", New KeyEventArgs(k))
+        Next
+    End Sub
+
+    Private Shared Sub Raise(ByVal control As Control, ByVal method As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {e})
     End Sub
 
     ' Runs fill on the modal dialog (form class name) once it shows.
@@ -287,10 +312,12 @@ Public Class GridTests
 
     <Fact>
     Public Sub ColumnResizesAndMovesWithTheMouse()
+        grid.DisplayLayout.Override.AllowRowFiltering = DefaultableBoolean.True
         Dim name As UltraGridColumn = grid.DisplayLayout.Bands(0).Columns("Name")
         Dim width As Integer = name.Width
         Dim r As Rectangle = HeaderOf("Name").Rect
-        grid.Drag(New Point(r.Right - 1, r.Y + r.Height \ 2), New Point(r.Right + 39, r.Y + r.Height \ 2))
+        ' The sizing edge begins over the filter button.
+        grid.Drag(New Point(r.Right - 2, r.Y + r.Height \ 2), New Point(r.Right + 38, r.Y + r.Height \ 2))
         Assert.Equal(width + 40, name.Width)
         grid.Drag(Center(HeaderOf("FieldType")), New Point(HeaderOf("Name").Rect.X + 3, r.Y + r.Height \ 2))
         Assert.True(grid.DisplayLayout.Bands(0).Columns("FieldType").Header.VisiblePosition < name.Header.VisiblePosition)
@@ -299,12 +326,16 @@ Public Class GridTests
     <Fact>
     Public Sub FilterDropDownHidesTheRowsThatFailAndAllShowsThemAgain()
         grid.DisplayLayout.Override.AllowRowFiltering = DefaultableBoolean.True
-        Dim button As UIElement = HeaderOf("Name").GetDescendant(GetType(FilterDropDownButtonUIElement))
-        grid.ClickOn(button)
+        Dim button As Func(Of UIElement) = Function() HeaderOf("Name").GetDescendant(GetType(FilterDropDownButtonUIElement))
+        grid.ClickOn(button())
         Assert.Equal({"(All)", "(Custom)", "(Blanks)", "(NonBlanks)", "Read", "Write"}, ListShown())
         Pick("Write")
         Assert.Equal({"Write"}, Names())
-        grid.ClickOn(button)
+        ' A filter no row meets keeps the headers, so it can be cleared.
+        grid.ClickOn(button())
+        Pick("(Blanks)")
+        Assert.Empty(Names())
+        grid.ClickOn(button())
         Pick("(All)")
         Assert.Equal({"Read", "Write"}, Names())
     End Sub
@@ -328,6 +359,45 @@ Public Class GridTests
     End Sub
 
     <Fact>
+    Public Sub CustomRowFiltersDialogOffersTheOperandsOfTheOperator()
+        grid.DisplayLayout.Override.AllowRowFiltering = DefaultableBoolean.True
+        Dim offered As New List(Of String())
+        Dim columnSelected As Boolean = True
+        WhenShown("CustomRowFiltersDialog",
+            Sub(f)
+                Dim conditions As UltraGrid = DirectCast(f, CustomRowFiltersDialog).Grid
+                For Each op As String In {"Equals", "Matches regular expression"}
+                    conditions.Rows(0).Cells("Operator").DroppedDown = True
+                    Pick(op)
+                    conditions.Rows(0).Cells("Operand").DroppedDown = True
+                    offered.Add(ListShown())
+                Next
+                conditions.DisplayLayout.Bands(0).Columns("Operand").Header.Selected = True
+                columnSelected = conditions.Selected.Columns.Count > 0
+                f.CancelButton.PerformClick()
+            End Sub)
+        grid.ClickOn(HeaderOf("Name").GetDescendant(GetType(FilterDropDownButtonUIElement)))
+        Pick("(Custom)")
+        Assert.Equal({"(Blanks)", "(DBNull)", "(Empty Text)", "[Key]", "[Category]", "[FieldType]"}, offered(0))
+        Assert.Equal("^[A-Z]", offered(1)(0))
+        Assert.False(columnSelected)
+    End Sub
+
+    <Fact>
+    Public Sub FooterFollowsTheFilterAndEditsAndShowsTwoDecimals()
+        table.Rows.Add(Nothing, "Open", "Files", 0)
+        Dim band As UltraGridBand = grid.DisplayLayout.Bands(0)
+        band.Columns("FieldType").ValueList = Nothing
+        band.Summaries.Add(SummaryType.Average, Nothing, band.Columns("FieldType"), SummaryPosition.UseSummaryPositionColumn, band.Columns("FieldType"))
+        Assert.Equal({"Average = 2.67"}, FooterTexts())
+        band.ColumnFilters(band.Columns("Name")).FilterConditions.Add(FilterComparisionOperator.NotEquals, "Open")
+        Assert.Equal({"Average = 4"}, FooterTexts())
+        Type(Cell(1, "FieldType"), "8")
+        grid.Act(UltraGridAction.ExitEditMode)
+        Assert.Equal({"Average = 5.5"}, FooterTexts())
+    End Sub
+
+    <Fact>
     Public Sub SummaryDialogAddsSummariesTheFooterShows()
         grid.DisplayLayout.Override.AllowRowSummaries = AllowRowSummaries.BasedOnDataType
         Assert.Null(HeaderOf("Name").GetDescendant(GetType(RowSummariesButtonUIElement)))
@@ -345,6 +415,8 @@ Public Class GridTests
     <Fact>
     Public Sub ComboDropsDownItsRowsAndThePickedRowGivesValueAndText()
         Dim combo As New UltraCombo() With {.Dock = DockStyle.Top, .DataSource = table, .ValueMember = "Key", .DisplayMember = "Name"}
+        Dim picks As Integer = 0
+        AddHandler combo.RowSelected, Sub(s, e) picks += 1
         form.Controls.Add(combo)
         combo.ToggleDropdown()
         Application.DoEvents()
@@ -353,6 +425,13 @@ Public Class GridTests
         Assert.False(combo.IsDroppedDown)
         Assert.Equal(1001, combo.Value)
         Assert.Equal("Write", combo.Text)
+        Assert.Equal(1, picks)
+        ' Keys in the open list: Up moves to the row above, Enter picks it.
+        combo.ToggleDropdown()
+        PressKeys(list, Keys.Up, Keys.Enter)
+        Assert.False(combo.IsDroppedDown)
+        Assert.Equal("Read", combo.Text)
+        Assert.Equal(2, picks)
     End Sub
 
     <Fact>

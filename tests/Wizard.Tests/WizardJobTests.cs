@@ -221,6 +221,21 @@ public class WizardJobTests
     }
 
     [Fact]
+    public void CustomFields_AKeyThatIsNoNumber_GivesTheDataErrorWhenTheGridIsLeft_AndKeepsTheOldKey()
+    {
+        var w = OpenAt(3);
+        UltraGrid grid = Get<UltraGrid>(w, "gridCustomField");
+        UltraGridCell key = grid.Rows[0].Cells["Key"];
+        grid.Focus();
+        key.Activate();
+        typeof(Control).GetMethod("OnKeyPress", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(grid, new object[] { new KeyPressEventArgs('a') });
+        key.SelText = "bc";
+        Assert.StartsWith("Unable to update the cell value", Answering(() => Get<Button>(w, "btnDeleteCustomField").Focus(), "OK").Single());
+        Assert.Equal(1000, key.Value);
+        w.Close();
+    }
+
+    [Fact]
     public void Encryption_RefusesAShortPassPhraseOrInitialVector()
     {
         var w = OpenAt(5);
