@@ -122,9 +122,7 @@ namespace SqlServerStandIn
             Check(raw.sqlite3_open(Path.Combine(Folder, name.ToLowerInvariant() + ".db"), out Db));
             Exec("CREATE TABLE IF NOT EXISTS __procedures(name TEXT PRIMARY KEY COLLATE NOCASE, definition TEXT)");
             Exec("CREATE TEMP TABLE sys_objects(name nvarchar(128) COLLATE NOCASE, object_id int, type char(2) COLLATE NOCASE, type_desc nvarchar(60) COLLATE NOCASE, schema_id int)");
-            Exec("CREATE TEMP TABLE sysobjects(name nvarchar(128) COLLATE NOCASE, id int, xtype char(2) COLLATE NOCASE, type char(2) COLLATE NOCASE, uid smallint)");
             Exec("CREATE TEMP TABLE information_schema_tables(TABLE_CATALOG nvarchar(128) COLLATE NOCASE, TABLE_SCHEMA nvarchar(128) COLLATE NOCASE, TABLE_NAME nvarchar(128) COLLATE NOCASE, TABLE_TYPE varchar(10) COLLATE NOCASE)");
-            Exec("CREATE TEMP TABLE information_schema_routines(SPECIFIC_CATALOG nvarchar(128) COLLATE NOCASE, SPECIFIC_SCHEMA nvarchar(128) COLLATE NOCASE, SPECIFIC_NAME nvarchar(128) COLLATE NOCASE, ROUTINE_CATALOG nvarchar(128) COLLATE NOCASE, ROUTINE_SCHEMA nvarchar(128) COLLATE NOCASE, ROUTINE_NAME nvarchar(128) COLLATE NOCASE, ROUTINE_TYPE nvarchar(20) COLLATE NOCASE)");
             Function("tsql_cast", 2, a => Conv.To(a[0], SqlType.Parse((string)a[1])));
             Function("tsql_objname", 1, a => a[0] == null ? null : ObjName((string)Conv.To(a[0], SqlType.NVar)));
             Function("tsql_add", 2, a => Add(a[0], a[1]));
@@ -279,18 +277,14 @@ namespace SqlServerStandIn
             return cols;
         }
 
-        // Fills the catalog tables behind sys.objects, sysobjects and INFORMATION_SCHEMA.
+        // Fills the catalog tables behind OBJECT_ID and INFORMATION_SCHEMA.TABLES.
         public void RefreshCatalog()
         {
             Exec("DELETE FROM temp.sys_objects");
             Exec("INSERT INTO temp.sys_objects SELECT name, rowid, 'U', 'USER_TABLE', 1 FROM main.sqlite_master WHERE type='table' AND name NOT LIKE 'sqlite%' AND name <> '__procedures'");
             Exec("INSERT INTO temp.sys_objects SELECT name, rowid + 1000000, 'P', 'SQL_STORED_PROCEDURE', 1 FROM main.__procedures");
-            Exec("DELETE FROM temp.sysobjects");
-            Exec("INSERT INTO temp.sysobjects SELECT name, object_id, type, type, 1 FROM temp.sys_objects");
             Exec("DELETE FROM temp.information_schema_tables");
             Exec("INSERT INTO temp.information_schema_tables SELECT ?1, 'dbo', name, 'BASE TABLE' FROM temp.sys_objects WHERE type = 'U'", Name);
-            Exec("DELETE FROM temp.information_schema_routines");
-            Exec("INSERT INTO temp.information_schema_routines SELECT ?1, 'dbo', name, ?1, 'dbo', name, 'PROCEDURE' FROM temp.sys_objects WHERE type = 'P'", Name);
         }
 
         public ProcDef GetProc(string name)
@@ -304,12 +298,11 @@ namespace SqlServerStandIn
             return d;
         }
 
-        public void SaveProc(ProcDef def, bool alter)
+        public void SaveProc(ProcDef def)
         {
             bool exists = Scalar("SELECT 1 FROM __procedures WHERE name = ?1", new object[] { def.Name }) != null;
-            if (!alter && (exists || TableExists(def.Name))) throw new TsqlError(2714, "There is already an object named '" + def.Name + "' in the database.");
-            if (alter && !exists) throw new TsqlError(208, "Invalid object name '" + def.Name + "'.");
-            Exec("INSERT OR REPLACE INTO __procedures(name, definition) VALUES (?1, ?2)", def.Name, def.Text);
+            if (exists || TableExists(def.Name)) throw new TsqlError(2714, "There is already an object named '" + def.Name + "' in the database.");
+            Exec("INSERT INTO __procedures(name, definition) VALUES (?1, ?2)", def.Name, def.Text);
             procs.Remove(def.Name);
         }
 

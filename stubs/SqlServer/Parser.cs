@@ -1,4 +1,4 @@
-// Stands in for Microsoft SQL Server: reads the T-SQL subset named in notes/tsql-subset.md into statements.
+// Stands in for Microsoft SQL Server: reads the T-SQL that reaches it into statements.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -83,31 +83,29 @@ namespace SqlServerStandIn
     class Source { public string Join; public List<string> Table; public Select Sub; public string Alias; public Expr On; }
     class Select
     {
-        public bool Distinct; public Expr Top; public List<SelItem> Items = new List<SelItem>();
-        public List<Source> From = new List<Source>(); public Expr Where, Having;
-        public List<Expr> GroupBy = new List<Expr>(); public List<KeyValuePair<Expr, bool>> OrderBy = new List<KeyValuePair<Expr, bool>>();
+        public bool Distinct; public List<SelItem> Items = new List<SelItem>();
+        public List<Source> From = new List<Source>(); public Expr Where;
+        public List<KeyValuePair<Expr, bool>> OrderBy = new List<KeyValuePair<Expr, bool>>();
     }
 
     // ---- statements ----
     abstract class Stmt { }
     class Block : Stmt { public List<Stmt> Body = new List<Stmt>(); }
-    class Declare : Stmt { public List<Tuple<string, SqlType, Expr>> Vars = new List<Tuple<string, SqlType, Expr>>(); }
     class SetVar : Stmt { public string Name; public Expr E; }
     class SetOpt : Stmt { public string Name; public bool On; }
     class SelectStmt : Stmt { public Select Q; }
-    class Insert : Stmt { public List<string> Table; public List<string> Cols; public List<List<Expr>> Rows; public Select Q; }
+    class Insert : Stmt { public List<string> Table; public List<string> Cols; public List<List<Expr>> Rows; }
     class Update : Stmt { public List<string> Table; public List<KeyValuePair<string, Expr>> Sets = new List<KeyValuePair<string, Expr>>(); public Expr Where; }
     class Delete : Stmt { public List<string> Table; public Expr Where; }
     class If : Stmt { public Expr Cond; public Stmt Then, Else; }
     class Return : Stmt { public Expr E; }
-    class Print : Stmt { public Expr E; }
     class ExecStr : Stmt { public Expr E; }
     class ExecArg { public string Name; public Expr E; public bool Default, Output; }
     class ExecProc : Stmt { public string RetVar; public List<string> Proc; public List<ExecArg> Args = new List<ExecArg>(); }
     class ColDef { public string Name; public SqlType T; public bool NotNull, Identity, Pk, Unique; public Expr Default; }
     class CreateTable : Stmt { public List<string> Table; public List<ColDef> Cols = new List<ColDef>(); public List<string> Pk; public List<List<string>> Uniques = new List<List<string>>(); }
     class Drop : Stmt { public bool Proc, IfExists; public List<List<string>> Names = new List<List<string>>(); }
-    class CreateProc : Stmt { public ProcDef Def; public bool Alter; }
+    class CreateProc : Stmt { public ProcDef Def; }
 
     class ProcParam { public string Name; public SqlType T; public Expr Default; public bool Output; }
     class ProcDef { public string Name, Text; public List<ProcParam> Params = new List<ProcParam>(); public Block Body; }
@@ -191,7 +189,7 @@ namespace SqlServerStandIn
                 else
                 {
                     string two = p + 1 < n ? src.Substring(p, 2) : "";
-                    if (two == "<>" || two == "!=" || two == ">=" || two == "<=" || two == "!<" || two == "!>" || two == "+=" || two == "-=") { tk.S = two; p += 2; }
+                    if (two == "<>" || two == "!=" || two == ">=" || two == "<=" || two == "!<" || two == "!>") { tk.S = two; p += 2; }
                     else { tk.S = ch.ToString(); p++; }
                     tk.K = TK.Op;
                 }
@@ -225,7 +223,7 @@ namespace SqlServerStandIn
 
         string VarName() { if (Cur.K != TK.Var || Cur.S.StartsWith("@@")) throw Syntax(); return t[i++].S; }
 
-        // A char type without a length is 1 long, or 30 in CAST/CONVERT, as in SQL Server.
+        // A char type without a length is 1 long, or 30 in CAST, as in SQL Server.
         public SqlType Type(bool cast = false)
         {
             var name = Name(); int len = 0;
@@ -253,7 +251,7 @@ namespace SqlServerStandIn
             {
                 while (AcceptOp(";")) { }
                 if (Cur.K == TK.End) return list;
-                if ((IsKw("create") || IsKw("alter")) && (IsKw("proc", 1) || IsKw("procedure", 1)))
+                if (IsKw("create") && (IsKw("proc", 1) || IsKw("procedure", 1)))
                 {
                     if (list.Count > 0) throw new TsqlError(111, "'CREATE/ALTER PROCEDURE' must be the first statement in a query batch.", 15);
                     list.Add(ProcCreate());
@@ -276,30 +274,14 @@ namespace SqlServerStandIn
                     if (IsKw("tran") || IsKw("transaction") || IsKw("try")) throw Syntax();
                     var b = new Block();
                     while (true) { while (AcceptOp(";")) { } if (AcceptKw("end")) return b; if (Cur.K == TK.End) throw Syntax(); b.Body.Add(Statement()); }
-                case "declare":
-                    {
-                        i++; var d = new Declare();
-                        do
-                        {
-                            var n = VarName(); AcceptKw("as"); var ty = Type(); Expr init = null;
-                            if (AcceptOp("=")) init = Expression();
-                            d.Vars.Add(Tuple.Create(n, ty, init));
-                        } while (AcceptOp(","));
-                        return d;
-                    }
                 case "set":
                     {
                         i++;
                         if (Cur.K == TK.Var)
                         {
                             var n = VarName();
-                            if (AcceptOp("=")) return new SetVar { Name = n, E = Expression() };
-                            if (IsOp("+=") || IsOp("-="))
-                            {
-                                string op = t[i++].S.Substring(0, 1);
-                                return new SetVar { Name = n, E = new Binary { Op = op, L = new VarRef { Name = n }, R = Expression() } };
-                            }
-                            throw Syntax();
+                            ExpectOp("=");
+                            return new SetVar { Name = n, E = Expression() };
                         }
                         var opt = Name();
                         while (AcceptOp(",")) Name();
@@ -311,25 +293,20 @@ namespace SqlServerStandIn
                     {
                         i++; AcceptKw("into");
                         var ins = new Insert { Table = MultiName() };
-                        if (IsOp("(") && !IsKw("select", 1))
+                        if (AcceptOp("("))
                         {
-                            i++; ins.Cols = new List<string>();
+                            ins.Cols = new List<string>();
                             do ins.Cols.Add(Name()); while (AcceptOp(","));
                             ExpectOp(")");
                         }
-                        if (AcceptKw("values"))
+                        ExpectKw("values");
+                        ins.Rows = new List<List<Expr>>();
+                        do
                         {
-                            ins.Rows = new List<List<Expr>>();
-                            do
-                            {
-                                ExpectOp("("); var row = new List<Expr>();
-                                do row.Add(Expression()); while (AcceptOp(","));
-                                ExpectOp(")"); ins.Rows.Add(row);
-                            } while (AcceptOp(","));
-                        }
-                        else if (AcceptKw("default")) { ExpectKw("values"); ins.Rows = new List<List<Expr>>(); }
-                        else if (IsKw("select") || IsOp("(")) ins.Q = Query();
-                        else throw Syntax();
+                            ExpectOp("("); var row = new List<Expr>();
+                            do row.Add(Expression()); while (AcceptOp(","));
+                            ExpectOp(")"); ins.Rows.Add(row);
+                        } while (AcceptOp(","));
                         return ins;
                     }
                 case "update":
@@ -352,7 +329,6 @@ namespace SqlServerStandIn
                         if (AcceptKw("where")) d.Where = Expression();
                         return d;
                     }
-                case "truncate": i++; ExpectKw("table"); return new Delete { Table = MultiName() };
                 case "if":
                     {
                         i++; var s = new If { Cond = Expression() };
@@ -368,7 +344,6 @@ namespace SqlServerStandIn
                             || (Cur.K == TK.Ident && !Reserved.Contains(Cur.S) && IsOp("(", 1))) r.E = Expression();
                         return r;
                     }
-                case "print": i++; return new Print { E = Expression() };
                 case "exec": case "execute":
                     i++;
                     if (AcceptOp("("))
@@ -470,7 +445,6 @@ namespace SqlServerStandIn
         Stmt ProcCreate()
         {
             int start = Cur.Pos;
-            bool alter = IsKw("alter");
             i += 2;
             var def = new ProcDef();
             var name = MultiName();
@@ -496,7 +470,7 @@ namespace SqlServerStandIn
             def.Body = new Block();
             while (true) { while (AcceptOp(";")) { } if (Cur.K == TK.End) break; def.Body.Body.Add(Statement()); }
             def.Text = src.Substring(start);
-            return new CreateProc { Def = def, Alter = alter };
+            return new CreateProc { Def = def };
         }
 
         // ---- queries ----
@@ -506,12 +480,6 @@ namespace SqlServerStandIn
             ExpectKw("select");
             var q = new Select();
             if (AcceptKw("distinct")) q.Distinct = true; else AcceptKw("all");
-            if (AcceptKw("top"))
-            {
-                if (AcceptOp("(")) { q.Top = Expression(); ExpectOp(")"); }
-                else if (Cur.K == TK.Num || Cur.K == TK.Var) q.Top = Primary();
-                else throw Syntax();
-            }
             do
             {
                 var it = new SelItem();
@@ -534,20 +502,13 @@ namespace SqlServerStandIn
                     string j = null;
                     if (AcceptKw("join")) j = "JOIN";
                     else if (AcceptKw("inner")) { ExpectKw("join"); j = "JOIN"; }
-                    else if (AcceptKw("cross")) { ExpectKw("join"); j = "CROSS JOIN"; }
-                    else if (IsKw("left") || IsKw("right") || IsKw("full"))
-                    {
-                        j = t[i++].S.ToUpperInvariant() + " JOIN"; AcceptKw("outer"); ExpectKw("join");
-                    }
                     if (j == null) break;
                     var s = TableSource(j);
-                    if (j != "CROSS JOIN") { ExpectKw("on"); s.On = Expression(); }
+                    ExpectKw("on"); s.On = Expression();
                     q.From.Add(s);
                 }
             }
             if (AcceptKw("where")) q.Where = Expression();
-            if (IsKw("group") && IsKw("by", 1)) { i += 2; do q.GroupBy.Add(Expression()); while (AcceptOp(",")); }
-            if (AcceptKw("having")) q.Having = Expression();
             if (IsKw("order") && IsKw("by", 1))
             {
                 i += 2;
@@ -570,7 +531,6 @@ namespace SqlServerStandIn
             else s.Table = MultiName();
             if (AcceptKw("as")) s.Alias = Name();
             else if (Cur.K == TK.QIdent || (Cur.K == TK.Ident && !Reserved.Contains(Cur.S))) s.Alias = t[i++].S;
-            if (IsKw("with") && IsOp("(", 1)) { i += 2; while (!AcceptOp(")")) { if (Cur.K == TK.End) throw Syntax(); i++; } }
             if (s.Sub != null && s.Alias == null) throw Syntax();
             return s;
         }
@@ -690,11 +650,10 @@ namespace SqlServerStandIn
                 var kw = c.S.ToLowerInvariant();
                 if (kw == "null") { i++; return new Lit { V = null }; }
                 if (kw == "case") return Case();
-                if ((kw == "cast" || kw == "convert") && IsOp("(", 1))
+                if (kw == "cast" && IsOp("(", 1))
                 {
                     i += 2; var ce = new CastE();
-                    if (kw == "cast") { ce.E = Expression(); ExpectKw("as"); ce.T = Type(true); }
-                    else { ce.T = Type(true); ExpectOp(","); ce.E = Expression(); if (AcceptOp(",")) Expression(); }
+                    ce.E = Expression(); ExpectKw("as"); ce.T = Type(true);
                     ExpectOp(")");
                     return ce;
                 }

@@ -139,13 +139,6 @@ namespace SqlServerStandIn
             switch (s)
             {
                 case Block b: foreach (var x in b.Body) Exec(x, sc); break;
-                case Declare d:
-                    foreach (var v in d.Vars)
-                    {
-                        if (sc.Vars.ContainsKey(v.Item1)) throw new TsqlError(134, "The variable name '" + v.Item1 + "' has already been declared. Variable names must be unique within a query batch or stored procedure.", 15);
-                        sc.Vars[v.Item1] = new Variable { T = v.Item2, V = v.Item3 == null ? null : Conv.To(Eval(v.Item3, sc), v.Item2) };
-                    }
-                    break;
                 case SetVar sv:
                     var target = Var(sv.Name, sc);
                     target.V = Conv.To(Eval(sv.E, sc), target.T);
@@ -169,7 +162,6 @@ namespace SqlServerStandIn
                     break;
                 case Return r:
                     throw new ReturnSignal { Value = r.E == null ? 0 : (long)(Conv.To(Eval(r.E, sc), SqlType.Int) ?? 0L) };
-                case Print p: Out.Info((string)Conv.To(Eval(p.E, sc), SqlType.NVar) ?? ""); break;
                 case ExecStr es:
                     {
                         var stmts = new Parser((string)Conv.To(Eval(es.E, sc), new SqlType("nvarchar", -1)) ?? "").Batch();
@@ -210,7 +202,7 @@ namespace SqlServerStandIn
                         else if (!dr.IfExists) throw new TsqlError(3701, "Cannot drop the table '" + name + "', because it does not exist or you do not have permission.", 11);
                     }
                     break;
-                case CreateProc cp: Db.SaveProc(cp.Def, cp.Alter); break;
+                case CreateProc cp: Db.SaveProc(cp.Def); break;
                 default: throw new TsqlError(102, "Incorrect syntax.", 15);
             }
         }
@@ -283,23 +275,18 @@ namespace SqlServerStandIn
             foreach (var n in names) if (!cols.ContainsKey(n)) throw new TsqlError(207, "Invalid column name '" + n + "'.");
             var t = new Sql { Sc = sc };
             t.B.Append("INSERT INTO ").Append(Q(table));
-            if (names.Count > 0 && (ins.Rows == null || ins.Rows.Count > 0)) t.B.Append(" (").Append(string.Join(", ", names.Select(Q))).Append(")");
-            if (ins.Q != null) { t.B.Append(" "); Query(ins.Q, t, false); }
-            else if (ins.Rows.Count == 0) t.B.Append(" DEFAULT VALUES");
-            else
+            if (names.Count > 0) t.B.Append(" (").Append(string.Join(", ", names.Select(Q))).Append(")");
+            t.B.Append(" VALUES ");
+            for (int r = 0; r < ins.Rows.Count; r++)
             {
-                t.B.Append(" VALUES ");
-                for (int r = 0; r < ins.Rows.Count; r++)
-                {
-                    var row = ins.Rows[r];
-                    if (row.Count != names.Count)
-                        throw new TsqlError(row.Count < names.Count ? 109 : 110, row.Count < names.Count
-                            ? "There are more columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement."
-                            : "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.", 15);
-                    t.B.Append(r > 0 ? ", (" : "(");
-                    for (int k = 0; k < row.Count; k++) { if (k > 0) t.B.Append(", "); Assigned(row[k], cols[names[k]], t); }
-                    t.B.Append(")");
-                }
+                var row = ins.Rows[r];
+                if (row.Count != names.Count)
+                    throw new TsqlError(row.Count < names.Count ? 109 : 110, row.Count < names.Count
+                        ? "There are more columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement."
+                        : "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.", 15);
+                t.B.Append(r > 0 ? ", (" : "(");
+                for (int k = 0; k < row.Count; k++) { if (k > 0) t.B.Append(", "); Assigned(row[k], cols[names[k]], t); }
+                t.B.Append(")");
             }
             Dml(t, sc, CmdInsert, cols.Values.Any(c => c.Name == "identity"));
         }
@@ -377,10 +364,7 @@ namespace SqlServerStandIn
         string TableName(List<string> parts, Sql t)
         {
             string last = parts[parts.Count - 1].ToLowerInvariant(), schema = parts.Count > 1 ? parts[parts.Count - 2].ToLowerInvariant() : "";
-            if (schema == "information_schema" && (last == "tables" || last == "routines")) { t.Catalog = true; return "temp.information_schema_" + last; }
-            if (schema == "sys" && last == "objects") { t.Catalog = true; return "temp.sys_objects"; }
-            if (schema == "sys" && (last == "tables" || last == "procedures")) { t.Catalog = true; return "(SELECT * FROM temp.sys_objects WHERE type = '" + (last == "tables" ? "U" : "P") + "')"; }
-            if (last == "sysobjects") { t.Catalog = true; return "temp.sysobjects"; }
+            if (schema == "information_schema" && last == "tables") { t.Catalog = true; return "temp.information_schema_tables"; }
             return Q(parts[parts.Count - 1]);
         }
 
@@ -410,14 +394,11 @@ namespace SqlServerStandIn
                 if (s.Sub != null) { b.Append("("); Query(s.Sub, t, false); b.Append(")"); }
                 else b.Append(TableName(s.Table, t));
                 if (s.Alias != null) b.Append(" AS ").Append(Q(s.Alias));
-                else if (s.Table != null && (s.Table.Count > 1 || s.Table[0].Equals("sysobjects", StringComparison.OrdinalIgnoreCase))) b.Append(" AS ").Append(Q(s.Table[s.Table.Count - 1]));
+                else if (s.Table != null && s.Table.Count > 1) b.Append(" AS ").Append(Q(s.Table[s.Table.Count - 1]));
                 if (s.On != null) { b.Append(" ON "); E(s.On, t); }
             }
             if (q.Where != null) { b.Append(" WHERE "); E(q.Where, t); }
-            for (int k = 0; k < q.GroupBy.Count; k++) { b.Append(k == 0 ? " GROUP BY " : ", "); E(q.GroupBy[k], t); }
-            if (q.Having != null) { b.Append(" HAVING "); E(q.Having, t); }
             for (int k = 0; k < q.OrderBy.Count; k++) { b.Append(k == 0 ? " ORDER BY " : ", "); E(q.OrderBy[k].Key, t); if (q.OrderBy[k].Value) b.Append(" DESC"); }
-            if (q.Top != null) { b.Append(" LIMIT "); E(q.Top, t); }
             t.Hints = hints;
         }
 
@@ -437,7 +418,6 @@ namespace SqlServerStandIn
                 case SysVar sv:
                     if (sv.Name == "@@identity") Bind(t, identity);
                     else if (sv.Name == "@@rowcount") Bind(t, rowCount);
-                    else if (sv.Name == "@@error" || sv.Name == "@@trancount") b.Append('0');
                     else throw new TsqlError(137, "Must declare the scalar variable \"" + sv.Name + "\".", 15);
                     break;
                 case ColRef c:
@@ -498,9 +478,6 @@ namespace SqlServerStandIn
                     b.Append(")");
                     return;
                 case "isnull": b.Append("ifnull("); Args(f, t, 2); b.Append(")"); return;
-                case "coalesce": b.Append("coalesce("); Args(f, t, -1); b.Append(")"); return;
-                case "upper": case "lower": case "ltrim": case "rtrim": b.Append(f.Name).Append("("); Args(f, t, 1); b.Append(")"); return;
-                case "len": b.Append("length(rtrim("); Args(f, t, 1); b.Append("))"); return;
                 case "getdate": Args(f, t, 0); b.Append("strftime('%Y-%m-%d %H:%M:%f', 'now', 'localtime')"); return;
                 case "scope_identity": Args(f, t, 0); Bind(t, t.Sc.Identity); return;
                 case "object_id":
@@ -511,26 +488,13 @@ namespace SqlServerStandIn
                     if (f.Args.Count > 1) { b.Append(" AND type = tsql_objname("); E(f.Args[1], t); b.Append(")"); }
                     b.Append(")");
                     return;
-                case "objectproperty":
-                    {
-                        if (f.Args.Count != 2) throw new TsqlError(174, "The objectproperty function requires 2 argument(s).", 15);
-                        var prop = (f.Args[1] as Lit)?.V as string ?? "";
-                        string test = prop.Equals("IsProcedure", StringComparison.OrdinalIgnoreCase) ? "type = 'P'"
-                            : prop.Equals("IsUserTable", StringComparison.OrdinalIgnoreCase) || prop.Equals("IsTable", StringComparison.OrdinalIgnoreCase) ? "type = 'U'" : null;
-                        if (test == null) { b.Append("NULL"); return; }
-                        t.Catalog = true;
-                        b.Append("(SELECT CASE WHEN ").Append(test).Append(" THEN 1 ELSE 0 END FROM temp.sys_objects WHERE object_id = ");
-                        E(f.Args[0], t);
-                        b.Append(")");
-                        return;
-                    }
                 default: throw new TsqlError(195, "'" + f.Name + "' is not a recognized built-in function name.", 15);
             }
         }
 
         void Args(Func f, Sql t, int count)
         {
-            if (count >= 0 && f.Args.Count != count) throw new TsqlError(174, "The " + f.Name + " function requires " + count + " argument(s).", 15);
+            if (f.Args.Count != count) throw new TsqlError(174, "The " + f.Name + " function requires " + count + " argument(s).", 15);
             for (int k = 0; k < f.Args.Count; k++) { if (k > 0) t.B.Append(", "); E(f.Args[k], t); }
         }
 
@@ -570,10 +534,10 @@ namespace SqlServerStandIn
                 case Func f:
                     switch (f.Name)
                     {
-                        case "count": case "len": case "object_id": case "objectproperty": return SqlType.Int;
+                        case "count": case "object_id": return SqlType.Int;
                         case "getdate": return SqlType.DateTime;
                         case "scope_identity": return SqlType.Numeric;
-                        case "isnull": case "coalesce": return f.Args.Select(a => Infer(a, t)).FirstOrDefault(x => x != null);
+                        case "isnull": return f.Args.Select(a => Infer(a, t)).FirstOrDefault(x => x != null);
                         default: return f.Args.Count > 0 ? Infer(f.Args[0], t) : null;
                     }
             }

@@ -24,7 +24,6 @@ namespace SqlServerStandIn
         void UsVar(string s) { w.Write((ushort)s.Length); w.Write(Encoding.Unicode.GetBytes(s)); }
 
         public void Error(TsqlError e) { Message(0xAA, e.Number, e.State, e.Class, e.Message); }
-        public void Info(string msg) { Message(0xAB, 0, 1, 0, msg); }
 
         void Message(byte token, int number, int state, int cls, string msg)
         {
