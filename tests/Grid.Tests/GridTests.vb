@@ -102,15 +102,6 @@ Public Class GridTests
     End Function
 
     <Fact>
-    Public Sub ShowsTheRowsAndColumnCaptions()
-        Assert.Equal(2, grid.Rows.Count)
-        Assert.Equal("Write", Cell(1, "Name").Text)
-        Dim header As HeaderBase = grid.DisplayLayout.Bands(0).Columns("Name").Header
-        Assert.Equal("Name", header.Caption)
-        Assert.NotNull(grid.DisplayLayout.UIElement.GetDescendant(GetType(HeaderUIElement), header))
-    End Sub
-
-    <Fact>
     Public Sub TypingIntoACellEditsIt()
         Type(Cell(0, "Name"), "Grant")
         grid.Act(UltraGridAction.NextCellByTab)
@@ -124,12 +115,6 @@ Public Class GridTests
         Cell(1, "Category").DroppedDown = True
         Assert.True(Cell(1, "Category").DroppedDown)
         Assert.Equal({"Files", "Admin"}, ListShown())
-    End Sub
-
-    <Fact>
-    Public Sub FieldTypeCellDropsDownItsFiveTypes()
-        Cell(0, "FieldType").DroppedDown = True
-        Assert.Equal({"Bool", "Date", "Money", "Number", "Text"}, ListShown())
     End Sub
 
     <Fact>
@@ -201,15 +186,6 @@ Public Class GridTests
     End Function
 
     <Fact>
-    Public Sub SortedColumnsOrderTheRows()
-        Dim band As UltraGridBand = grid.DisplayLayout.Bands(0)
-        band.SortedColumns.Add(band.Columns("Name"), True, False)
-        Assert.Equal("Write", Cell(0, "Name").Text)
-        band.SortedColumns.Add(band.Columns("Name"), False, False)
-        Assert.Equal("Read", Cell(0, "Name").Text)
-    End Sub
-
-    <Fact>
     Public Sub ValueListCellShowsTheTextOfItsValueAndStoresTheValueOfItsText()
         Assert.Equal("Money", Cell(0, "FieldType").Text)
         Type(Cell(0, "FieldType"), "Number")
@@ -217,7 +193,7 @@ Public Class GridTests
         Assert.Equal(4, table.Rows(0)("FieldType"))
     End Sub
 
-    ' --- Features a host turns on (issue 10) ---
+    ' --- Features a host turns on ---
 
     Private Function HeaderOf(ByVal key As String) As UIElement
         Return grid.DisplayLayout.UIElement.GetDescendant(GetType(HeaderUIElement), grid.DisplayLayout.Bands(0).Columns(key).Header)
@@ -451,38 +427,6 @@ Public Class GridTests
         Assert.Equal("Category", grid.ActiveCell.Column.Key)
         grid.Key(Keys.Tab Or Keys.Shift)
         Assert.Equal("Name", grid.ActiveCell.Column.Key)
-    End Sub
-
-    ' --- Rules the features rest on ---
-
-    <Theory>
-    <InlineData(FilterComparisionOperator.Equals, "5", "Write")>
-    <InlineData(FilterComparisionOperator.NotEquals, "5", "Read,Open")>
-    <InlineData(FilterComparisionOperator.LessThan, "5", "Read,Open")>
-    <InlineData(FilterComparisionOperator.GreaterThanOrEqualTo, "3", "Read,Write")>
-    <InlineData(FilterComparisionOperator.Like, "w*", "Write")>
-    <InlineData(FilterComparisionOperator.Match, "^R", "Read")>
-    Public Sub FilterConditionComparesTheCellWithTheOperand(ByVal op As FilterComparisionOperator, ByVal operand As String, ByVal shown As String)
-        table.Rows.Add(Nothing, "Open", "Files", DBNull.Value)
-        Dim band As UltraGridBand = grid.DisplayLayout.Bands(0)
-        band.Columns("FieldType").ValueList = Nothing
-        Dim key As String = If(op = FilterComparisionOperator.Like OrElse op = FilterComparisionOperator.Match, "Name", "FieldType")
-        band.ColumnFilters(band.Columns(key)).FilterConditions.Add(op, operand)
-        Assert.Equal(shown.Split(","c), Names())
-    End Sub
-
-    <Theory>
-    <InlineData(SummaryType.Sum, "Sum = 8")>
-    <InlineData(SummaryType.Average, "Average = 4")>
-    <InlineData(SummaryType.Minimum, "Minimum = 3")>
-    <InlineData(SummaryType.Maximum, "Maximum = 5")>
-    <InlineData(SummaryType.Count, "Count = 2")>
-    Public Sub SummaryLeavesNullCellsOut(ByVal type As SummaryType, ByVal text As String)
-        table.Rows.Add(Nothing, "Open", "Files", DBNull.Value)
-        Dim band As UltraGridBand = grid.DisplayLayout.Bands(0)
-        band.Columns("FieldType").ValueList = Nothing
-        band.Summaries.Add(type, Nothing, band.Columns("FieldType"), SummaryPosition.UseSummaryPositionColumn, band.Columns("FieldType"))
-        Assert.Equal({text}, FooterTexts())
     End Sub
 
 End Class

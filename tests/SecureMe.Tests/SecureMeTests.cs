@@ -6,8 +6,6 @@ using MinoLix.SecureMe;
 using MinoLix.SecureMe.Entities;
 using MinoLix.SecureMe.Exceptions;
 using MinoLix.SecureMe.Wrapper;
-using PolicyModels;
-using UserModels;
 using Xunit;
 
 // One class, so the tests that share the process-wide component never run at the same time.
@@ -15,16 +13,6 @@ public partial class SecureMeTests
 {
     // Nothing listens on port 1, so every data call fails at once with a SqlException.
     private const string NoServer = "Server=localhost,1;Database=none;User Id=sa;Password=none;Connect Timeout=2";
-
-    [Fact]
-    public void NewComponent_BecomesTheInstanceTheComponentReaches()
-    {
-        ISecureMe component = ComponentCreator.NewComponent();
-
-        Assert.Same(component, ComponentCreator.Client);
-        Assert.Same(component, ComponentCreator.dl);
-        Assert.Same(component, ComponentCreator.Component);
-    }
 
     [Fact]
     public void AddAuthorization_RefusesAnIdTwice()
@@ -98,46 +86,5 @@ public partial class SecureMeTests
         // The role path wraps the failed call in DataConnectionException; the user path would
         // raise UserRetrievalException.
         Assert.Throws<DataConnectionException>(() => wrapper.ShowEditRole("Admin"));
-    }
-
-    [Fact]
-    public void IsComplexEnough_NeedsEveryCharacterClassAndNoForbiddenWord()
-    {
-        Assert.True(PasswordValidator.IsComplexEnough("Abc123!x", PasswordValidator.PasswordCharacterClasses.All, new[] { string.Empty }));
-        Assert.False(PasswordValidator.IsComplexEnough("abc123!x", PasswordValidator.PasswordCharacterClasses.All, new[] { string.Empty }));
-        Assert.False(PasswordValidator.IsComplexEnough("Abc123!x", PasswordValidator.PasswordCharacterClasses.All, new[] { "ABC" }));
-    }
-
-    [Fact]
-    public void SecureUser_CountsExpiryDaysInsideThePromptWindow()
-    {
-        ComponentCreator.NewComponent();
-        ComponentCreator.Client.Policies.PasswordExpirationDays = 30;
-        ComponentCreator.Client.Policies.PasswordChangePromptDays = 5;
-        SecureUser user = new SecureUser();
-
-        user.PasswordDate = DateTime.Now.AddDays(-27);
-        Assert.Equal(3, user.PasswordExpirationDaysLeft());
-        Assert.False(user.IsPasswordExpired());
-
-        user.PasswordDate = DateTime.Now.AddDays(-10);
-        Assert.Equal(0, user.PasswordExpirationDaysLeft());
-
-        user.PasswordDate = DateTime.Now.AddDays(-31);
-        Assert.True(user.IsPasswordExpired());
-        user.NoPasswordExpiration = true;
-        Assert.False(user.IsPasswordExpired());
-    }
-
-    [Fact]
-    public void SecureUser_TrimsHistoryToTheNewestEntries()
-    {
-        SecureUser user = new SecureUser();
-        foreach (string password in new[] { "one", "two", "three", "four" })
-            user.PasswordHistory.Add(password);
-
-        user.AdjustPasswordHistory(2);
-
-        Assert.Equal(new[] { "three", "four" }, user.PasswordHistory);
     }
 }

@@ -81,15 +81,19 @@ public partial class SecureMeTests
     }
 
     [Fact]
-    public void Logon_RefusesAWrongPasswordAnUnknownUserAndADisabledUser()
+    public void Logon_RefusesAWrongPasswordAnUnknownUserADisabledUserAndASharedStoredPassword()
     {
         ISecureMe component = NewComponentOnDatabase();
-        AddUser("ann", "Secret1!");
+        SecureUser ann = AddUser("ann", "Secret1!");
         AddUser("bob", "Secret2!", u => u.Disabled = true);
 
         Assert.Equal(LogonAttemptResult.PasswordIncorrect, Logon(component.GetLogonSession(), "ann", "wrong"));
         Assert.Equal(LogonAttemptResult.UserDoestNotExists, Logon(component.GetLogonSession(), "nobody", "Secret1!"));
         Assert.Equal(LogonAttemptResult.UserIsDisabled, Logon(component.GetLogonSession(), "bob", "Secret2!"));
+        AddUser("carl", "Secret3!");
+        Execute(component.ConnectionString, "UPDATE SecurityUsers SET SecurityUsers_Password = @password WHERE SecurityUsers_UserName = @name",
+            new SqlParameter("@password", ann.EncryptedPassword), new SqlParameter("@name", "carl"));
+        Assert.Equal(LogonAttemptResult.PasswordNotUnique, Logon(component.GetLogonSession(), "ann", "Secret1!"));
         Assert.Null(component.CurrentUser);
     }
 
@@ -132,18 +136,6 @@ public partial class SecureMeTests
         Assert.Equal(PasswordUpdateAttemptResult.PasswordWasUpdated, session.UpdatePassword("ann", "Third3!"));
         Assert.Equal(PasswordUpdateAttemptResult.PasswordWasAlreadyUsed, session.UpdatePassword("ann", "Second2!"));
         Assert.Equal(PasswordUpdateAttemptResult.PasswordWasAlreadyUsed, session.UpdatePassword("ann", "Third3!"));
-    }
-
-    [Fact]
-    public void Logon_RefusesAStoredPasswordThatTwoUsersShare()
-    {
-        ISecureMe component = NewComponentOnDatabase();
-        SecureUser ann = AddUser("ann", "Secret1!");
-        AddUser("bob", "Secret2!");
-        Execute(component.ConnectionString, "UPDATE SecurityUsers SET SecurityUsers_Password = @password WHERE SecurityUsers_UserName = 'bob'",
-            new SqlParameter("@password", ann.EncryptedPassword));
-
-        Assert.Equal(LogonAttemptResult.PasswordNotUnique, Logon(component.GetLogonSession(), "ann", "Secret1!"));
     }
 
     [Fact]
