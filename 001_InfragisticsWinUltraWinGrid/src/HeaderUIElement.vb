@@ -396,7 +396,7 @@ Public Class HeaderUIElement
 	''' <seealso cref="Column"/>
 	''' <seealso cref="Band"/>
 	''' <seealso cref="UltraGrid"/>
-	Public Overrides Property Enabled As Boolean
+	Public Overrides ReadOnly Property Enabled As Boolean
 		Get
 			' A disabled header disables the element regardless of the base state.
 			If Not Me.Header.Enabled Then
@@ -405,9 +405,6 @@ Public Class HeaderUIElement
 
 			Return MyBase.Enabled
 		End Get
-		Set(ByVal value As Boolean)
-			MyBase.Enabled = value
-		End Set
 	End Property
 #End Region ' Enabled
 

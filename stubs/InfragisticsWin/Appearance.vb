@@ -10,65 +10,12 @@ Namespace Infragistics.Win
         Private _name As String
         Private _size As Single
         Private _bold, _italic, _underline, _strikeout As DefaultableBoolean
-        <NonSerialized> Friend Owner As AppearanceBase
 
-        Public Property Name As String
-            Get
-                Return _name
-            End Get
-            Set(value As String)
-                _name = value : Changed()
-            End Set
-        End Property
-
-        Public Property SizeInPoints As Single
+        Public ReadOnly Property SizeInPoints As Single
             Get
                 Return _size
             End Get
-            Set(value As Single)
-                _size = value : Changed()
-            End Set
         End Property
-
-        Public Property Bold As DefaultableBoolean
-            Get
-                Return _bold
-            End Get
-            Set(value As DefaultableBoolean)
-                _bold = value : Changed()
-            End Set
-        End Property
-
-        Public Property Italic As DefaultableBoolean
-            Get
-                Return _italic
-            End Get
-            Set(value As DefaultableBoolean)
-                _italic = value : Changed()
-            End Set
-        End Property
-
-        Public Property Underline As DefaultableBoolean
-            Get
-                Return _underline
-            End Get
-            Set(value As DefaultableBoolean)
-                _underline = value : Changed()
-            End Set
-        End Property
-
-        Public Property Strikeout As DefaultableBoolean
-            Get
-                Return _strikeout
-            End Get
-            Set(value As DefaultableBoolean)
-                _strikeout = value : Changed()
-            End Set
-        End Property
-
-        Private Sub Changed()
-            If Owner IsNot Nothing Then Owner.NotifyPropChange(AppearancePropIds.FontData)
-        End Sub
 
         Friend ReadOnly Property HasSettings As Boolean
             Get
@@ -384,15 +331,6 @@ Namespace Infragistics.Win
         Inherits SubObjectBase
         Private data As New AppearanceData()
 
-        ' Created on first use; changes to its parts are reported as FontData changes.
-        Public ReadOnly Property FontData As FontData
-            Get
-                If data.FontData Is Nothing Then data.FontData = New FontData()
-                data.FontData.Owner = Me
-                Return data.FontData
-            End Get
-        End Property
-
         Public Property Image As Object
             Get
                 Return data.Image
@@ -414,12 +352,10 @@ Namespace Infragistics.Win
         ' Merges the requested properties this appearance has set into appData and takes them out
         ' of requestedProps.
         Public Sub MergeData(ByRef appData As AppearanceData, ByRef requestedProps As AppearancePropFlags)
-            If data.FontData IsNot Nothing Then data.FontData = data.FontData   ' refresh the flag after part changes
             AppearanceData.Merge(appData, data, requestedProps)
         End Sub
 
         Public Function ShouldSerialize() As Boolean
-            If data.FontData IsNot Nothing Then data.FontData = data.FontData
             Return Not data.IsEmpty
         End Function
 

@@ -451,6 +451,20 @@ Namespace Infragistics.Win
             End Get
         End Property
 
+        ' Read only here, so that a header can answer it from its own state; every reader through
+        ' UIElement gets that answer too.
+        Public Overridable Shadows ReadOnly Property Enabled As Boolean
+            Get
+                Return MyBase.EnabledResolved
+            End Get
+        End Property
+
+        Friend Overrides ReadOnly Property EnabledResolved As Boolean
+            Get
+                Return Me.Enabled
+            End Get
+        End Property
+
         Protected Overrides Function OnMouseDown(e As MouseEventArgs, adjustableArea As Boolean, ByRef captureMouseForElement As UIElement) As Boolean
             Dim handled As Boolean = MyBase.OnMouseDown(e, adjustableArea, captureMouseForElement)
             If e.Button <> MouseButtons.Left OrElse adjustableArea Then Return handled

@@ -11,9 +11,6 @@ Namespace Infragistics.Win
 
         Private supportThemesValue As Boolean = True
 
-        Public Event MouseEnterElement As UIElementEventHandler
-        Public Event MouseLeaveElement As UIElementEventHandler
-
         Public Sub New()
             Me.SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw, True)
         End Sub
@@ -37,11 +34,9 @@ Namespace Infragistics.Win
         End Property
 
         Protected Overridable Sub OnMouseEnterElement(e As UIElementEventArgs)
-            RaiseEvent MouseEnterElement(Me, e)
         End Sub
 
         Protected Overridable Sub OnMouseLeaveElement(e As UIElementEventArgs)
-            RaiseEvent MouseLeaveElement(Me, e)
         End Sub
 
         Friend Sub InternalMouseEnterElement(e As UIElementEventArgs)

@@ -96,7 +96,6 @@ Namespace Infragistics.Win
         Public Event KeyPress As KeyPressEventHandler
         Public Event KeyUp As KeyEventHandler
         Public Event BeforeExitEditMode As BeforeExitEditModeEventHandler
-        Public Event AfterExitEditMode As EventHandler
         ' Before the editor's list drops down (Cancel keeps it closed), and when an item of it is picked.
         Public Event BeforeDropDown As CancelEventHandler
         Public Event SelectionChangeCommitted As EventHandler
@@ -267,7 +266,7 @@ Namespace Infragistics.Win
         End Function
 
         ' Ends editing: raises BeforeExitEditMode (a cancel keeps editing unless forceExit), then
-        ' hides the editing controls and raises AfterExitEditMode.
+        ' hides the editing controls.
         Public Function ExitEditMode(forceExit As Boolean, applyChanges As Boolean) As Boolean
             If Not Me.IsInEditMode Then Return True
             Dim args As New BeforeExitEditModeEventArgs(forceExit, applyChanges)
@@ -278,7 +277,6 @@ Namespace Infragistics.Win
             Me.OnExitEditMode(element, applyChanges)
             elementBeingEditedValue = Nothing
             element.Invalidate()
-            RaiseEvent AfterExitEditMode(Me, EventArgs.Empty)
             Return True
         End Function
 

@@ -14,10 +14,6 @@ Public Class ResourceCustomizer
         If name IsNot Nothing Then strings.TryGetValue(name, value)
         Return value
     End Function
-
-    Public Sub SetCustomizedString(name As String, value As String)
-        If value Is Nothing Then strings.Remove(name) Else strings(name) = value
-    End Sub
 End Class
 
 Public NotInheritable Class ResourceCustomizerLocator

@@ -618,18 +618,25 @@ Namespace Infragistics.Win
 #Region "State"
 
         ' Disabled when switched off here, or when the parent (or, at the root, the control) is.
-        Public Overridable Property Enabled As Boolean
+        Public Property Enabled As Boolean
             Get
-                If Not enabledValue Then Return False
-                If parentElement IsNot Nothing Then Return parentElement.Enabled
-                Dim c As Control = Me.Control
-                Return c Is Nothing OrElse c.Enabled
+                Return Me.EnabledResolved
             End Get
             Set(value As Boolean)
                 If value = enabledValue Then Return
                 enabledValue = value
                 Me.Invalidate()
             End Set
+        End Property
+
+        ' What Enabled reads; a header, whose Enabled reads only, answers with its own.
+        Friend Overridable ReadOnly Property EnabledResolved As Boolean
+            Get
+                If Not enabledValue Then Return False
+                If parentElement IsNot Nothing Then Return parentElement.Enabled
+                Dim c As Control = Me.Control
+                Return c Is Nothing OrElse c.Enabled
+            End Get
         End Property
 
         Public ReadOnly Property IsDrawing As Boolean
