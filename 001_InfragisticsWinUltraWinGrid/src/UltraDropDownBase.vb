@@ -127,12 +127,6 @@ Public MustInherit Class UltraDropDownBase
         Return False
     End Function
 
-    Protected Overridable Sub OnMouseEnterElement(ByVal e As UIElementEventArgs)
-    End Sub
-
-    Protected Overridable Sub OnMouseLeaveElement(ByVal e As UIElementEventArgs)
-    End Sub
-
     ' The list changed: the selected item follows the active row.
     Friend Sub FireListChanged()
         Dim row As UltraGridRow = Me.ActiveRow
