@@ -127,9 +127,9 @@ public partial class SecureMeTests
         Assert.Equal(new[] { 1, 2 }, role.Authorizations.Select(a => a.Id).OrderBy(i => i));
     }
 
-    private static FieldInfo Field(Form form, string name)
+    private static FieldInfo Field(object owner, string name)
     {
-        return form.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance);
+        return owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance);
     }
 
     // Every 200 ms, on the window thread: fills the open dialog's text boxes (by field name) with the next
@@ -190,7 +190,7 @@ public partial class SecureMeTests
             tabs.SelectedIndex = 3;
             foreach (string name in new[] { "btnSearch", "btnPurge" })
             {
-                Control button = (Control)typeof(Management.ManagementPanel).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(panel);
+                Control button = (Control)Field(panel, name).GetValue(panel);
                 Assert.True(tabs.SelectedTab.RectangleToScreen(tabs.SelectedTab.ClientRectangle).Contains(button.RectangleToScreen(button.ClientRectangle)), name);
             }
         }
