@@ -424,8 +424,11 @@ namespace Engine
 
                 form.ShowDialog();
 
-                UserEventArgs args = new UserEventArgs(_CurrentUser);
-                RaiseUserLogOn(this, args);
+                if (form.AuthenticatedUser != null)
+                {
+                    UserEventArgs args = new UserEventArgs(_CurrentUser);
+                    RaiseUserLogOn(this, args);
+                }
 
                 return form.AuthenticatedUser;
             }
@@ -600,12 +603,13 @@ namespace Engine
             {
                 RoleEditorForm qw = new RoleEditorForm(ref le);
 
-                qw.ShowDialog();
+                if (qw.ShowDialog() == DialogResult.OK)
+                {
+                    service.UpdateRole(le);
 
-                service.UpdateRole(le);
-
-                WriteLog(LogType.Information, LocalizedStrings.LocalizedText62, LocalizedStrings.LocalizedText58,
-                    String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText27, roleName), String.Empty);
+                    WriteLog(LogType.Information, LocalizedStrings.LocalizedText62, LocalizedStrings.LocalizedText58,
+                        String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText27, roleName), String.Empty);
+                }
             }
         }
 
