@@ -104,7 +104,7 @@ namespace Logon
 			// return user
 			logonUser = user;
 			
-			if(client.Policies.AccountLockoutThreshold > 0 && LockoutIfThresholdReached(userName))
+			if(client.Policies.AccountLockoutThreshold > 0 && user.Password != password && LockoutIfThresholdReached(userName))
 				return LogonAttemptResult.AccountWasLocked;
 
 			if(!IsPasswordUnique(user))
