@@ -303,15 +303,16 @@ namespace Management {
                 // other exception type is not caught here and leaves the method before the flag is
                 // reset.
                 MessageBox.Show(LocalizedStrings.LocalizedText52 + TextHelpers.DecodeBase64Unicode("IAA=") + LocalizedStrings.LocalizedText09, LocalizedStrings.LocalizedText14, MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                return;
             }
             catch (QueryExecutionException) {
                 MessageBox.Show(LocalizedStrings.LocalizedText52 + TextHelpers.DecodeBase64Unicode("IAA=") + LocalizedStrings.LocalizedText53, LocalizedStrings.LocalizedText14, MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                return;
             }
             
             MessageBox.Show(LocalizedStrings.LocalizedText50, LocalizedStrings.LocalizedText51, MessageBoxButtons.OK, MessageBoxIcon.Information);
 
-            // The flag is cleared after the save attempt, on both the success and the
-            // caught-exception paths.
+            // The flag is cleared only after a successful save.
             this._policyUpdated = false;
         }
 
