@@ -155,8 +155,12 @@ namespace MinoLix.SecureMe.Services.SqlClient
 			}
 			finally
 			{
-				// Only the command is disposed. Disposing the connection here would break the
-				// reader returned to the caller.
+				// The connection is disposed here only when no reader was created. Disposing it
+				// otherwise would break the reader returned to the caller.
+				if ( reader == null )
+				{
+					connection.Dispose();
+				}
 				command.Dispose();		
 			}
 			return reader;
