@@ -45,7 +45,10 @@ namespace UserStore
 			user.PasswordDate = (DateTime)row.SecurityUsers_PasswordDate;
 			user.Disabled = (bool)row.SecurityUsers_Disabled;
 			user.NoPasswordExpiration = (bool)row.SecurityUsers_NoPwdExpiration;
-			user.LockoutStart = (DateTime)row.SecurityUsers_LockoutStart;
+			if(!row.SecurityUsers_LockoutStart.IsNull)
+				user.LockoutStart = (DateTime)row.SecurityUsers_LockoutStart;
+			else
+				user.LockoutStart = null;
 
 			string history = (string)row.SecurityUsers_PwdHx;
 			
@@ -306,7 +309,11 @@ namespace UserStore
 			command.SecurityUsers_PasswordDate = user.PasswordDate.Value;
 			command.SecurityUsers_Disabled = user.Disabled;
 			command.SecurityUsers_NoPwdExpiration = user.NoPasswordExpiration;
-			command.SecurityUsers_LockoutStart = user.LockoutStart.Value;
+
+			if(user.LockoutStart != null)
+				command.SecurityUsers_LockoutStart = user.LockoutStart.Value;
+			else
+				command.SecurityUsers_LockoutStart = SqlDateTime.Null;
 
 			string history = string.Empty;
 
