@@ -114,12 +114,15 @@ namespace MinoLix.SecureMe.Services.SqlClient
 			finally
 			{
 				// Disposing the command here does not close the connection, which the still-open
-				// reader is using.
+				// reader is using. If Open or ExecuteReader threw, no reader owns the connection,
+				// so it is disposed here.
+				if (__sqlDataReader == null)
+				{
+					__sqlConnection.Dispose();
+				}
 				__sqlCommand.Dispose();
 			}
 
-			// If Open or ExecuteReader throws, the connection is not closed here because no reader
-			// owns it yet.
 			return __sqlDataReader;
 		}
 
