@@ -109,6 +109,13 @@ public partial class SecureMeTests
         Assert.Equal(LogonAttemptResult.PasswordIncorrect, Logon(session, "ann", "wrong"));
         Assert.Equal(LogonAttemptResult.AccountWasLocked, Logon(session, "ann", "wrong"));
         Assert.Equal(LogonAttemptResult.AccountIsLocked, Logon(component.GetLogonSession(), "ann", "Secret1!"));
+
+        // The right password on the threshold's attempt logs on and locks nothing.
+        AddUser("bob", "Secret2!");
+        ILogonSession bobs = component.GetLogonSession();
+        Assert.Equal(LogonAttemptResult.PasswordIncorrect, Logon(bobs, "bob", "wrong"));
+        Assert.Equal(LogonAttemptResult.PasswordIncorrect, Logon(bobs, "bob", "wrong"));
+        Assert.Equal(LogonAttemptResult.LogOnSuccessful, Logon(bobs, "bob", "Secret2!"));
     }
 
     [Fact]
