@@ -88,12 +88,12 @@ public partial class SecureMeTests
         IPolicy number = policies.First(p => p.DataType == PolicyDataType.Number);
         IPolicy flag = policies.First(p => p.DataType == PolicyDataType.Boolean);
 
-        using (var editor = Shown(new N8s0E6yI2c3OvbsS7cy.MoeWtnyHf7CyZOqTh5H(ref number)))
+        using (var editor = Shown(new PolicyEditor.PolicyEditorForm(ref number)))
         {
             ((NumericUpDown)editor.editor).Value = 5;
             ((Button)editor.AcceptButton).PerformClick();
         }
-        using (var editor = Shown(new N8s0E6yI2c3OvbsS7cy.MoeWtnyHf7CyZOqTh5H(ref flag)))
+        using (var editor = Shown(new PolicyEditor.PolicyEditorForm(ref flag)))
         {
             ((CheckBox)editor.editor).Checked = true;
             ((Button)editor.CancelButton).PerformClick();

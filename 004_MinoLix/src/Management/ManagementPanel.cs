@@ -277,7 +277,7 @@ namespace Management {
                 // The policy is passed by reference, so the dialog can replace the instance this
                 // variable points to. The next line reads the text from that variable, not from
                 // the original Tag.
-                N8s0E6yI2c3OvbsS7cy.MoeWtnyHf7CyZOqTh5H _editPolicy = new N8s0E6yI2c3OvbsS7cy.MoeWtnyHf7CyZOqTh5H(ref _policy);
+                PolicyEditor.PolicyEditorForm _editPolicy = new PolicyEditor.PolicyEditorForm(ref _policy);
 
                 _editPolicy.ShowDialog();
 

@@ -4,18 +4,18 @@ using System.Globalization;
 using System.Windows.Forms;
 using MinoLix.SecureMe.Entities;
 
-namespace N8s0E6yI2c3OvbsS7cy
+namespace PolicyEditor
 {
     /// <summary>
-    /// Policy editor, in the namespace the management panel names. It edits IPolicy.Value with the
-    /// control its DataType needs; OK writes the value back (int, bool or string), Cancel does not.
+    /// Policy editor. It edits IPolicy.Value with the control its DataType needs; OK writes the
+    /// value back (int, bool or string), Cancel does not.
     /// </summary>
-    internal class MoeWtnyHf7CyZOqTh5H : Form
+    internal class PolicyEditorForm : Form
     {
         private readonly IPolicy policy;
         internal readonly Control editor;
 
-        public MoeWtnyHf7CyZOqTh5H(ref IPolicy policy)
+        public PolicyEditorForm(ref IPolicy policy)
         {
             this.policy = policy;
             Text = policy.Description;
