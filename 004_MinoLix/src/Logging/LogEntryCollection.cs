@@ -1,10 +1,10 @@
 using System.Collections.ObjectModel;
 using MinoLix.SecureMe.Entities;
 
-namespace NJOnKyDvLoFW9Ercmkj
+namespace Logging
 {
     /// <summary>
-    /// Result list of a log query, in the namespace the console's designer names.
+    /// Result list of a log query.
     /// </summary>
     internal class LogEntryCollection : Collection<ILogEntry>, ILogEntryCollection
     {

@@ -580,7 +580,7 @@ namespace Management {
             // 
             // logEntryBindingSource
             // 
-            this.logEntryBindingSource.DataSource = typeof(NJOnKyDvLoFW9Ercmkj.LogEntryCollection);
+            this.logEntryBindingSource.DataSource = typeof(Logging.LogEntryCollection);
             // 
             // typeColumn
             // 

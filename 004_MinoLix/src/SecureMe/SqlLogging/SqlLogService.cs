@@ -4,7 +4,6 @@ using System;
 using static MinoLix.SecureMe.ComponentCreator;
 using EntityModels;
 using Logging;
-using NJOnKyDvLoFW9Ercmkj;
 
 namespace SecureMe.SqlLogging
 {
