@@ -43,7 +43,7 @@ namespace Management {
                 try {
                     // The Tag holds the user name stored by LoadUsers, and it identifies the user
                     // for the edit dialog.
-                    MinoLix.SecureMe.ComponentCreator.dl.ShowEditUser((((string)(lvUsers.SelectedItems[0].Tag.ToString()))));
+                    MinoLix.SecureMe.ComponentCreator.dl.ShowEditUser(lvUsers.SelectedItems[0].Tag.ToString());
                     this.LoadUsers();
                 }
                 catch (System.Exception ex) {

@@ -241,7 +241,7 @@ namespace UserStore
 			command.SecurityUsers_LastName = user.LastName;
 			command.SecurityUsers_Initial = user.Initial;
 			command.SecurityUsers_UserName = user.UserName;
-			command.SecurityUsers_Password = ComponentCreator.Client.Decrypt(((UserModels.SecureUser)user).Password);
+			command.SecurityUsers_Password = ComponentCreator.Client.Decrypt(user.Password);
 			command.SecurityUsers_ResetPwd = user.ResetPassword;
 			command.SecurityUsers_Notes = user.Notes;
 			command.SecurityUsers_ExtendedProp = user.ExtendedProperties;
@@ -302,7 +302,7 @@ namespace UserStore
 			command.SecurityUsers_LastName = user.LastName;
 			command.SecurityUsers_Initial = user.Initial;
 			command.SecurityUsers_UserName = user.UserName;
-			command.SecurityUsers_Password = ComponentCreator.Client.Decrypt(((UserModels.SecureUser)user).Password);
+			command.SecurityUsers_Password = ComponentCreator.Client.Decrypt(user.Password);
 			command.SecurityUsers_ResetPwd = user.ResetPassword;
 			command.SecurityUsers_Notes = user.Notes;
 			command.SecurityUsers_ExtendedProp = user.ExtendedProperties;
