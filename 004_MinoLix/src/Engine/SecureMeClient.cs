@@ -464,18 +464,18 @@ namespace Engine
         {
             IUserService service = ServiceCreator.GetUserService();
 
-            IUser me = service.GetUser(userName);
+            IUser user = service.GetUser(userName);
 
-            UserEditDialog edit = new UserEditDialog(ref me, false);
+            UserEditDialog edit = new UserEditDialog(ref user, false);
 
             DialogResult result = edit.ShowDialog();
 
             if (result == DialogResult.OK)
             {
-                service.UpdateUser(me);
+                service.UpdateUser(user);
 
                 WriteLog(LogType.Information, LocalizedStrings.LocalizedText63, LocalizedStrings.LocalizedText58,
-                    String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText32, me.UserName), String.Empty);
+                    String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText32, user.UserName), String.Empty);
             }
         }
 
@@ -511,19 +511,19 @@ namespace Engine
         {
             IRoleService service = ServiceCreator.GetRoleService();
 
-            IRole me = new Role();
+            IRole role = new Role();
 
-            RoleEditorForm me2 = new RoleEditorForm(ref me);
+            RoleEditorForm editor = new RoleEditorForm(ref role);
 
             DialogResult result = DialogResult.None;
 
             while(result == DialogResult.None)
             {
-                result = me2.ShowDialog();
+                result = editor.ShowDialog();
 
                 if (result == DialogResult.OK)
                 {
-                    if (!service.InsertRole(me))
+                    if (!service.InsertRole(role))
                     {
                         MessageBox.Show(LocalizedStrings.LocalizedText54, LocalizedStrings.LocalizedText14, 
                             MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -532,7 +532,7 @@ namespace Engine
                     else
                     {
                         WriteLog(LogType.Information, LocalizedStrings.LocalizedText62, LocalizedStrings.LocalizedText58,
-                            String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText26, me.Name), String.Empty);
+                            String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText26, role.Name), String.Empty);
                     }
                 }
             }
@@ -559,19 +559,19 @@ namespace Engine
 
             if (!maxUsersReached)
             {
-                IUser mx = new SecureUser();
+                IUser user = new SecureUser();
 
-                UserEditDialog me2 = new UserEditDialog(ref mx, true);
+                UserEditDialog editor = new UserEditDialog(ref user, true);
 
                 DialogResult result = DialogResult.None;
 
                 while (result == DialogResult.None)
                 {
-                    result = me2.ShowDialog();
+                    result = editor.ShowDialog();
 
                     if (result == DialogResult.OK)
                     {
-                        if (!serv.InsertUser(mx))
+                        if (!serv.InsertUser(user))
                         {
                             MessageBox.Show(LocalizedStrings.LocalizedText64, LocalizedStrings.LocalizedText14, 
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning);
@@ -581,7 +581,7 @@ namespace Engine
                         else
                         {
                             WriteLog(LogType.Information, LocalizedStrings.LocalizedText63, LocalizedStrings.LocalizedText58,
-                                String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText21, mx.UserName), String.Empty);
+                                String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText21, user.UserName), String.Empty);
                         }
                     }
                 }
@@ -597,15 +597,15 @@ namespace Engine
         {
             IRoleService service = ServiceCreator.GetRoleService();
 
-            IRole le = service.GetRole(roleName);
+            IRole role = service.GetRole(roleName);
 
-            if (le != null)
+            if (role != null)
             {
-                RoleEditorForm qw = new RoleEditorForm(ref le);
+                RoleEditorForm editor = new RoleEditorForm(ref role);
 
-                if (qw.ShowDialog() == DialogResult.OK)
+                if (editor.ShowDialog() == DialogResult.OK)
                 {
-                    service.UpdateRole(le);
+                    service.UpdateRole(role);
 
                     WriteLog(LogType.Information, LocalizedStrings.LocalizedText62, LocalizedStrings.LocalizedText58,
                         String.Format(CultureInfo.InvariantCulture, "{0} {1}", LocalizedStrings.LocalizedText27, roleName), String.Empty);
@@ -696,7 +696,7 @@ namespace Engine
         /// <param name="data">An extra property that can be used to store data with the event</param>
         public void NewLogEntry(LogType type, DateTime timestamp, DateTime time, string source, string category, string user, string computerName, string description, string data)
         {
-            ILogService me = ServiceCreator.GetLogService();
+            ILogService logService = ServiceCreator.GetLogService();
 
             LogEntry le = new LogEntry();
             le.Type = type;
@@ -709,7 +709,7 @@ namespace Engine
             le.Description = description;
             le.Data = data;
 
-            me.NewEntry(le);
+            logService.NewEntry(le);
         }
 
         /// <summary>
@@ -718,7 +718,7 @@ namespace Engine
         /// <param name="description">Description of the event</param>
         public void NewLogEntry(string description)
         {
-            ILogService me = ServiceCreator.GetLogService();
+            ILogService logService = ServiceCreator.GetLogService();
 
             LogEntry le = new LogEntry();
             le.Type = LogType.Information;
@@ -731,7 +731,7 @@ namespace Engine
             le.Description = description;
             le.Data = String.Empty;
 
-            me.NewEntry(le);
+            logService.NewEntry(le);
         }
 
         /// <summary>
@@ -752,7 +752,7 @@ namespace Engine
             if (_CurrentUser != null)
                 currentUser = _CurrentUser.UserName;
 
-            ILogService me = ServiceCreator.GetLogService();
+            ILogService logService = ServiceCreator.GetLogService();
 
             LogEntry le = new LogEntry();
             le.Type = type;
@@ -765,7 +765,7 @@ namespace Engine
             le.Description = description;
             le.Data = data;
 
-            me.NewEntry(le);
+            logService.NewEntry(le);
         }
 
         /// <summary>
@@ -779,7 +779,7 @@ namespace Engine
         /// <param name="user">Indicates the user of this event.</param>
         public void WriteLogForUser(LogType type, string source, string category, string description, string data, string user)
         {
-            ILogService Me = ServiceCreator.GetLogService();
+            ILogService logService = ServiceCreator.GetLogService();
 
             LogEntry le = new LogEntry();
             le.Type = type;
@@ -792,7 +792,7 @@ namespace Engine
             le.Description = description;
             le.Data = data;
 
-            Me.NewEntry(le);
+            logService.NewEntry(le);
         }
 
         /// <summary>
@@ -809,7 +809,7 @@ namespace Engine
             if (_CurrentUser != null)
                 currentUser = _CurrentUser.UserName;
 
-            ILogService me = ServiceCreator.GetLogService();
+            ILogService logService = ServiceCreator.GetLogService();
 
             LogEntry le = new LogEntry();
             le.Type = type;
@@ -822,7 +822,7 @@ namespace Engine
             le.Description = description;
             le.Data = data;
 
-            me.NewEntry(le);
+            logService.NewEntry(le);
         }
 
         /// <summary>
