@@ -43,7 +43,7 @@ namespace Management {
                 try {
                     // The Tag holds the user name stored by LoadUsers, and it identifies the user
                     // for the edit dialog.
-                    MinoLix.SecureMe.ComponentCreator.dl.ShowEditUser((((string)(lvUsers.SelectedItems[0].Tag.ToString()))));
+                    MinoLix.SecureMe.ComponentCreator.dl.ShowEditUser(lvUsers.SelectedItems[0].Tag.ToString());
                     this.LoadUsers();
                 }
                 catch (System.Exception ex) {
@@ -277,7 +277,7 @@ namespace Management {
                 // The policy is passed by reference, so the dialog can replace the instance this
                 // variable points to. The next line reads the text from that variable, not from
                 // the original Tag.
-                N8s0E6yI2c3OvbsS7cy.MoeWtnyHf7CyZOqTh5H _editPolicy = new N8s0E6yI2c3OvbsS7cy.MoeWtnyHf7CyZOqTh5H(ref _policy);
+                PolicyEditor.PolicyEditorForm _editPolicy = new PolicyEditor.PolicyEditorForm(ref _policy);
 
                 _editPolicy.ShowDialog();
 
@@ -303,15 +303,16 @@ namespace Management {
                 // other exception type is not caught here and leaves the method before the flag is
                 // reset.
                 MessageBox.Show(LocalizedStrings.LocalizedText52 + TextHelpers.DecodeBase64Unicode("IAA=") + LocalizedStrings.LocalizedText09, LocalizedStrings.LocalizedText14, MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                return;
             }
             catch (QueryExecutionException) {
                 MessageBox.Show(LocalizedStrings.LocalizedText52 + TextHelpers.DecodeBase64Unicode("IAA=") + LocalizedStrings.LocalizedText53, LocalizedStrings.LocalizedText14, MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                return;
             }
             
             MessageBox.Show(LocalizedStrings.LocalizedText50, LocalizedStrings.LocalizedText51, MessageBoxButtons.OK, MessageBoxIcon.Information);
 
-            // The flag is cleared after the save attempt, on both the success and the
-            // caught-exception paths.
+            // The flag is cleared only after a successful save.
             this._policyUpdated = false;
         }
 
