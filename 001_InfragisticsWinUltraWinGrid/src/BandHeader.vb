@@ -651,7 +651,7 @@ End Property
 
             If bDrawHeader Then
                 rowRect.Y = Me.Rect.Top + bandHeaderHeight + Me.Band.GroupHeaderHeight
-                rowRect.Height = Me.Rect.Height - (bandHeaderHeight - Me.Band.GroupHeaderHeight)
+                rowRect.Height = Me.Rect.Height - (bandHeaderHeight + Me.Band.GroupHeaderHeight)
             End If
 
             rowRect.X = currentVisibleHeader.Header.GetOnScreenOrigin(csr, True)
