@@ -899,7 +899,7 @@ Public Class CellUIElement
                 Return False
             End If
 
-            If Me.Column.Band.CellClickActionResolved = CellClickAction.Edit Then
+            If Me.Column.Band.CellClickActionResolved = CellClickAction.Edit AndAlso clickedCell IsNot Nothing Then
                 clickedCell.SetFocusAndActivate(True, True)
                 'The above cell call will put the grid in edit mode - however, it will not 
                 'necessarily focus the embeddable editor owner. Therefore set the focus ourselves.
@@ -1018,18 +1018,27 @@ Public Class CellUIElement
             End Select
 
             ' create a graphic object
-            Dim graphic As Graphics = textColumn.Layout.Grid.CreateGraphics
+            Dim graphic As Graphics = Nothing
+            Dim textSize As Size
 
-            ' calculate the rectangle that will be needed to fit the entire string
-            Dim textSize As Size = graphic.MeasureString(text, textFont, textR.Location, format).ToSize
+            Try
+                graphic = textColumn.Layout.Grid.CreateGraphics
 
-            ' free the graphic object
-            graphic.Dispose()
+                ' calculate the rectangle that will be needed to fit the entire string
+                textSize = graphic.MeasureString(text, textFont, textR.Location, format).ToSize
+            Finally
+                ' free the graphic object
+                If graphic IsNot Nothing Then
+                    graphic.Dispose()
+                End If
 
-            ' free the temporary font if one was created
-            If Not fontNew Is Nothing Then
-                fontNew.Dispose()
-            End If
+                format.Dispose()
+
+                ' free the temporary font if one was created
+                If Not fontNew Is Nothing Then
+                    fontNew.Dispose()
+                End If
+            End Try
 
             ' size the rectangle according to the measured size
             textR.Size = textSize
