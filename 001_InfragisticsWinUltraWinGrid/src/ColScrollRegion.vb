@@ -121,9 +121,9 @@ Return Nothing
 End If
 
 target.clonedFromRegion = Me
+target.visibleHeadersValue = Nothing
 
-' Reading VisibleHeaders creates a collection owned by the clone if the original had
-' none.
+' Reading VisibleHeaders creates a collection owned by the clone.
 If target.VisibleHeaders Is Nothing Then
 Debug.Assert(False, "MemberwiseClone() failed in ColScrollRegion.Clone!")
 Return Nothing
@@ -812,7 +812,7 @@ Dim colScrollInfoLargeChange As Integer
 Dim colScrollInfoPosition As Integer
 
 If 1 > Me.ExclusiveItems.Count Then
-Me.Layout.GetOverallExtent(Me)
+Me.overallWidthValue = Me.Layout.GetOverallExtent(Me)
 End If
 
 
@@ -987,7 +987,7 @@ elemRect.Width = (lastColForGroup.Header.OverallOrigin + lastColForGroup.Extent)
 
 Dim isect As Rectangle = Rectangle.Intersect(elemRect, regionRect)
 
-If isect.IsEmpty AndAlso System.Object.Equals(isect, elemRect) Then
+If Not isect.IsEmpty AndAlso System.Object.Equals(isect, elemRect) Then
 
 
 Return
@@ -1043,7 +1043,7 @@ End If
 Dim position As Integer = Me.Position
 
 ' Scrolling runs on a shallow copy, so the clone shares this region's reference fields
-' and its visible headers collection. The clone works out the new position and
+' but has its own visible headers collection. The clone works out the new position and
 ' headers, and its state is copied back only if BeforeColRegionScroll is not
 ' cancelled.
 Dim target As ColScrollRegion = Me.Clone()
@@ -1350,10 +1350,10 @@ Select Case scrollType
 		Me.Position = Math.Min(rangePosn, Me.Position + Me.ScrollBarInfo.LargeChange)
 
 	Case ScrollEventType.SmallDecrement
-		Me.Position = Math.Max(0, Me.Position - Me.ScrollBarInfo.SmallChange)
+		Me.Position = Math.Max(0, Me.Position - lineDelta)
 
 	Case ScrollEventType.SmallIncrement
-		Me.Position = Math.Min(rangePosn, Me.Position + Me.ScrollBarInfo.SmallChange)
+		Me.Position = Math.Min(rangePosn, Me.Position + lineDelta)
 
 	Case ScrollEventType.First
 		Me.Position = 0
@@ -1431,6 +1431,7 @@ Else
 	' A handler may have changed the clone's Position during the event. The
 	' headers are rebuilt only in that case.
 	If initialPosition <> Me.Position Then
+		Me.destroyVisibleHeaders = True
 		Me.RegenerateVisibleHeaders()
 	End If
 End If
