@@ -626,7 +626,7 @@ Public Class CustomRowFiltersDialog
                 If TypeOf (Me.Grid.Rows(index).Cells("Operand").Value) Is BlanksClass Then
                     andRadioButton.Enabled = False
                     Me.orRadioButton.Enabled = False
-                    Dim pendingOperator As Object = CType(Me.Grid.Rows(index).Cells("Operator").Value, FilterComparisionOperator)
+                    Dim pendingOperator As Object = Me.Grid.Rows(index).Cells("Operator").Value
                     If Not TypeOf (pendingOperator) Is FilterComparisionOperator Then
                         Exit For
                     End If
