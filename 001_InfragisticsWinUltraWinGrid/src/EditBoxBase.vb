@@ -231,6 +231,8 @@ Public MustInherit Class EditBoxBase
 			End If
 		End If
 
+		grfx.Dispose()
+
 		' set the location and size
 		'
 		Me.Location = r.Location
@@ -273,6 +275,8 @@ Public MustInherit Class EditBoxBase
 			' Fractions are dropped, for example 52.9 x 14.6 gives 52 x 14.
 			Dim myReturn As New Size(CInt(Math.Truncate(myRectF.Width)), CInt(Math.Truncate(myRectF.Height)))
 			myRegions(0).Dispose()
+			myFormat.Dispose()
+			myGraphics.Dispose()
 
 			Return myReturn
 		End If
