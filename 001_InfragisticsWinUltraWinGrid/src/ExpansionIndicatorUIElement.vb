@@ -29,8 +29,8 @@ Public Class ExpansionIndicatorUIElement
     Public Overrides ReadOnly Property IsOpen() As Boolean
         Get
             ' The row is looked up through the parent's context on every read, so this always
-            ' reflects the current Expanded value.
-            Return Me.Row.Expanded
+            ' reflects the current displayed expansion state.
+            Return Me.Row.ShowAsExpanded
         End Get
     End Property
 
@@ -68,23 +68,27 @@ Public Class ExpansionIndicatorUIElement
     ''' <param name="requestedProps">Structure containing Boolean flags to indicate which properties to resolve</param>
     Protected Overrides Sub InitAppearance(ByRef appearance As Infragistics.Win.AppearanceData, ByRef requestedProps As Infragistics.Win.AppearancePropFlags)
         ' Rows in a band that cannot expand get greyed control colors. These colors are
-        ' written whatever requestedProps asks for.
+        ' written only when requestedProps asks for them.
         If Me.Row.Band.Expandable Then
-            appearance.BackColor = System.Drawing.SystemColors.Window
-            appearance.ForeColor = System.Drawing.SystemColors.WindowText
+            If (requestedProps And AppearancePropFlags.BackColor) <> 0 Then appearance.BackColor = System.Drawing.SystemColors.Window
+            If (requestedProps And AppearancePropFlags.ForeColor) <> 0 Then appearance.ForeColor = System.Drawing.SystemColors.WindowText
         Else
-            appearance.BackColor = System.Drawing.SystemColors.Control
-            appearance.ForeColor = System.Drawing.SystemColors.ControlDark
+            If (requestedProps And AppearancePropFlags.BackColor) <> 0 Then appearance.BackColor = System.Drawing.SystemColors.Control
+            If (requestedProps And AppearancePropFlags.ForeColor) <> 0 Then appearance.ForeColor = System.Drawing.SystemColors.ControlDark
         End If
+        requestedProps = requestedProps And Not (AppearancePropFlags.BackColor Or AppearancePropFlags.ForeColor)
 
-        Select Case Me.Row.Layout.RowConnectorStyle
-            ' Inset and Raised connectors draw with ControlDark. Every other style uses the
-            ' layout's RowConnectorColor.
-            Case RowConnectorStyle.Inset, RowConnectorStyle.Raised
-                appearance.BorderColor = SystemColors.ControlDark
-            Case Else
-                appearance.BorderColor = Me.Row.Layout.RowConnectorColor
-        End Select
+        If (requestedProps And AppearancePropFlags.BorderColor) <> 0 Then
+            Select Case Me.Row.Layout.RowConnectorStyle
+                ' Inset and Raised connectors draw with ControlDark. Every other style uses the
+                ' layout's RowConnectorColor.
+                Case RowConnectorStyle.Inset, RowConnectorStyle.Raised
+                    appearance.BorderColor = SystemColors.ControlDark
+                Case Else
+                    appearance.BorderColor = Me.Row.Layout.RowConnectorColor
+            End Select
+            requestedProps = requestedProps And Not AppearancePropFlags.BorderColor
+        End If
     End Sub
 
     ''' <summary>
