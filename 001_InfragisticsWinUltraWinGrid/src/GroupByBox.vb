@@ -166,6 +166,7 @@ Public NotInheritable Class GroupByBox
 		Me.ResetBandLabelBorderStyle()
 		Me.ResetShowBandLabels()
 		Me.ResetButtonBorderStyle()
+		Me.ResetStyle()
 
 		' The prompt holder is reset only if it already exists, so Reset never allocates one.
 		If promptAppearanceHolder IsNot Nothing Then
@@ -846,6 +847,12 @@ Public NotInheritable Class GroupByBox
 			RemoveHandler Me.bandLabelAppearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
 			Me.bandLabelAppearanceHolder.Reset()
 			Me.bandLabelAppearanceHolder = Nothing
+		End If
+
+		If Me.promptAppearanceHolder IsNot Nothing Then
+			RemoveHandler Me.promptAppearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
+			Me.promptAppearanceHolder.Reset()
+			Me.promptAppearanceHolder = Nothing
 		End If
 
 		MyBase.OnDispose()
