@@ -134,7 +134,11 @@ Public MustInherit Class HeaderBase
         ' The source holder is cloned so the two headers never share one holder. When the
         ' source has none, this header's appearance is reset instead of kept.
         If Not source.appearanceHolderValue Is Nothing Then
+            If Not Me.appearanceHolderValue Is Nothing Then
+                RemoveHandler Me.appearanceHolderValue.SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+            End If
             Me.appearanceHolderValue = source.appearanceHolderValue.Clone()
+            AddHandler Me.appearanceHolderValue.SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
         Else
             Me.ResetAppearance()
         End If
