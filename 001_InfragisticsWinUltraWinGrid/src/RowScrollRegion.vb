@@ -197,7 +197,7 @@ Public NotInheritable Class RowScrollRegion
             region = New Rectangle(0, 0, 0, 0)
             Me.GetRegionRect(region)
 
-            region.X += vr.OrigTop
+            region.Y += vr.OrigTop
             region.Height -= vr.OrigTop
 
             Me.Invalidate(region)
