@@ -172,7 +172,7 @@ Public Class RowSummariesButtonUIElement
                 System.Drawing.Color.FromArgb(255, 255, 255))
             attr.SetRemapTable(cmap)
 
-            drawParams.DrawImage(buttonImage, rcImage, New Rectangle(0, 0, rcImage.Width, rcImage.Height), attr)
+            drawParams.DrawImage(buttonImage, rcImage, New Rectangle(0, 0, buttonImage.Width, buttonImage.Height), attr)
 
             ' The attributes are disposed right after the single draw that uses them.
             If attr IsNot Nothing Then
