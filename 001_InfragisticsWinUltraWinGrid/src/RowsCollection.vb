@@ -1626,7 +1626,7 @@ Public Class RowsCollection
                 Dim vr As UltraGridRow = nextActiveRow
                 While nextActiveRow IsNot Nothing AndAlso nextActiveRow.ParentRow IsNot Nothing
                     If Not nextActiveRow.ParentRow.Expanded Then
-                        vr = nextActiveRow.ParentRow.ParentRow
+                        vr = nextActiveRow.ParentRow
                     End If
 
                     nextActiveRow = nextActiveRow.ParentRow
@@ -2801,7 +2801,7 @@ Public Class RowsCollection
     ''' 1.
     ''' </summary>
     Friend Function CalculateCardAreaScrollRange(ByVal heightAvailableForCards As Integer, ByVal firstVisibleCardIndex As Integer, ByRef scrollBarValue As Integer) As Integer
-        scrollBarValue = 0
+        scrollBarValue = -1
 
         ' Spacing between cards.
         Dim promptElemHeight As Integer = Me.Band.CardSpacingVertical
@@ -2830,7 +2830,7 @@ Public Class RowsCollection
                 End If
 
                 ' Set the scroll bar value to the position of the first visible card.
-                If 0 = scrollBarValue AndAlso firstVisibleCardIndex <= i Then
+                If -1 = scrollBarValue AndAlso firstVisibleCardIndex <= i Then
                     scrollBarValue = scrollableRows - 1
                 End If
             End If
@@ -2839,7 +2839,7 @@ Public Class RowsCollection
         End While
 
         ' If the scroll bar value is not set then set it to the last position.
-        If 0 = scrollBarValue Then
+        If -1 = scrollBarValue Then
             scrollBarValue = scrollableRows
         End If
 
@@ -3381,7 +3381,7 @@ Public Class RowsCollection
     End Sub
 
     Friend Sub DirtyCachedVisibleIndexes()
-        Me.cachedVisibleRowCount -= 1
+        Me.cachedVisibleRowCount = -1
     End Sub
 
     ''' <summary>
