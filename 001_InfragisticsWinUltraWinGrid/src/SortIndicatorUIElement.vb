@@ -159,13 +159,13 @@ Public Class SortIndicatorUIElement
         Next
 
         ' The first set is drawn with ControlDark and the second with ControlLightLight,
-        ' giving the arrow a shaded outline. DrawPolygon closes each point list back to its
-        ' first point.
+        ' giving the arrow a shaded outline. DrawLines draws each point list as an open
+        ' line without joining it back to its first point.
         Dim indicatorPen As Pen = drawParams.GetPen(DrawCache.PenType.Color, SystemColors.ControlDark)
-        drawParams.Graphics.DrawPolygon(indicatorPen, sortIndicatorWhitePoints)
+        drawParams.Graphics.DrawLines(indicatorPen, sortIndicatorWhitePoints)
 
         indicatorPen = drawParams.GetPen(DrawCache.PenType.Color, SystemColors.ControlLightLight)
-        drawParams.Graphics.DrawPolygon(indicatorPen, sortIndicatorDarkGreyPoints)
+        drawParams.Graphics.DrawLines(indicatorPen, sortIndicatorDarkGreyPoints)
     End Sub
 #End Region ' DrawForeground
 End Class
