@@ -805,8 +805,8 @@ Public Class UltraCombo
 
         ' Now set the text in the edit area if needed
         '
-        If Not beforeText.Equals(afterText) OrElse _
-            Not Me.Textbox Is Nothing AndAlso Not Me.Textbox.InAutoEdit Then
+        If Not Me.Textbox Is Nothing AndAlso _
+            (Not beforeText.Equals(afterText) OrElse Not Me.Textbox.InAutoEdit) Then
             Me.Textbox.SetText(Me.Text)
         End If
 
