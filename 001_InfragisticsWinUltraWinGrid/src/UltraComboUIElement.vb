@@ -230,12 +230,11 @@ Public Class UltraComboUIElement
 		' the areas for the button and the text.
 		If displayStyle = EmbeddableElementDisplayStyle.Standard Then
 			' Standard subtracts the real border widths. The Office styles use fixed insets
-			' instead: 2 px for Office2000 and 1 px for OfficeXP. Office2003 keeps the full
-			' rect.
+			' instead: 2 px for Office2000 and 1 px for OfficeXP and Office2003.
 			rect = Me.RectInsideBorders
 		ElseIf EmbeddableElementDisplayStyle.Office2000 = displayStyle Then
 			rect.Inflate(-2, -2)
-		ElseIf EmbeddableElementDisplayStyle.OfficeXP = displayStyle Then
+		ElseIf EmbeddableElementDisplayStyle.OfficeXP = displayStyle OrElse EmbeddableElementDisplayStyle.Office2003 = displayStyle Then
 			rect.Inflate(-1, -1)
 		End If
 
