@@ -2245,7 +2245,7 @@ Public NotInheritable Class UltraGridCell
 
     Friend ReadOnly Property IsCursorOverEditButton() As Boolean
         Get
-            Return Me.IsPointOverEditButton(Cursor.Position)
+            Return Me.IsPointOverEditButton(CType(Me.Layout.Grid, Control).PointToClient(Cursor.Position))
         End Get
 
     End Property
@@ -2476,10 +2476,10 @@ Public NotInheritable Class UltraGridCell
     End Property ' UnboundData
 
     ''' <summary>
-    ''' Only bound columns restore; unbound cells keep their current value here.
+    ''' Only unbound columns restore; bound cells keep their current value here.
     ''' </summary>
     Friend Sub RestoreUnboundData()
-        If Me._column.IsBound AndAlso Not Me._unBoundData Is Nothing Then
+        If Not Me._column.IsBound AndAlso Not Me._unBoundData Is Nothing Then
             Me._unBoundData.RestoreOriginal()
         End If
     End Sub ' RestoreUnboundData
