@@ -435,6 +435,10 @@ Partial Public Class UltraGridColumn
     ''' </summary>
     <EditorBrowsable(EditorBrowsableState.Advanced)> _
     Public Sub ResetValueList()
+        If TypeOf Me._valuelist Is ValueList Then
+            RemoveHandler DirectCast(Me._valuelist, ValueList).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+        End If
+
         Me._valuelist = Nothing
         Me.valueListId = 0
         Me.valueListControlName = Nothing
@@ -479,7 +483,7 @@ Partial Public Class UltraGridColumn
 
             Me.cellAppearanceHolder.Reset()
 
-            MyBase.NotifyPropChange(PropertyIds.Appearance)
+            MyBase.NotifyPropChange(PropertyIds.CellAppearance)
         End If
     End Sub
 
