@@ -750,7 +750,7 @@ Partial Public Class UltraGridColumn
                     Throw New ArgumentOutOfRangeException(SR.GetString("LE_ArgumentOutOfRangeException_87"))
                 End If
 
-                If Me.Width > Value Then
+                If Value <> 0 AndAlso Me.Width > Value Then
                     Me._maxWidth = Value
 
                     If Me._width > 0 AndAlso Me._width > Me._maxWidth Then
