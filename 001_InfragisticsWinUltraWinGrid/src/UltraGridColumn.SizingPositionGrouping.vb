@@ -937,9 +937,9 @@ Partial Public Class UltraGridColumn
                     Throw New InvalidEnumArgumentException(SR.GetString("LE_ArgumentException_104"), CInt(value), GetType(DefaultableBoolean))
                 End If
 
-                Me.NotifyPropChange(PropertyIds.AllowRowFiltering, Nothing)
-
                 Me._allowRowFiltering = value
+
+                Me.NotifyPropChange(PropertyIds.AllowRowFiltering, Nothing)
             End If
         End Set
     End Property
