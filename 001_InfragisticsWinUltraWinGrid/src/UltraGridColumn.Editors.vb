@@ -689,7 +689,7 @@ End Sub 'New
 
             ' SSP 1/13/09 TFS12608
             ' 
-            Dim grid As UltraGrid = TryCast(Me.Layout.Grid, UltraGrid)
+            Dim grid As UltraGrid = If(Me.Layout Is Nothing, Nothing, TryCast(Me.Layout.Grid, UltraGrid))
             If setDefaultEditor AndAlso Not grid Is Nothing Then
                 Dim activeCell As UltraGridCell = grid.ActiveCell
                 ' Only a cell of this column that is in edit mode is taken out of it before
