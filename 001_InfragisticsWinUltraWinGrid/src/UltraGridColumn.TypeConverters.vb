@@ -420,6 +420,10 @@ Public Class ColumnUITypeEditor
 					sortEditor = New ColumnEditorDialog(TryCast(value, ColumnsCollection))
 					editorService.ShowDialog(sortEditor)
 				Catch
+				Finally
+					If sortEditor IsNot Nothing Then
+						sortEditor.Dispose()
+					End If
 				End Try
 			End If
 		End If
