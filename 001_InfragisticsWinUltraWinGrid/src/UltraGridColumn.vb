@@ -188,7 +188,7 @@ Partial Public Class UltraGridColumn
             ' If cache sequences are not the same then return false to indicate
             ' that the cache is invalid
             '
-            If Me.selectedCellAppearanceCacheSequence <> Me.Layout.DrawSequence Then Return False
+            If Me.selectedCellAppearanceCacheSequence <> Me.Layout.DrawSequence OrElse Me.selectedCellAppearanceCache Is Nothing Then Return False
 
             ' If every render property is still unresolved, the whole cached block is copied
             ' and the context is marked fully resolved. Otherwise only the properties still
@@ -203,7 +203,7 @@ Partial Public Class UltraGridColumn
             ' If cache sequences are not the same then return false to indicate
             ' that the cache is invalid
             '
-            If Me.cellAppearanceCacheSequence <> Me.Layout.DrawSequence Then Return False
+            If Me.cellAppearanceCacheSequence <> Me.Layout.DrawSequence OrElse Me.cellAppearanceCache Is Nothing Then Return False
 
             If AppearancePropFlags.AllRender = context.UnresolvedProps Then
                 appData = Me.cellAppearanceCache.data
