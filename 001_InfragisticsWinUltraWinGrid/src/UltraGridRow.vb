@@ -1886,7 +1886,15 @@ Public Class UltraGridRow
         End Get
         Set(ByVal Value As Appearance)
             If Not (Me._rowSelectorAppearance Is Value) Then
+                If Not (Me._rowSelectorAppearance Is Nothing) Then
+                    RemoveHandler CType(Me._rowSelectorAppearance, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+                End If
+
                 Me._rowSelectorAppearance = Value
+
+                If Not (Me._rowSelectorAppearance Is Nothing) Then
+                    AddHandler CType(Me._rowSelectorAppearance, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+                End If
 
                 Me.NotifyPropChange(PropertyIds.RowSelectorAppearance, Nothing)
             End If
@@ -1912,7 +1920,15 @@ Public Class UltraGridRow
         End Get
         Set(ByVal Value As Appearance)
             If Not (Me._previewAppearance Is Value) Then
+                If Not (Me._previewAppearance Is Nothing) Then
+                    RemoveHandler CType(Me._previewAppearance, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+                End If
+
                 Me._previewAppearance = Value
+
+                If Not (Me._previewAppearance Is Nothing) Then
+                    AddHandler CType(Me._previewAppearance, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+                End If
                 Me.NotifyPropChange(PropertyIds.RowPreviewAppearance, Nothing)
             End If
         End Set
@@ -3430,7 +3446,7 @@ Public Class UltraGridRow
 
             ' If autopreview is turned on, then it gets added to the height
             '
-            If Me.AutoPreviewEnabled AndAlso Not preserveHeight Then
+            If Me.AutoPreviewEnabled Then
                 result += Me.AutoPreviewHeight
             End If
 
@@ -4326,7 +4342,7 @@ Public Class UltraGridRow
 
         ' If the child band is in a card band then card band siblings are ignored.
         '
-        Dim childBandColIndex As Integer = If(Not childBand.ParentBand Is Nothing, childBand.ParentColumn.Index, -1)
+        Dim childBandColIndex As Integer = If(Not childBand Is Nothing AndAlso Not childBand.ParentBand Is Nothing, childBand.ParentColumn.Index, -1)
 
         Dim hasChildBand As Boolean = False
 
