@@ -150,7 +150,7 @@ Friend Class ViewStyleOutlookGroupBy
                     postRowSpacing = Me.Layout.InterBandSpacing
                 End If
             Else
-                If Not TypeOf context.lastRowInserted.Row Is UltraGridGroupByRow AndAlso visibleRow.Row.ParentRow Is context.lastRowInserted.Row Then
+                If Not TypeOf visibleRow.Row Is UltraGridGroupByRow AndAlso context.lastRowInserted.Row.ParentRow Is visibleRow.Row Then
                     postRowSpacing = Me.Layout.InterBandSpacing
                 End If
             End If
