@@ -415,7 +415,7 @@ Friend Class ViewStyleHorizontal
 			' If the band has columns in the scroll region, then add 
 			' its columns.
 			'
-			If (Not band.HiddenResolved) AndAlso (bandOrigin + bandExtent >= csrLeft) Then
+			If (Not band.HiddenResolved) AndAlso (bandOrigin + bandExtent >= csrLeft) AndAlso (bandOrigin <= csrRight) Then
 				' The operator is Or rather than OrElse, so AddBandHeaders runs for every
 				' qualifying band even after extentAdded becomes True. Changing it to OrElse
 				' would stop adding headers after the first band that reports an extent
@@ -1296,12 +1296,10 @@ Friend Class ViewStyleVertical
 		Dim origin As Integer = 0
 		If header.FirstItem Then
 			If Not header.Band.ParentBand Is Nothing Then
-				' Integer division centers the child's first header between the parent's
-				' pre-row area and the row selector. For example, origin 0, pre-row 40 and
-				' selector 20 give (40 + 20) \ 2 = 30.
+				' The child's first header starts after the parent's pre-row area, matching
+				' the band origin. For example, origin 0 and pre-row 40 give 40.
 				origin = header.Band.ParentBand.GetOrigin() + _
-					(header.Band.ParentBand.PreRowAreaExtent + _
-					header.Band.RowSelectorWidthResolved) \ 2
+					header.Band.ParentBand.PreRowAreaExtent
 			Else
 				' Root band in vertical or single band.
 				origin = 0
