@@ -653,7 +653,7 @@ Public Class VisibleRow
 					rect.Y = 0
 
 				Case DimOriginBase.OnScreen
-					rect.X = csr.GetBandOrigin(Me.Band) - csr.Position
+					rect.X = csr.GetBandOrigin(Me.Band) + csr.Origin - csr.Position
 					rect.Y = Me.GetTop + Me._rowScrollRegion.Origin
 
 				Case DimOriginBase.Absolute
