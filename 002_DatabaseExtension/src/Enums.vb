@@ -10,7 +10,7 @@ Public Enum IndexAllowNulls As Integer
     NullsAllow = 0
     DisallowNull = 1
     NullsIgnores = 2
-    NullsIgnoresAny = 3
+    NullsIgnoresAny = 4
 End Enum
 
 Public Enum KeyTypes As Integer
