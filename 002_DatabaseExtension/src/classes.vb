@@ -56,6 +56,7 @@ Public Class DatabasesUtilities
             ' Create builds a new database file from the connection string and connects the
             ' catalog to it, so AddTable can follow without OpenConnection.
             m_Catalog.Create(connectionString)
+            m_connection = CType(m_Catalog.ActiveConnection, ADODB.Connection)
         Catch ex As Exception
             Console.WriteLine(ex.ToString)
 

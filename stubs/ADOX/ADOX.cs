@@ -25,6 +25,7 @@ namespace ADOX
 
         public object ActiveConnection
         {
+            get { return conn; }
             set { conn = (ADODB.Connection)value; }
         }
 
