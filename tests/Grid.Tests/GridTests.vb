@@ -284,6 +284,13 @@ Public Class GridTests
         grid.ClickOn(indicator)
         Assert.False(group.Expanded)
         Assert.Null(grid.DisplayLayout.UIElement.GetDescendant(GetType(RowUIElement), group.Rows(1)))
+        ' Regrouping with the active row inside the collapsed group activates that group's row.
+        group.Rows(1).Activate()
+        group.Expanded = False
+        grid.Rows(0).Expanded = True
+        Assert.Same(group.Rows(1), grid.ActiveRow)
+        grid.Drag(Center(HeaderOf("FieldType")), Center(grid.DisplayLayout.UIElement.GetDescendant(GetType(GroupByBoxUIElement))))
+        Assert.Same(grid.Rows(1), grid.ActiveRow)
     End Sub
 
     <Fact>
@@ -294,6 +301,10 @@ Public Class GridTests
         Dim r As Rectangle = HeaderOf("Name").Rect
         ' The sizing edge begins over the filter button.
         grid.Drag(New Point(r.Right - 2, r.Y + r.Height \ 2), New Point(r.Right + 38, r.Y + r.Height \ 2))
+        Assert.Equal(width + 40, name.Width)
+        ' Clearing the maximum width leaves the width as it is.
+        name.MaxWidth = width + 100
+        name.ResetMaxWidth()
         Assert.Equal(width + 40, name.Width)
         grid.Drag(Center(HeaderOf("FieldType")), New Point(HeaderOf("Name").Rect.X + 3, r.Y + r.Height \ 2))
         Assert.True(grid.DisplayLayout.Bands(0).Columns("FieldType").Header.VisiblePosition < name.Header.VisiblePosition)
