@@ -109,7 +109,6 @@ Public Class CardLabelUIElement
 
 		Me.InitAppearance(appData, requestedProps)
 
-		' JM 9/15/03 UWG2425
 		If appData.Image IsNot Nothing Then
 			' Position the image first
 			'
@@ -182,8 +181,6 @@ Public Class CardLabelUIElement
 			End If
 		End If
 
-		' MRS 2/22/07 - BR19855
-		' MRS 2/11/05 - BR02327
 		' Reserve space for the SwapButton
 		Dim swapRect As Rectangle = mainRect
 		' In a card, the image is placed first from the left, then swap, filter and sort are
@@ -208,7 +205,6 @@ Public Class CardLabelUIElement
 			Me.ChildElements.Add(swapElem)
 		End If
 
-		' JM 2/4/05 - BR02152
 		Dim filterDropDownRect As Rectangle = mainRect
 		If Me.Header.AllowRowFiltering Then
 			Dim rowFilterDropDownElem As FilterDropDownButtonUIElement = Nothing
@@ -267,7 +263,6 @@ Public Class CardLabelUIElement
 			textElem.TextHAlign = HAlign.Default
 			textElem.TextVAlign = VAlign.Default
 
-			' MRS 9/26/08 - TFS4380
 			' Trim the text of a reused text element.
 			'
 			textElem.Text = DirectCast(Me.PrimaryContext, HeaderBase).Caption.Trim()

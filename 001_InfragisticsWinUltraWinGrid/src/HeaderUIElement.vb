@@ -4,7 +4,6 @@ Option Explicit On
 
 #End Region ' Header
 
-' SSP 1/12/04 UWG2467
 ' The class for the column-header and group-header user interface elements.
 ' HeaderUIElementBase contains most of its implementation.
 '
@@ -110,7 +109,7 @@ Public Class HeaderUIElement
 		Dim imageElem As ImageUIElement = Nothing
 		Dim rowFilterDropDownElem As FilterDropDownButtonUIElement = Nothing
 
-		' JM02-21-05 BR02583 Add child element for row summary button
+		' Add child element for row summary button
 		Dim rowSummaryElem As RowSummariesButtonUIElement = Nothing
 
 		' Existing children are pulled out before the clear so they can be reused. Any child
@@ -163,7 +162,6 @@ Public Class HeaderUIElement
 
 		Dim filterDropDownRect As Rectangle = mainRect
 
-		' MRS 2/2/05 - BR02152
 		If Me.Header.AllowRowFiltering Then
 			If rowFilterDropDownElem Is Nothing Then
 				rowFilterDropDownElem = New FilterDropDownButtonUIElement(Me)
@@ -179,7 +177,7 @@ Public Class HeaderUIElement
 			Me.ChildElements.Add(rowFilterDropDownElem)
 		End If
 
-		' JM 02-21-05 BR02583 Add RowSummaries button
+		' Add RowSummaries button
 		If Me.Header.AllowRowSummaries Then
 			' rowSummaryElem is never taken from the old children, so this creates a new
 			' button on every layout pass.
@@ -308,7 +306,6 @@ Public Class HeaderUIElement
 			End If
 		End If
 
-		' SSP 9/9/05 BR05957
 		' Intersect the mainrect with this element's base rect.
 		' 
 		Dim fixedHeadersMainRect As Rectangle = mainRect
@@ -322,7 +319,6 @@ Public Class HeaderUIElement
 		Dim adjustedHeight As Integer = mainRect.Height
 		Dim adjustedLineHeight As Integer = fixedHeadersMainRect.Height
 		Dim textVAlign As VAlign = appData.TextVAlign
-		' SSP 10/23/03 UWG2583
 		' If the Alignment is set to Top or Bottom then the height of the
 		' parent element is different from the scrollable area height.
 		'
@@ -339,7 +335,6 @@ Public Class HeaderUIElement
 				mainRect.Height = mainRect.Top + adjustedLineHeight - mainRect.Y
 		End Select
 
-		' SSP 9/9/05 BR05957
 		' Set the main rect's y and height same as the sort indicator and
 		' swap indicator.
 		' 
@@ -432,7 +427,6 @@ Public Class HeaderUIElement
 	End Property
 #End Region ' BorderStyle
 
-	' SSP 7/8/05 BR04910
 	' BorderSides of header elements should always include left and right sides. 
 	' 
 #Region "BorderSides"
@@ -600,7 +594,6 @@ Public Class HeaderUIElement
 
 		' Both ancestors are assumed to exist; a missing one makes .Rect throw.
 		Dim dataArea As Rectangle = Me.GetAncestor(GetType(DataAreaUIElement)).Rect
-		' SSP 4/25/05 - NAS 5.2 Fixed Headers Option
 		' We need to use the RowColRegionIntersectionUIElement's rectangle instead of the DataArea
 		' element.
 		' 
@@ -639,7 +632,6 @@ Public Class HeaderUIElement
 					End If
 				End If
 
-				' MRS 5/12/05 - BR04016
 				range.maxDeltaRight = rowColRegionIntsRect.Right - Me.Rect.Right
 
 				If availWidth > 0 Then
@@ -723,7 +715,6 @@ Public Class HeaderUIElement
 	''' </summary>
 	Private ReadOnly Property SupportsAutoSizing As Boolean
 		Get
-			' SSP 8/18/04 UWG3429
 			' Don't support auto-sizing on column headers whose AutoSizeMode is set to None.
 			'
 			Return TypeOf Me.Header Is ColumnHeader _
@@ -738,7 +729,6 @@ Public Class HeaderUIElement
 
 #Region "OnDoubleClick"
 
-	' MRS 7/27/05 - BR05305
 	' Only auto-size if the header supports auto-sizing and the auto-size mode
 	' is not None.
 	'
@@ -767,7 +757,6 @@ Public Class HeaderUIElement
 			' Nothing makes the resize cover all rows in the band.
 			Me.Header.Column.PerformAutoResizeHelper(Nothing, 0)
 
-		' MRS 7/27/05 - BR05305
 		' None is the only case we don't need to handle. 
 		'
 		ElseIf autoSizeMode <> ColumnAutoSizeMode.None Then
@@ -789,7 +778,6 @@ Public Class HeaderUIElement
 
 
 
-	' SSP 3/11/04 UWG2791
 	' Added support for smooth scrolling of the grid.
 	'
 #Region "Added support for smooth scrolling"
@@ -819,7 +807,6 @@ Public Class HeaderUIElement
 
 		Dim selectionManager As ISelectionManager = TryCast(Me.Header.Band.Layout.Grid, ISelectionManager)
 
-		' SSP 8/10/05 - NAS 5.3 Column Moving Indicators
 		' Update the column moving indictor and the drop position indicator when we scroll
 		' as a result of holding mouse button down from outside the region.
 		' 
@@ -860,7 +847,6 @@ Public Class HeaderUIElement
 	''' </summary>
 	''' <param name="e">A MouseEventArgs that contains the event data.</param>
 	Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
-		' MBS 7/28/08 - BR34835
 		' Use the MouseEventArgs' X and Y to create the point passed to the selection manager
 		Dim currClickedPoint As New Point(e.X, e.Y)
 		Dim grid As UltraGrid = Nothing
@@ -872,7 +858,6 @@ Public Class HeaderUIElement
 			grid = TryCast(Me.Header.Band.Layout.Grid, UltraGrid)
 		End If
 
-		' SSP 8/10/05 - NAS 5.3 Column Moving Indicators
 		' Update the column moving indictor and the drop position indicator when we scroll
 		' as a result of holding mouse button down from outside the region.
 		' 
@@ -902,7 +887,6 @@ Public Class HeaderUIElement
 				End If
 			End If
 
-			' SSP 5/18/05 - NAS 5.2 Row Drag and Drop
 			' Added OnDragMove to DragEffect.
 			' 
 			grid.DragEffect.OnDragMove(currClickedPoint)
@@ -911,7 +895,6 @@ Public Class HeaderUIElement
 		End If
 
 		If Me.startDragging Then
-			' MBS 7/28/08 - BR34835
 			' Use our new Point to keep track of the position
 			Dim dx As Integer = currClickedPoint.X - Me.lastClickedPoint.X
 			Dim dy As Integer = currClickedPoint.Y - Me.lastClickedPoint.Y
@@ -923,7 +906,6 @@ Public Class HeaderUIElement
 				' if the grid is active then initiate the drag operation
 				'
 				If grid IsNot Nothing Then
-					' SSP 8/7/02 UWG1545
 					' Only initiate the drag-n-drop operation if the header is draggable.
 					'
 					If Me.Header.Draggable Then
@@ -932,7 +914,6 @@ Public Class HeaderUIElement
 						If HeaderClickAction.SortMulti = hca OrElse HeaderClickAction.SortSingle = hca Then
 							Me.sortClickPending = False
 
-							' SSP 1/29/02
 							' Cache the start drag state so if any other sort code upon processing
 							' the mouse down gets executed, we don't have to worry about doing a
 							' sort on the click of the header.
@@ -958,7 +939,6 @@ Public Class HeaderUIElement
 							' started. Otherwise the move goes to the base with startDragging
 							' still set.
 							If startDragDone Then
-								' MBS 7/28/08 - BR34835
 								' Use our new Point to keep track of the position
 								grid.DragEffect.OnDragMove(currClickedPoint)
 
@@ -1028,7 +1008,6 @@ Public Class HeaderUIElement
 	''' <param name="e">A MouseEventArgs that contains the event data.</param>
 	''' <returns>A boolean value indicating whether or not the subsequent conditional elements' MouseUp event procedure should be executed.</returns>
 	Protected Overrides Function OnMouseUp(ByVal e As MouseEventArgs) As Boolean
-		' SSP 3/11/04 UWG2791
 		' Added support for smooth scrolling of the grid.
 		'
 		If Me.dragScrollTimer IsNot Nothing Then
@@ -1046,7 +1025,6 @@ Public Class HeaderUIElement
 
 		Me.startDragging = False
 
-		' SSP 5/13/02
 		' If we are dragging then quit from the drag state.
 		'
 		If Me.dragging AndAlso grid IsNot Nothing Then
@@ -1075,7 +1053,6 @@ Public Class HeaderUIElement
 			Dim colHdr As ColumnHeader = TryCast(Me.Header, ColumnHeader)
 
 			If colHdr IsNot Nothing Then
-				' MRS 5/1/07 - BR22723
 				' ClickSortIndicator toggles the sort direction.
 				'
 				colHdr.Column.ClickSortIndicator()
@@ -1125,14 +1102,12 @@ Public Class HeaderUIElement
 		Get
 			Dim bandHeader As BandHeader = TryCast(Me.Header, BandHeader)
 
-			' MRS 5/12/05 - BR04050
 			' Leave the initial state unchanged for a BandHeader; we don't want to
 			' muck with its appearance.
 			If bandHeader IsNot Nothing Then
 				Return UIElementButtonState.None
 			End If
 
-			' SSP 5/23/02
 			' A selected header, or one that has the capture (e.g. while moving), is shown
 			' in the selected state.
 			If Me.Header.Selected OrElse Me.HasCapture Then
@@ -1141,7 +1116,6 @@ Public Class HeaderUIElement
 				Return CType(3, UIElementButtonState)
 			End If
 
-			' SSP 8/28/02 CAS - Customization
 			' Base this element's state on the theme's state.
 			'
 			Return MyBase.HeaderState

@@ -175,12 +175,10 @@ End Sub 'New
         Dim origDataType As Type = Me._dataType
         Dim origBound As Boolean = Me.bound
 
-        ' SSP 5/31/02
         ' Use new copystate method.
         '
         Me.CopyState(source)
 
-        ' SSP 11/17/04 UWG3447
         ' Don't set the bound flag if this is for a printlayout. band initializefrom will 
         ' take care of binding stuff anyways.
         '
@@ -207,10 +205,8 @@ End Sub 'New
         ' 
         Me._width = source._width
 
-        ' SSP 12/16/03 UWG2135
         Me._relativeOrigin = source.RelativeOrigin
 
-        ' SSP 9/27/02 UWG1701
         ' Use the set accessor of Format property as opposed to directly setting it.
         ' 
         Me.Format = source._format
@@ -265,7 +261,6 @@ End Sub 'New
                 Me._valuelist = source._valuelist
             ElseIf TypeOf source._valuelist Is Infragistics.Win.ValueList Then
 
-                ' JAS 4/16/05 BR03164
                 Dim sourceValueList As Infragistics.Win.ValueList = CType(source._valuelist, Infragistics.Win.ValueList)
                 ' A list with no internal id, or one that is not in this column's layout
                 ' ValueLists, is cloned so the column gets its own copy; a list that is in
@@ -295,7 +290,6 @@ End Sub 'New
             Me.tagValue = source.Tag
         End If
 
-        ' SSP 4/6/04 - Virtual Binding
         ' Migrate over the overiden editor component property. Since we are migrating
         ' y/c/d setting, we have to migrade this property too. Otherwise otherwise if you
         ' assign your own custom ec to the 'Editor' property of a column without associating
@@ -306,8 +300,6 @@ End Sub 'New
         Me._editorControl = source._editorControl
         Me.editorControlName = source.editorControlName
 
-        ' SSP 4/6/04 - Virtual Binding
-        '
         Me._minValue = source._minValue
         Me._maxValue = source._maxValue
 
@@ -316,7 +308,6 @@ End Sub 'New
         Me.defaultEditorDirtyFlag = True
     End Sub
 
-    ' JM UWG3662 
     Friend Function Clone() As Object
         ' A clone cannot itself be cloned.
         If Not (Me._cloneData Is Nothing) Then
@@ -327,7 +318,6 @@ End Sub 'New
         '
         Dim clonedColumn As UltraGridColumn = DirectCast(Me.MemberwiseClone, UltraGridColumn)
 
-        ' SSP 8/8/05 BR05422
         ' When cloning a column, make sure we set the cloned column's editor owner info 
         ' to null so it doesn't share the editor owner info with the original column (this
         ' one).
@@ -354,7 +344,6 @@ End Sub 'New
 
     End Function ' Clone
 
-    ' JM 01-05-02
     Private Sub CopyState(ByVal source As UltraGridColumn)
 
         ' Some properties are not in here because they're handled directly
@@ -363,7 +352,6 @@ End Sub 'New
         Me._fieldLen = source._fieldLen
         Me._minWidth = source._minWidth
         Me._maxWidth = source._maxWidth
-        ' SSP 8/29/02
         ' If we don't put the if block then the property changed events will
         ' get raised everytime the band gets initialized which we don't want.
         '
@@ -377,12 +365,9 @@ End Sub 'New
         ' InitializeFrom puts this back when the column was bound before the copy.
         Me._dataType = source.DataType
         Me._style = source.Style
-        ' MRS 12/29/2006 - BR19038
         Me._autoSizeEdit = source.AutoSizeEdit
         Me.activation = source.CellActivation
 
-        ' SSP 5/31/02
-        '
         Me.[Case] = source.[Case]
         Me._maskClipMode = source.MaskClipMode
         Me._maskDataMode = source.MaskDataMode
@@ -395,9 +380,7 @@ End Sub 'New
         Me._cellMultiLine = source.CellMultiLine
         Me._buttonDisplayStyle = source.ButtonDisplayStyle
         Me._autoEdit = source.AutoEdit
-        ' JM 04-02-02
         Me._proportionalResize = source.ProportionalResize
-        ' JJD 12/16/01
         ' Copy the hidden member directly so as to not reset the position
         Me._hidden = source._hidden
 
@@ -414,16 +397,13 @@ End Sub 'New
 
         Me._groupByEvaluator = source._groupByEvaluator
         Me._nullText = source._nullText
-        ' SSP 9/19/03 UWG2490
         ' Added filtering feature.
         ' 
         Me._allowRowFiltering = source._allowRowFiltering
-        ' SSP 3/3/04
         ' Added AllowRowSummaries property.
         '
         Me._allowRowSummaries = source._allowRowSummaries
 
-        ' SSP 11/22/04
         ' Copy the AutoSizeMode property.
         '
         Me._autoSizeMode = source._autoSizeMode
@@ -513,8 +493,6 @@ End Sub 'New
         End Get
     End Property
 
-    ' SSP 4/6/04 - Virtual Binding
-    '
     Friend Function GetDefaultEditorWithCombo() As EditorWithCombo
         ' Created on first use and then reused on every call.
         If Nothing Is Me.defaultEditorWithCombo Then
@@ -528,7 +506,6 @@ End Sub 'New
         Dim colDataType As Type = Me.DataType
         Dim resolvedStyle As ColumnStyle = Me.StyleResolved
 
-        ' SSP 10/17/07 BR09833 BR09893
         ' If no style was set and the resolved style is Edit, pick the editor
         ' by the column's data type instead.
         '
@@ -540,7 +517,6 @@ End Sub 'New
 
         Select Case resolvedStyle
             Case ColumnStyle.EditButton, ColumnStyle.Edit
-                ' SSP 3/5/02
                 ' Take into account cell multi-line flag
                 defaultEditor = If(Not Me.HasMask OrElse Me.IsCellMultiLine, Me.Layout.EditorWithText, Me.Layout.EditorWithMask)
                 Exit Select
@@ -568,10 +544,8 @@ End Sub 'New
 
         ' Order matters: a ValueList wins over a mask, and a mask wins over the data type.
         If Not (Me.ValueList) Is Nothing Then
-            ' SSP 4/6/04 - Virtual Binding
-            '
             defaultEditor = Me.GetDefaultEditorWithCombo()
-        ElseIf Me.HasMask AndAlso (Not Me.IsCellMultiLine) Then ' SSP 3/5/02
+        ElseIf Me.HasMask AndAlso (Not Me.IsCellMultiLine) Then
             ' Take into account cell multi-line flag				
             defaultEditor = Me.Layout.EditorWithMask
 
@@ -595,8 +569,6 @@ End Sub 'New
         Return defaultEditor
     End Function
 
-    ' SSP 4/6/04 - Virtual Binding
-    '
     Friend Sub DirtyDefaultEditor()
         ' Besides setting the flag, this bumps the layout's cell element cache version and
         ' dirties the grid element, so cells pick up the new editor.
@@ -607,8 +579,6 @@ End Sub 'New
         End If
     End Sub
 
-    ' SSP 4/6/04 - Virtual Binding
-    '
     Friend Function IsEditorAppropriate(ByVal editor As Infragistics.Win.EmbeddableEditorBase) As Boolean
         ' Without a band and layout, any editor is accepted, including Nothing.
         If Me.Band Is Nothing OrElse Me.Band.Layout Is Nothing Then
@@ -624,8 +594,6 @@ End Sub 'New
 
     End Function
 
-    ' SSP 2/9/04 - Virtual Binding
-    '
     <Browsable(False), _
     DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     Public Property Editor() As Infragistics.Win.EmbeddableEditorBase
@@ -672,8 +640,6 @@ End Sub 'New
 
             Dim setDefaultEditor As Boolean
 
-            ' SSP 1/13/09 TFS12608
-            ' 
             Dim oldActiveEditor As Infragistics.Win.EmbeddableEditorBase = Me.Editor
             setDefaultEditor = True
 
@@ -687,8 +653,6 @@ End Sub 'New
                 setDefaultEditor = False
             End If
 
-            ' SSP 1/13/09 TFS12608
-            ' 
             Dim grid As UltraGrid = If(Me.Layout Is Nothing, Nothing, TryCast(Me.Layout.Grid, UltraGrid))
             If setDefaultEditor AndAlso Not grid Is Nothing Then
                 Dim activeCell As UltraGridCell = grid.ActiveCell
@@ -832,8 +796,6 @@ End Sub 'New
         End Get
     End Property
 
-    ' SSP 10/30/08 TFS9171
-    ' 
     Friend ReadOnly Property CellChildElementsCacheVersion() As Integer
         Get
             Return Me._cellChildElementsCacheVersion
@@ -843,7 +805,6 @@ End Sub 'New
         Me._cellChildElementsCacheVersion += 1
     End Sub
 
-    ' SSP 11/22/04
     ' Added AutoSizeMode property to UltraGridColumn.
     '
     Public Property AutoSizeMode() As ColumnAutoSizeMode

@@ -88,7 +88,7 @@ Friend Structure VisibleRowFetchRowContext
 	Friend beginAtRow As UltraGridRow
 	Friend beginAtVisibleRow As VisibleRow
 
-	' VSTS 10509: Track the last header in each Band using the Level of the
+	' Track the last header in each Band using the Level of the
 	' Band as the index. This will facilitate the joining of multiple bands
 	' into the same tier.
 	'
@@ -429,7 +429,7 @@ Friend Class ViewStyleHorizontal
 	Protected Sub SetContextHeaderArray(ByRef context As VisibleRowFetchRowContext, ByVal visibleRow As VisibleRow)
 		Dim bandLevel As Integer = visibleRow.Band.HierarchicalLevel
 
-		' VSTS 10509: Only fill in the array when the header for the level of the band
+		' Only fill in the array when the header for the level of the band
 		' isn't there yet. Then assign the parent bands down to the first level that
 		' already holds a header. This facilitates the joining of multiple bands into
 		' the same tier.
@@ -635,7 +635,7 @@ Friend Class ViewStyleHorizontal
 		' the row gets a header when its band differs from the last header at its level.
 		If lastRowHasSiblingBand AndAlso visibleRow.OrigTop > GetFixedHeaderHeight(False) + 1 Then
 
-			' VSTS 10509: Note, we can track the last band added to the header list based
+			' Note, we can track the last band added to the header list based
 			' on the level of the band in the headerBands array. We'll use the highest
 			' level band, i.e. the one with the matching level.
 			'
@@ -650,11 +650,11 @@ Friend Class ViewStyleHorizontal
 					levelBand = Me.Layout.Bands(i)
 					If Not levelBand.HiddenResolved AndAlso levelBand.HierarchicalLevel = level Then
 
-						' VSTS 16731: If the parent of the level band is not
+						' If the parent of the level band is not
 						' included in the header array, then try and find one.
 						'
 						If level > 0 Then
-							' VSTS 17121: Account for skipped bands.
+							' Account for skipped bands.
 							'
 							Dim prevLevelBand As UltraGridBand = Nothing
 							' Only rows placed before this one are searched, since the inner
@@ -687,7 +687,7 @@ Friend Class ViewStyleHorizontal
 								End If
 							Next prevLevel
 
-							' VSTS 17121: Account for level skipping so the child band depends
+							' Account for level skipping so the child band depends
 							' on the skipped parent band instead of the next level band. Otherwise,
 							' there will be a header mismatch.
 							' 
