@@ -66,7 +66,7 @@ Public Class CellButtonUIElement
 
 			' get the appearance for the column
 			Dim appData As New AppearanceData()
-			Dim flags As AppearancePropFlags = CType(17179869183L, AppearancePropFlags)
+			Dim flags As AppearancePropFlags = AppearancePropFlags.AllRender
 			column_ResolveAppearance(cellColumn, appData, flags)
 
 			' Account for the row height and the extra space from the cell or the column appearance.
@@ -87,7 +87,7 @@ Public Class CellButtonUIElement
 
 		' Resolve the appearance of the button itself.
 		Dim cellAppData As New AppearanceData()
-		Dim cellFlags As AppearancePropFlags = CType(17179869183L, AppearancePropFlags)
+		Dim cellFlags As AppearancePropFlags = AppearancePropFlags.AllRender
 		Me.InitAppearance(cellAppData, cellFlags)
 
 		Dim elementRect As Rectangle = Me.Rect
@@ -230,7 +230,7 @@ Public Class EditButtonUIElement
 		Dim img As Image
 		Dim appData As New AppearanceData
 
-		Dim flags As AppearancePropFlags = CType(17179869183L, AppearancePropFlags)
+		Dim flags As AppearancePropFlags = AppearancePropFlags.AllRender
 		Me.InitAppearance(appData, flags)
 
 		img = appData.GetImage(CType(Me.Control, UltraGridBase).ImageList)

@@ -505,7 +505,7 @@ Public Class CellUIElement
 #End Region
 
         Dim appearance As New AppearanceData
-        Dim requestedProps As AppearancePropFlags = CType(&H3FFFFFFFFL, AppearancePropFlags)
+        Dim requestedProps As AppearancePropFlags = AppearancePropFlags.AllRender
 
         ' Initialize the appearance here so that we can use the FontData
         ' of the Appearance as well if necessary

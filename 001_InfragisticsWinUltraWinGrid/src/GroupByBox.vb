@@ -626,7 +626,7 @@ Public NotInheritable Class GroupByBox
 
 		Dim appData As AppearanceData = New AppearanceData()
 
-		Me.ResolveGroupByButtonAppearance(appData, CType(17179869183L, AppearancePropFlags), buttonDef)
+		Me.ResolveGroupByButtonAppearance(appData, AppearancePropFlags.AllRender, buttonDef)
 
 		' Measure the caption as a single line. If there is no caption, measure
 		' some sample text instead.
@@ -804,7 +804,7 @@ Public NotInheritable Class GroupByBox
 		' 
 		If (AppearancePropFlags.ImageBackgroundStyle And requestedProps) <> 0 AndAlso _
 			Not appData.HasPropertyBeenSet(AppearancePropFlags.ImageBackgroundStyle) Then
-			appData.ImageBackgroundStyle = CType(1, ImageBackgroundStyle)
+			appData.ImageBackgroundStyle = ImageBackgroundStyle.Stretched
 		End If
 
 		' Leave caller's copy of unresolved flags intact because it is needed

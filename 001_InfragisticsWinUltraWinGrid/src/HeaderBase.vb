@@ -755,8 +755,8 @@ Public MustInherit Class HeaderBase
         If Me.HasAppearance AndAlso propChange.Source Is Me.appearanceHolderValue.RootAppearance Then
             ' A change to either of these two property ids also makes the band drop its cached
             ' header font heights before listeners are told.
-            If Not propChange.FindPropId(CType(4, AppearancePropIds)) Is Nothing OrElse _
-                Not propChange.FindPropId(CType(9, AppearancePropIds)) Is Nothing Then
+            If Not propChange.FindPropId(AppearancePropIds.FontData) Is Nothing OrElse _
+                Not propChange.FindPropId(AppearancePropIds.Image) Is Nothing Then
                 Me.Band.ClearCachedHeaderFontHeights()
             End If
 

@@ -129,7 +129,7 @@ Public Class HeaderUIElement
 		If Me.Header IsNot Nothing Then
 			' The appearance is resolved once here, and the image and alignment values below
 			' come from it.
-			Me.Header.ResolveAppearance(appData, CType(17179869183L, AppearancePropFlags))
+			Me.Header.ResolveAppearance(appData, AppearancePropFlags.AllRender)
 		End If
 
 		If textElem Is Nothing Then

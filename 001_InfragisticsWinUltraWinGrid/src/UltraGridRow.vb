@@ -2891,7 +2891,7 @@ Public Class UltraGridRow
             ' 
             If 0L <> (268435456L And CLng(context.UnresolvedProps)) Then
                 appData.BackGradientStyle = GradientStyle.None
-                context.UnresolvedProps = context.UnresolvedProps And Not CType(268435456L, AppearancePropFlags)
+                context.UnresolvedProps = context.UnresolvedProps And Not AppearancePropFlags.BackGradientStyle
             End If
 
             lookForCachedAppearance = False
@@ -3000,13 +3000,13 @@ Public Class UltraGridRow
                 If 0L <> (CLng(context.UnresolvedProps) And 4096L) Then
                     bFilteredResolved = True
 
-                    context.UnresolvedProps = context.UnresolvedProps And Not CType(4096L, AppearancePropFlags)
+                    context.UnresolvedProps = context.UnresolvedProps And Not AppearancePropFlags.ImageBackground
                 End If
 
                 Me.Appearance.MergeData(appData, context.UnresolvedProps)
 
                 If bFilteredResolved Then
-                    context.UnresolvedProps = context.UnresolvedProps Or CType(4096L, AppearancePropFlags)
+                    context.UnresolvedProps = context.UnresolvedProps Or AppearancePropFlags.ImageBackground
                 End If
 
                 If context.UnresolvedProps = AppearancePropFlags.None Then
@@ -3123,15 +3123,15 @@ Public Class UltraGridRow
             ' repaints the row.
             Me.Band.Layout.BumpCellChildElementsCacheVersion()
 
-            If Not propChange.FindPropId(CType(4, AppearancePropIds)) Is Nothing OrElse _
-               Not propChange.FindPropId(CType(9, AppearancePropIds)) Is Nothing Then
+            If Not propChange.FindPropId(AppearancePropIds.FontData) Is Nothing OrElse _
+               Not propChange.FindPropId(AppearancePropIds.Image) Is Nothing Then
 
                 Me._band.Layout.DirtyGridElement(True)
 
             ElseIf Not propChange.FindPropId(CType(7, AppearancePropIds)) Is Nothing OrElse _
                Not propChange.FindPropId(CType(8, AppearancePropIds)) Is Nothing OrElse _
                Not propChange.FindPropId(CType(6, AppearancePropIds)) Is Nothing OrElse _
-               Not propChange.FindPropId(CType(5, AppearancePropIds)) Is Nothing Then
+               Not propChange.FindPropId(AppearancePropIds.BackColor) Is Nothing Then
 
                 Me.InvalidateItemAllRegions(True)
             End If
