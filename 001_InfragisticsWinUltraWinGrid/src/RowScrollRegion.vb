@@ -1564,7 +1564,7 @@ Public NotInheritable Class RowScrollRegion
 
                 If src.scrollDelta <> 0 OrElse cardsInView Then
 
-                    Dim flag As Short = 0
+                    Dim scrollFlags As Short = 0
 
                     ' force the scroll rect to be equal to the data area width
                     '
@@ -1656,9 +1656,9 @@ Public NotInheritable Class RowScrollRegion
 
                             If Not duringScreenUpdate Then
                                 If TypeOf win Is UltraGridBase Then
-                                    CType(win, UltraGridBase).InternalScrollControl(0, src.scrollDelta, regionRect, scrollRect, clipRect, False, True, True, flag)
+                                    CType(win, UltraGridBase).InternalScrollControl(0, src.scrollDelta, regionRect, scrollRect, clipRect, False, True, True, scrollFlags)
                                 Else
-                                    DrawUtility.ScrollControl(win, 0, src.scrollDelta, regionRect, scrollRect, clipRect, False, True, True, flag)
+                                    DrawUtility.ScrollControl(win, 0, src.scrollDelta, regionRect, scrollRect, clipRect, False, True, True, scrollFlags)
                                 End If
 
                                 ' Only invalidate the part that was uncovered by the scroll.

@@ -3205,19 +3205,19 @@ Public Class UltraGridRow
             result -= Me.AutoPreviewHeight
         End If
 
-        Dim num As Integer = Me.Band.LevelCount
+        Dim levelCount As Integer = Me.Band.LevelCount
 
         ' Bottom level row doesn't get anything else taken off of it
         '
-        If level >= num Then
+        If level >= levelCount Then
             Return result
         End If
 
-        If num > 1 AndAlso Me.Band.GroupsDisplayed Then
+        If levelCount > 1 AndAlso Me.Band.GroupsDisplayed Then
 
             Dim offset As Integer = Me.GetOffsetPerLevelHelper(level)
 
-            If level = num - 1 Then
+            If level = levelCount - 1 Then
                 ' The last level takes on no more.
                 '
                 result -= offset

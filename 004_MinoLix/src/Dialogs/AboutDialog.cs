@@ -19,8 +19,7 @@ namespace Dialogs
 		{
 			// Only managed components are released on the dispose path; the finalizer path skips
 			// them.
-			bool flag = disposing && components != null;
-			if (flag)
+			if (disposing && components != null)
 			{
 				components.Dispose();
 			}

@@ -91,12 +91,12 @@ namespace FieldControls
                     {
                         ICheckBox chk = (ICheckBox)ctrl;
                         // TryParse accepts "true" or "false" in any case. Any other text leaves
-                        // flag false, which unchecks the box.
+                        // isChecked false, which unchecks the box.
                         if (obj is string && obj.ToString().Length > 0)
                         {
-                            bool flag;
-                            bool.TryParse(obj.ToString(), out flag);
-                            chk.Checked = flag;
+                            bool isChecked;
+                            bool.TryParse(obj.ToString(), out isChecked);
+                            chk.Checked = isChecked;
                         }
                         // Values that are neither a string nor a bool, and empty strings, leave
                         // the box unchanged.

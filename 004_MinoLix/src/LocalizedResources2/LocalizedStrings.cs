@@ -32,8 +32,7 @@ namespace LocalizedResources2
 			{
 				// A null field means no manager has been created yet, which is the only case that
 				// builds one.
-				bool flag = object.ReferenceEquals(resourceMan, null);
-				if (flag)
+				if (object.ReferenceEquals(resourceMan, null))
 				{
 					// The manager is built once on first access and then reused; it reads the
 					// named resource set embedded in the assembly that holds this class, so that
