@@ -166,6 +166,7 @@ Public NotInheritable Class GroupByBox
 		Me.ResetBandLabelBorderStyle()
 		Me.ResetShowBandLabels()
 		Me.ResetButtonBorderStyle()
+		Me.ResetStyle()
 
 		' The prompt holder is reset only if it already exists, so Reset never allocates one.
 		If promptAppearanceHolder IsNot Nothing Then
@@ -625,7 +626,7 @@ Public NotInheritable Class GroupByBox
 
 		Dim appData As AppearanceData = New AppearanceData()
 
-		Me.ResolveGroupByButtonAppearance(appData, CType(17179869183L, AppearancePropFlags), buttonDef)
+		Me.ResolveGroupByButtonAppearance(appData, AppearancePropFlags.AllRender, buttonDef)
 
 		' Measure the caption as a single line. If there is no caption, measure
 		' some sample text instead.
@@ -803,7 +804,7 @@ Public NotInheritable Class GroupByBox
 		' 
 		If (AppearancePropFlags.ImageBackgroundStyle And requestedProps) <> 0 AndAlso _
 			Not appData.HasPropertyBeenSet(AppearancePropFlags.ImageBackgroundStyle) Then
-			appData.ImageBackgroundStyle = CType(1, ImageBackgroundStyle)
+			appData.ImageBackgroundStyle = ImageBackgroundStyle.Stretched
 		End If
 
 		' Leave caller's copy of unresolved flags intact because it is needed
@@ -846,6 +847,12 @@ Public NotInheritable Class GroupByBox
 			RemoveHandler Me.bandLabelAppearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
 			Me.bandLabelAppearanceHolder.Reset()
 			Me.bandLabelAppearanceHolder = Nothing
+		End If
+
+		If Me.promptAppearanceHolder IsNot Nothing Then
+			RemoveHandler Me.promptAppearanceHolder.SubObjectPropChanged, Me.SubObjectPropChangeHandler
+			Me.promptAppearanceHolder.Reset()
+			Me.promptAppearanceHolder = Nothing
 		End If
 
 		MyBase.OnDispose()

@@ -1886,7 +1886,15 @@ Public Class UltraGridRow
         End Get
         Set(ByVal Value As Appearance)
             If Not (Me._rowSelectorAppearance Is Value) Then
+                If Not (Me._rowSelectorAppearance Is Nothing) Then
+                    RemoveHandler CType(Me._rowSelectorAppearance, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+                End If
+
                 Me._rowSelectorAppearance = Value
+
+                If Not (Me._rowSelectorAppearance Is Nothing) Then
+                    AddHandler CType(Me._rowSelectorAppearance, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+                End If
 
                 Me.NotifyPropChange(PropertyIds.RowSelectorAppearance, Nothing)
             End If
@@ -1912,7 +1920,15 @@ Public Class UltraGridRow
         End Get
         Set(ByVal Value As Appearance)
             If Not (Me._previewAppearance Is Value) Then
+                If Not (Me._previewAppearance Is Nothing) Then
+                    RemoveHandler CType(Me._previewAppearance, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+                End If
+
                 Me._previewAppearance = Value
+
+                If Not (Me._previewAppearance Is Nothing) Then
+                    AddHandler CType(Me._previewAppearance, SubObjectBase).SubObjectPropChanged, MyBase.SubObjectPropChangeHandler
+                End If
                 Me.NotifyPropChange(PropertyIds.RowPreviewAppearance, Nothing)
             End If
         End Set
@@ -2875,7 +2891,7 @@ Public Class UltraGridRow
             ' 
             If 0L <> (268435456L And CLng(context.UnresolvedProps)) Then
                 appData.BackGradientStyle = GradientStyle.None
-                context.UnresolvedProps = context.UnresolvedProps And Not CType(268435456L, AppearancePropFlags)
+                context.UnresolvedProps = context.UnresolvedProps And Not AppearancePropFlags.BackGradientStyle
             End If
 
             lookForCachedAppearance = False
@@ -2984,13 +3000,13 @@ Public Class UltraGridRow
                 If 0L <> (CLng(context.UnresolvedProps) And 4096L) Then
                     bFilteredResolved = True
 
-                    context.UnresolvedProps = context.UnresolvedProps And Not CType(4096L, AppearancePropFlags)
+                    context.UnresolvedProps = context.UnresolvedProps And Not AppearancePropFlags.ImageBackground
                 End If
 
                 Me.Appearance.MergeData(appData, context.UnresolvedProps)
 
                 If bFilteredResolved Then
-                    context.UnresolvedProps = context.UnresolvedProps Or CType(4096L, AppearancePropFlags)
+                    context.UnresolvedProps = context.UnresolvedProps Or AppearancePropFlags.ImageBackground
                 End If
 
                 If context.UnresolvedProps = AppearancePropFlags.None Then
@@ -3107,15 +3123,15 @@ Public Class UltraGridRow
             ' repaints the row.
             Me.Band.Layout.BumpCellChildElementsCacheVersion()
 
-            If Not propChange.FindPropId(CType(4, AppearancePropIds)) Is Nothing OrElse _
-               Not propChange.FindPropId(CType(9, AppearancePropIds)) Is Nothing Then
+            If Not propChange.FindPropId(AppearancePropIds.FontData) Is Nothing OrElse _
+               Not propChange.FindPropId(AppearancePropIds.Image) Is Nothing Then
 
                 Me._band.Layout.DirtyGridElement(True)
 
             ElseIf Not propChange.FindPropId(CType(7, AppearancePropIds)) Is Nothing OrElse _
                Not propChange.FindPropId(CType(8, AppearancePropIds)) Is Nothing OrElse _
                Not propChange.FindPropId(CType(6, AppearancePropIds)) Is Nothing OrElse _
-               Not propChange.FindPropId(CType(5, AppearancePropIds)) Is Nothing Then
+               Not propChange.FindPropId(AppearancePropIds.BackColor) Is Nothing Then
 
                 Me.InvalidateItemAllRegions(True)
             End If
@@ -3189,19 +3205,19 @@ Public Class UltraGridRow
             result -= Me.AutoPreviewHeight
         End If
 
-        Dim num As Integer = Me.Band.LevelCount
+        Dim levelCount As Integer = Me.Band.LevelCount
 
         ' Bottom level row doesn't get anything else taken off of it
         '
-        If level >= num Then
+        If level >= levelCount Then
             Return result
         End If
 
-        If num > 1 AndAlso Me.Band.GroupsDisplayed Then
+        If levelCount > 1 AndAlso Me.Band.GroupsDisplayed Then
 
             Dim offset As Integer = Me.GetOffsetPerLevelHelper(level)
 
-            If level = num - 1 Then
+            If level = levelCount - 1 Then
                 ' The last level takes on no more.
                 '
                 result -= offset
@@ -3430,7 +3446,7 @@ Public Class UltraGridRow
 
             ' If autopreview is turned on, then it gets added to the height
             '
-            If Me.AutoPreviewEnabled AndAlso Not preserveHeight Then
+            If Me.AutoPreviewEnabled Then
                 result += Me.AutoPreviewHeight
             End If
 
@@ -4326,7 +4342,7 @@ Public Class UltraGridRow
 
         ' If the child band is in a card band then card band siblings are ignored.
         '
-        Dim childBandColIndex As Integer = If(Not childBand.ParentBand Is Nothing, childBand.ParentColumn.Index, -1)
+        Dim childBandColIndex As Integer = If(Not childBand Is Nothing AndAlso Not childBand.ParentBand Is Nothing, childBand.ParentColumn.Index, -1)
 
         Dim hasChildBand As Boolean = False
 
