@@ -51,6 +51,10 @@ namespace MinoLix.SecureMe.Wizard
       private bool continueWizard = false;
 
       private string foldername = string.Empty;
+      /// <summary>
+      /// The file GenerateProxyFile last wrote, the only file that cancelling deletes.
+      /// </summary>
+      private string generatedProxyFile;
       private SqlUtilities sqlSources = new SqlUtilities();
       private OleDBUtilities oleSources = new OleDBUtilities();
 
@@ -590,11 +594,11 @@ namespace MinoLix.SecureMe.Wizard
       {
          if (MessageBox.Show(WizardFiles.msgCancelWizard, WizardFiles.titleCancelWizard, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
          {
-            if (File.Exists(txtSaveAs.Text))
+            if (File.Exists(generatedProxyFile))
             {
-               // Whatever file sits at the chosen path is deleted, including a proxy already
-               // generated on the last tab.
-               File.Delete(txtSaveAs.Text);
+               // Only a proxy generated on the last tab is deleted. A file that was merely chosen
+               // as the target stays.
+               File.Delete(generatedProxyFile);
             }
             this.Close();
          }
@@ -709,9 +713,11 @@ namespace MinoLix.SecureMe.Wizard
             {
                UltraGridRow gridRow = (UltraGridRow)gridEnumer.Current;
                Authorization singleAuthorization = new Authorization((int)gridRow.Cells[0].Value, Convert.ToString(gridRow.Cells[1].Value), Convert.ToString(gridRow.Cells[2].Value), Convert.ToString(gridRow.Cells[3].Value));
-               // A false result is ignored. A later row with the same key or name, including a
-               // second blank name, is left out of the list without notice.
-               AddAuthorization(singleAuthorization);
+               // A false result is ignored. A later row with the same key or name is left out of
+               // the list without notice, and so is a row without a name, which would give the
+               // generated AuthorizationList a member without a name.
+               if (singleAuthorization.AuthorizationName.Length > 0)
+                  AddAuthorization(singleAuthorization);
             }
          }
       }
@@ -1002,6 +1008,7 @@ namespace MinoLix.SecureMe.Wizard
          // FileMode.Create truncates any existing file at proxyPath at once. The template is
          // copied to the temp file first and then read back line by line.
          FileStream f = new FileStream(proxyPath, FileMode.Create);
+         generatedProxyFile = proxyPath;
          FileStream ftemp = new FileStream(tempfile, FileMode.Create);
          StreamWriter swtemp = new StreamWriter(ftemp);
          
@@ -1121,7 +1128,8 @@ namespace MinoLix.SecureMe.Wizard
          sw.WriteLine("component.HashAlgorithm= HashAlgorithmType." + secureMeData.HashAlgorithm.ToString() + ";");
          sw.Write("            ");
          sw.Write("            ");
-         sw.WriteLine("component.InitializeEncryption( \"" + secureMeData.PassPhrase + "\", \"" + secureMeData.SaltValue + "\", \"" + secureMeData.InitialVector + "\", false) ;");
+         // Verbatim strings with doubled quotes, so a backslash or quote in a key stays as typed.
+         sw.WriteLine("component.InitializeEncryption( @\"" + secureMeData.PassPhrase.Replace("\"", "\"\"") + "\", @\"" + secureMeData.SaltValue.Replace("\"", "\"\"") + "\", @\"" + secureMeData.InitialVector.Replace("\"", "\"\"") + "\", false) ;");
          sw.Write("            ");
          sw.WriteLine("// Add authorizations");
          string EnumValue = string.Empty;
@@ -1176,7 +1184,7 @@ namespace MinoLix.SecureMe.Wizard
          sw.Write("            ");
          sw.WriteLine("components.HashAlgorithm= HashAlgorithmType." + secureMeData.HashAlgorithm.ToString());
          sw.Write("            ");
-         sw.WriteLine("components.InitializeEncryption( \"" + secureMeData.PassPhrase + "\", \"" + secureMeData.SaltValue + "\", \"" + secureMeData.InitialVector + "\", false) ");
+         sw.WriteLine("components.InitializeEncryption( \"" + secureMeData.PassPhrase.Replace("\"", "\"\"") + "\", \"" + secureMeData.SaltValue.Replace("\"", "\"\"") + "\", \"" + secureMeData.InitialVector.Replace("\"", "\"\"") + "\", false) ");
          sw.Write("            ");
          sw.WriteLine("' Add authorizations");
          string EnumValue = string.Empty;

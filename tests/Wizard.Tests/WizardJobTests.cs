@@ -129,18 +129,23 @@ public class WizardJobTests
             Assert.Equal(tab, Tab(w));
         }
         Assert.False(Get<Button>(w, "btnBack").Enabled);
-        w.Close();
-        File.Delete(proxy);
+        Answering(() => Click(w, "btnCancel"), "Yes");
+        Assert.False(File.Exists(proxy));   // cancelling takes back the proxy the wizard wrote
     }
 
     [Fact]
-    public void Cancel_AsksAndCloses()
+    public void Cancel_AsksAndCloses_AndKeepsAFileTheWizardDidNotWrite()
     {
+        string mine = TempFile(".cs");
+        File.WriteAllText(mine, "// mine");
         var w = Open();
+        Type(w, "txtSaveAs", mine);
         Assert.Equal(new[] { Texts.GetString("msgCancelWizard") }, Answering(() => Click(w, "btnCancel"), "No"));
         Assert.False(w.IsDisposed);
         Answering(() => Click(w, "btnCancel"), "Yes");
         Assert.True(w.IsDisposed);
+        Assert.Equal("// mine", File.ReadAllText(mine));
+        File.Delete(mine);
     }
 
     [Fact]
@@ -264,7 +269,17 @@ public class WizardJobTests
     {
         string cs = TempFile(".cs");
         var w = OpenAt(7, cs);
+        // A blank authorization row is left out, and a quote or backslash in the keys stays as typed.
+        for (int tab = 6; tab >= 2; tab--)
+            Click(w, "btnBack");
+        Get<UltraGrid>(w, "gridAuthorization").DisplayLayout.Bands[0].AddNew().Update();
+        Click(w, "btnNext");
+        Click(w, "btnNext");
+        Type(w, "txtPassPhrase", "a \"pass\" phrase\\");
+        for (int tab = 5; tab <= 7; tab++)
+            Click(w, "btnNext");
         var code = Get<RichTextBox>(w, "txtProxyCode");
+        Assert.Contains("component.InitializeEncryption( @\"a \"\"pass\"\" phrase\\\", @\"salt\"", code.Text);
         Assert.Contains("component.AddAuthorization((int)AuthorizationList.Read_Only,\"Read Only\",\"Can read\",\"General\");", code.Text);
         using (var compiler = CodeDomProvider.CreateProvider("CSharp"))
         {
@@ -279,6 +294,7 @@ public class WizardJobTests
         Click(w, "btnNext");
         string vb = Path.ChangeExtension(cs, ".vb");
         Assert.Contains("components.AddAuthorization(AuthorizationList.Read_Only,\"Read Only\",\"Can read\",\"General\")", File.ReadAllText(vb));
+        Assert.Contains("components.InitializeEncryption( \"a \"\"pass\"\" phrase\\\", \"salt\"", File.ReadAllText(vb));
         code.Text += "' Reviewed";
         Answering(() => Click(w, "btnFinish"), "OK");   // opening the folder fails where no file manager is installed
         Assert.True(w.IsDisposed);

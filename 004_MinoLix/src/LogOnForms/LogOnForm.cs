@@ -318,13 +318,14 @@ namespace LogOnForms
                             LocalizedStrings.LocalizedText40, MessageBoxButtons.YesNo,
                             MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) == DialogResult.Yes)
                         {
-                            // If the user agrees to change the password but then cancels the
-                            // change, AuthenticatedUser is not set.
                             if (ChangePassword(userLogon))
                             {
                                 AuthenticatedUser = userLogon;
                                 break;
                             }
+                            // The current password is still valid, so cancelling the change
+                            // still signs the user in.
+                            AuthenticatedUser = userLogon;
                         }
                         else
                         {
